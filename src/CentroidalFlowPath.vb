@@ -1,0 +1,473 @@
+Imports System.Runtime.InteropServices
+Imports ESRI.ArcGIS
+Imports ESRI.ArcGIS.ArcMapUI
+Imports ESRI.ArcGIS.Framework
+Imports ESRI.ArcGIS.Geometry
+Imports ESRI.ArcGIS.Geodatabase
+Imports ESRI.ArcGIS.Carto
+Imports ESRI.ArcGIS.Display
+Imports ESRI.ArcGIS.GeoAnalyst
+Imports ESRI.ArcGIS.esriSystem
+Imports ESRI.ArcGIS.Utility.CheckoutLicenses
+Imports ESRI.ArcGIS.Editor
+Imports ESRI.ArcGIS.DataSourcesFile
+Imports ESRI.ArcGIS.ADF
+Imports System.Xml
+
+''' <summary>
+''' ArcMap command that, for each subbasin, cuts the longest flow path at the point nearest its
+''' centroid and stores the rest as a new feature. ClassId must stay equal to the Guid attribute,
+''' and none of the three IDs may change, or existing COM registrations stop matching.
+''' </summary>
+<Guid("9F1D9019-B6A3-455A-96FC-DE8A2D3852C5")> _
+<ClassInterface(ClassInterfaceType.None)> _
+<ComClass(CentroidalFlowPath.ClassId, CentroidalFlowPath.InterfaceId, CentroidalFlowPath.EventsId)> _
+Public Class CentroidalFlowPath
+    Inherits ESRI.ArcGIS.Utility.BaseClasses.BaseCommand
+
+    ' Class ID, Interface ID, and Events ID for COM
+    Public Const ClassId As String = "9F1D9019-B6A3-455A-96FC-DE8A2D3852C5"
+    Public Const InterfaceId As String = "9F3E045F-A909-47E8-B0B3-D686B80E24AB"
+    Public Const EventsId As String = "F063280C-22D6-4D12-9697-AA85D7521F34"
+    Private m_app As ESRI.ArcGIS.Framework.IApplication
+    Private m_doc As IMxDocument
+    Private m_map As IMap
+    Private m_activeview As IActiveView
+    Private m_hmsConfig As HMSConfig
+    Private m_mousecursor As IMouseCursor
+    Private m_hmsFunctions As New HMSFunctions
+    Private m_helpTopic As String
+    Private m_utilsGen As ApFramework9.ApUtilsGen = New ApFramework9.ApUtilsGen
+    Public Sub New()
+        MyBase.New()
+    End Sub
+
+
+    Public Overrides Sub OnCreate(ByVal hook As Object)
+        m_app = CType(hook, IApplication)
+        '  disable bitmap for now
+        m_hmsConfig = New HMSConfig(m_app, True, "hms")
+        m_bitmap = Nothing
+
+        m_category = m_hmsConfig.ToolsCategory 'localizable text 
+        m_caption = "Centroidal Flow Path" 'localizable text 
+        m_message = "Centroidal Flow Path" 'localizable text 
+        ' This name must be unique among commands, so it joins the category and the caption.
+        m_name = m_category & "_" & m_caption  'unique id, non-localizable 
+
+        m_toolTip = m_caption
+
+        m_helpFile = ApConfig.helpFileName
+        m_helpTopic = ApConfig.apProgMgr.GetFunctionParam(ApConfig.configNodeName, "CentroidalFlowPath", _
+            ApConfig.apProgMgr.GetResString(ApFramework9.ApKeyConstants.apHelpTopic), "")
+        ' An empty configured help topic falls back to the caption, so the help link below is
+        ' never built from an empty topic.
+        m_helpTopic = IIf(m_helpTopic = "", m_caption, m_helpTopic)
+
+    End Sub
+
+
+    Public Overrides Sub OnClick()
+        Try
+            m_doc = CType(m_app.Document, IMxDocument)
+            m_map = m_doc.FocusMap
+            m_activeview = CType(m_map, IActiveView)
+            m_mousecursor = New ESRI.ArcGIS.Framework.MouseCursorClass
+            m_mousecursor.SetCursor(2)
+            CentroidalLongestFlowpathWp(0)
+        Catch ex As Exception
+            ' An exception whose message is exactly 20000 is dropped without a message box; every
+            ' other message is shown.
+            If StrComp(ex.Message, 20000, CompareMethod.Text) <> 0 Then _
+                MsgBox(ex.Message, MsgBoxStyle.Information, m_caption)
+        Finally
+        End Try
+    End Sub
+
+    '**************************************************************
+    'Description: link themes, and validate inputs
+    'Input parameters:
+    'Output parameters:
+    'Returns:    
+    'Remarks: 
+    'Date Created:  9/8/2000
+    'Date Modified: 
+    '**************************************************************
+    Private Sub CentroidalLongestFlowpathWp(ByVal silent As Integer)
+        Try
+            Dim functionPname As String
+            Dim strLayers As String
+            Dim strFields As String
+            Dim strTagNames As String
+            Dim strLayersDefault As String
+            Dim strTagNamesDefault As String
+            Dim strFieldsDefault As String
+            Dim strMsgTitle As String
+            Dim strPromptStr As String
+            Dim strProjectDefault As String
+            Dim strInputs As String
+            Dim apObjects As ApFramework9.dCollection
+            Dim apLayers As ApFramework9.ApLayers
+            Dim strErrMsg As String
+            Dim vFieldNames As Object()
+            Dim vFunctionParams As Object()
+            Dim fieldsINI As Collection
+            Dim strRetval As String
+            Dim retval As Long
+            Dim uidUnique As ESRI.ArcGIS.esriSystem.UID
+            Dim UniqueID As ApUniqueIDMgrExt.UniqueIDMgr
+            Dim actProjectID As String
+
+            If ApConfig.apProgMgr Is Nothing Then
+                MsgBox("ApFramework9 is not loaded, load the framework and try again!")
+                Exit Sub
+            End If
+
+            uidUnique = New ESRI.ArcGIS.esriSystem.UIDClass
+            uidUnique.Value = "ApUniqueIDMgrExt.UniqueIDMgr"
+            UniqueID = CType(ApConfig.Editor.FindExtension(uidUnique), ApUniqueIDMgrExt.UniqueIDMgr)
+
+            If UniqueID Is Nothing Then
+                MsgBox("UniqueIDMgrExt is not found, load the extension and try again!")
+                Exit Sub
+            End If
+
+            actProjectID = ApConfig.apProgMgr.GetFunctionParam(ApConfig.configNodeName, "GenerateProject", "ActiveProjectID", "")
+            ' An empty active project ID becomes 999. A non-numeric ID leaves
+            ' m_hmsConfig.ProjectID unchanged.
+            actProjectID = IIf(actProjectID = "", 999, actProjectID)
+            If IsNumeric(actProjectID) Then
+                m_hmsConfig.ProjectID = CLng(actProjectID)
+            End If
+
+            ' The lists from here to strInputs are parallel, with four comma-separated entries
+            ' each in the same layer order. Reordering one list without the others mismatches the
+            ' layers.
+            strLayers = "Subbasin,Centroid,LongestFlowpath,CentroidalLongestFlowpath"
+            strFields = "1,1,1,0" 'not use existing field
+            strTagNames = "0,0,0,2"
+            strLayersDefault = "0,0,0,0"
+            strFieldsDefault = "4,1,3,3"
+            strTagNamesDefault = "1,1,1,1"
+            strProjectDefault = ""
+            ' The project ID is appended with no separator, e.g. project 999 gives
+            ' "...CentroidalLongestFlowpath999".
+            strMsgTitle = "Subbasin,Centroid,LongestFlowpath,CentroidalLongestFlowpath" & m_hmsConfig.ProjectID
+            strPromptStr = "Subbasin,Centroid,LongestFlowpath,CentroidalLongestFlowpath"
+            strInputs = "Subbasin,Centroid,LongestFlowpath,CentroidalLongestFlowpath"
+
+            vFieldNames = {strLayers, strFields, strTagNames, strLayersDefault, strFieldsDefault, strTagNamesDefault, _
+                strProjectDefault, strMsgTitle, strPromptStr, strInputs}
+
+            functionPname = "Centroidal Longest Flow Path Computation"
+
+            Dim strActiveViewName As String = ApConfig.apProgMgr.GetElementName(ApConfig.apProgMgr.pMxDoc.FocusMap)
+            strRetval = 1
+
+            vFunctionParams = New Object() {functionPname, _
+                ApConfigBasic.getAppPath() & ApConfig.helpFileName & "::/BrinoDor4.2.htm#" & Replace(Trim(m_helpTopic), " ", "_"), _
+                "", strRetval, strActiveViewName, ApConfig.configNodeName}
+
+            fieldsINI = New Collection
+            With fieldsINI
+                ' Each entry starts with a layer tag and a field tag used later by
+                ' GetApFieldByTagName. The third value is 1 for the three input layers and 0 for
+                ' the output layer, as in strFields.
+                .Add("Subbasin,HYDROID, 1, 3, 12, 2, 1, HydroID, HydroID, HydroID")
+                .Add("Centroid,DRAINID, 1, 3, 12, 2, 1, DrainID, DrainID, DrainID")
+                .Add("LongestFlowpath,DRAINID, 1, 3, 12, 2, 1, DrainID, DrainID, DrainID")
+                .Add("CentroidalLongestFlowpath,DRAINID, 0, 3, 12, 2, 1, DrainID, DrainID, DrainID")
+                .Add("CentroidalLongestFlowpath,CENTROIDALFL, 0, 3, 12, 2, 1, CentroidalFL, CentroidalFL, CentroidalFL")
+            End With
+
+            apObjects = m_hmsFunctions.GetApLayersByWrapper(ApConfig.apProgMgr, vFieldNames, vFunctionParams, fieldsINI)
+            If apObjects Is Nothing Then
+                strErrMsg = "Problem with input themes.  Operation cancelled!"
+                Throw New System.ApplicationException(strErrMsg)
+            End If
+
+            ' Index 0 holds the resolved layers; when it is Nothing, index 1 holds the error.
+            apLayers = apObjects.GetValue(0)
+
+            If apLayers Is Nothing Then
+                Dim apError As ApFramework9.ApError
+                apError = apObjects.GetValue(1)
+                If Not apError Is Nothing Then
+                    strErrMsg = "Problem with input themes.  Operation cancelled!"
+                    ' Error number 20000 ends the command silently; any other number is raised
+                    ' with its text.
+                    If apError.Number <> 20000 Then
+                        strErrMsg = apError.toString & " " & strErrMsg
+                        Throw New System.ApplicationException(strErrMsg)
+                    Else
+                        Exit Sub
+                    End If
+                End If
+            Else
+                If apLayers.Count = 0 Then
+                    strErrMsg = "Problem with input layers,Operation cancelled!"
+                    Throw New System.ApplicationException(strErrMsg)
+                End If
+                retval = CentroidalLongestFlowpathWk(apLayers, functionPname)
+
+                ' A result of 20000 and a nonzero silent flag both suppress the final message.
+                If retval <> 20000 AndAlso silent = 0 Then
+                    If retval = 0 Then
+                        MsgBox("Centroidal Longest flow path computation is completed!", MsgBoxStyle.Information, functionPname)
+                    Else
+                        MsgBox("Error occurred while centroidal longest flow path computation!", _
+                            MsgBoxStyle.Information, functionPname)
+                    End If
+                End If
+            End If
+
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Information, "CentroidalLongestFlowpathWp")
+        End Try
+
+    End Sub
+
+
+    '**************************************************************
+    'Description: compute the centroidal longest flow path for every subbasin
+    'Input parameters: apLayers - collection of layers
+    'Output parameters:
+    'Returns:    
+    'Remarks: 
+    '**************************************************************
+    Public Function CentroidalLongestFlowpathWk(ByVal apLayers As ApFramework9.ApLayers, ByVal title As String) As Long
+        Dim pSubbasinLayer As ApFramework9.ApLayer
+        Dim pRegionLayer As ApFramework9.ApLayer
+        Dim pCentroidalFlowpathLayer As ApFramework9.ApLayer
+        Dim pLongestFlowpathLayer As ApFramework9.ApLayer
+        Dim pCentroidalFLField As ApFramework9.ApField
+        Dim pFeatCursor As IFeatureCursor
+        Dim pPointCursor As IFeatureCursor
+        Dim pLongestFlowPathCursor As IFeatureCursor
+        Dim pPointFeature As IFeature
+        Dim pLongestFlowpathFeature As IFeature
+        Dim pSubbasinFeature As IFeature
+        Dim pNewFeature As IFeature
+        Dim pIFeatureLayer As IFeatureLayer
+        Dim pFeatureClass As IFeatureClass
+        Dim pLongestFlowpathFeatureLayer As IFeatureLayer
+        Dim pLongestFlowpathFeatureClass As IFeatureClass
+        Dim pRegionFeatureLayer As IFeatureLayer
+        Dim pRegionFeatureClass As IFeatureClass
+        Dim pCentroidalFeatureLayer As IFeatureLayer
+        Dim pCentroidalFeatureClass As IFeatureClass
+        Dim pDataset As IDataset
+        Dim pWorkspace As IWorkspace
+        Dim pFeatureSelection As IFeatureSelection
+        Dim selectionSet As ISelectionSet
+        Dim selectionCount As Long
+        Dim analystFlags As Boolean
+        Dim pCentroidalFlowpathFLD As ApFramework9.ApField
+        Dim pDrainageIDFLD As ApFramework9.ApField
+        Dim pRegionIDFLD As ApFramework9.ApField
+        Dim pFlowpathIDFLD As ApFramework9.ApField
+        Dim queryFilter As IQueryFilter
+        Dim strMessage As String
+        Dim total As Long
+        Dim pOrgAColl As ICurve
+        Dim pTmpPoint As IPoint
+        Dim pNewPath As ICurve
+        Dim dist As Double
+        Dim leftRight As Double
+        Dim bRightSide As Boolean
+        Dim bOnLine As Boolean
+        Dim Flag As Object
+        Dim pRelOp As IRelationalOperator
+        Dim tailCurve As ICurve
+        Dim pTestFeature As IFeature
+        Dim pTestCursor As IFeatureCursor
+        Dim tmpCurve As ICurve
+
+        Try
+            ' Get Main Input Theme
+            pSubbasinLayer = apLayers.GetApLayerByTagName("Subbasin")
+            pIFeatureLayer = CType(pSubbasinLayer.pLayer, IFeatureLayer)
+            pFeatureClass = pIFeatureLayer.FeatureClass
+            pSubbasinLayer.Fields.UpdateFieldsIndex(pFeatureClass) 'update field index
+
+            pLongestFlowpathLayer = apLayers.GetApLayerByTagName("LongestFlowpath")
+            pLongestFlowpathFeatureLayer = CType(pLongestFlowpathLayer.pLayer, IFeatureLayer)
+            pLongestFlowpathFeatureClass = pLongestFlowpathFeatureLayer.FeatureClass
+            pLongestFlowpathLayer.Fields.UpdateFieldsIndex(pLongestFlowpathFeatureClass) 'update field index
+
+            pRegionLayer = apLayers.GetApLayerByTagName("Centroid")
+            pRegionFeatureLayer = CType(pRegionLayer.pLayer, IFeatureLayer)
+            pRegionFeatureClass = pRegionFeatureLayer.FeatureClass
+            pRegionLayer.Fields.UpdateFieldsIndex(pRegionFeatureClass) 'update field index
+
+            pCentroidalFlowpathLayer = apLayers.GetApLayerByTagName("CentroidalLongestFlowpath")
+            pCentroidalFeatureLayer = CType(pCentroidalFlowpathLayer.pLayer, IFeatureLayer)
+            pCentroidalFeatureClass = pCentroidalFeatureLayer.FeatureClass
+            pCentroidalFlowpathLayer.Fields.UpdateFieldsIndex(pCentroidalFeatureClass) 'update field index
+
+            'define fields
+            pDrainageIDFLD = pSubbasinLayer.Fields.GetApFieldByTagName("HYDROID")
+            pCentroidalFLField = pCentroidalFlowpathLayer.Fields.GetApFieldByTagName("CENTROIDALFL")
+            pCentroidalFlowpathFLD = pCentroidalFlowpathLayer.Fields.GetApFieldByTagName("DRAINID")
+            pRegionIDFLD = pRegionLayer.Fields.GetApFieldByTagName("DRAINID")
+            pFlowpathIDFLD = pLongestFlowpathLayer.Fields.GetApFieldByTagName("DRAINID")
+
+            pDataset = CType(pCentroidalFeatureClass, IDataset)
+            pWorkspace = pDataset.Workspace
+            'select active subbasins
+            pFeatureSelection = CType(pIFeatureLayer, IFeatureSelection)
+            selectionSet = pFeatureSelection.SelectionSet
+            selectionCount = selectionSet.Count
+            ' With no selection, every subbasin is processed. analystFlags then stops the
+            ' selection from being reassigned at the end.
+            If selectionCount = 0 Then
+                selectionSet = pFeatureClass.Select(Nothing, esriSelectionType.esriSelectionTypeIDSet, _
+                    esriSelectionOption.esriSelectionOptionNormal, pWorkspace)
+                analystFlags = True
+            End If
+
+            selectionSet.Search(Nothing, False, pFeatCursor)
+            pSubbasinFeature = pFeatCursor.NextFeature
+
+            'turn on hour glass
+            m_mousecursor.SetCursor(2)
+
+            ' All subbasins share one edit operation. On failure, StopEditing(False) discards
+            ' every feature already created or deleted in this run.
+            ApConfig.Editor.StartEditing(pWorkspace)
+            ApConfig.Editor.StartOperation()
+            Do While Not pSubbasinFeature Is Nothing
+                'get drainage id
+                Flag = pSubbasinFeature.Value(pDrainageIDFLD.index)
+                If Not IsDBNull(Flag) Then
+                    queryFilter = New QueryFilter
+                    ' The ID is written unquoted through Val, so DrainID must be numeric, e.g.
+                    ' HydroID 12 gives "DrainID = 12". Only the first matching path is used.
+                    queryFilter.WhereClause = pFlowpathIDFLD.Name & _
+                        " = " & Val(Flag) & ""
+                    pLongestFlowPathCursor = pLongestFlowpathFeatureClass.Search(queryFilter, False)
+                    pLongestFlowpathFeature = pLongestFlowPathCursor.NextFeature
+                    If pLongestFlowpathFeature Is Nothing Then
+                        strMessage = "Compute flow path for the drainage area and try again!"
+                        Throw New System.ApplicationException(strMessage)
+                    End If
+                    ' Each cursor is released inside the loop so one is not held open per
+                    ' subbasin.
+                    System.Runtime.InteropServices.Marshal.ReleaseComObject(pLongestFlowPathCursor)
+                    pLongestFlowPathCursor = Nothing
+
+                    queryFilter = New QueryFilter
+                    queryFilter.WhereClause = pRegionIDFLD.Name & _
+                        " = " & Val(Flag) & ""
+                    pPointCursor = pRegionFeatureClass.Search(queryFilter, False)
+                    pPointFeature = pPointCursor.NextFeature
+                    If pPointFeature Is Nothing Then
+                        strMessage = "Compute centroid for the drainage area and try again!"
+                        Throw New System.ApplicationException(strMessage)
+                    End If
+                    System.Runtime.InteropServices.Marshal.ReleaseComObject(pPointCursor)
+                    pPointCursor = Nothing
+
+                End If
+
+                'trim the input lines
+                pTestCursor = HMSFunctions.SpatialQuery(pCentroidalFeatureClass, pSubbasinFeature.ShapeCopy, _
+                    esriSpatialRelEnum.esriSpatialRelIntersects, total)
+                pTestFeature = pTestCursor.NextFeature
+
+                ' ShapeCopy keeps the subbasin's own geometry untouched by the tests below.
+                pRelOp = CType(pSubbasinFeature.ShapeCopy, ESRI.ArcGIS.Geometry.IRelationalOperator)
+                Do While Not pTestFeature Is Nothing
+                    tmpCurve = CType(pTestFeature.ShapeCopy, ESRI.ArcGIS.Geometry.ICurve)
+                    ' Both ends are pulled in by 0.1% of the length, e.g. a 1000 m path is tested
+                    ' from 1 m to 999 m. An endpoint lying exactly on the subbasin boundary would
+                    ' not count as contained.
+                    tmpCurve.GetSubcurve(0.001, 0.999, True, tailCurve)
+                    If pRelOp.Contains(tailCurve.FromPoint) Then
+                        pTestFeature.Delete()
+                    ElseIf pRelOp.Contains(tailCurve.ToPoint) Then
+                        pTestFeature.Delete()
+                    End If
+                    pTestFeature = pTestCursor.NextFeature
+                Loop
+                If Not pTestCursor Is Nothing Then
+                    System.Runtime.InteropServices.Marshal.ReleaseComObject(pTestCursor)
+                    pTestCursor = Nothing
+                End If
+
+                pOrgAColl = CType(pLongestFlowpathFeature.ShapeCopy, ESRI.ArcGIS.Geometry.ICurve)
+                pTmpPoint = New ESRI.ArcGIS.Geometry.Point
+                ' The third argument is the as-ratio flag and gets bRightSide, which is never
+                ' assigned and so is False. dist is therefore the distance along the curve in map
+                ' units, matching the False passed to GetSubcurve. The other outputs land in
+                ' leftRight and bOnLine despite their names.
+                pOrgAColl.QueryPointAndDistance(ESRI.ArcGIS.Geometry.esriSegmentExtension.esriNoExtension, _
+                    CType(pPointFeature.ShapeCopy, ESRI.ArcGIS.Geometry.IPoint), bRightSide, pTmpPoint, _
+                    dist, leftRight, bOnLine)
+                ' Keeps the part from the projected centroid to the end of the path, e.g. a 5000 m
+                ' path with the centroid projecting at 3200 m gives a 1800 m feature.
+                pOrgAColl.GetSubcurve(dist, pOrgAColl.Length, False, pNewPath)
+
+                pNewFeature = pCentroidalFeatureClass.CreateFeature
+                pNewFeature.Shape = pNewPath
+                pNewFeature.Value(pCentroidalFlowpathFLD.index) = Val(Flag)
+                ' The stored length is in the units of the flow path's coordinate system.
+                pNewFeature.Value(pCentroidalFLField.index) = pNewPath.Length
+                pNewFeature.Store()
+                pSubbasinFeature = pFeatCursor.NextFeature
+            Loop
+            If Not pFeatCursor Is Nothing Then
+                System.Runtime.InteropServices.Marshal.ReleaseComObject(pFeatCursor)
+                pFeatCursor = Nothing
+            End If
+
+            'apply renderer
+            m_hmsFunctions.setApLayerRenderer(pCentroidalFlowpathLayer, Nothing, "")
+            m_doc.UpdateContents()
+
+            ApConfig.Editor.StopOperation("")
+            ApConfig.Editor.StopEditing(True)
+            CentroidalLongestFlowpathWk = 0
+
+            ' Records which subbasin layer produced these paths. This runs only after the edits
+            ' are saved.
+            pCentroidalFlowpathLayer.SetTagValue("Subbasin", pSubbasinLayer.Alias)
+
+            ' Restores the user's original selection, which may have been changed while
+            ' processing.
+            If Not analystFlags Then
+                'reassign selection set
+                m_hmsFunctions.ReAssignSelectionSet(m_map, pIFeatureLayer, selectionSet)
+            End If
+
+            Exit Function
+
+        Catch ex As Exception
+            ' Rolls back the whole edit session so no partial set of paths is saved.
+            If ApConfig.Editor.EditState = esriEditState.esriStateEditing Then
+                ApConfig.Editor.StopOperation("")
+                ApConfig.Editor.StopEditing(False)
+            End If
+            CentroidalLongestFlowpathWk = 20003
+            Throw ex
+        Finally
+            If Not pFeatCursor Is Nothing Then
+                System.Runtime.InteropServices.Marshal.ReleaseComObject(pFeatCursor)
+                pFeatCursor = Nothing
+            End If
+            If Not pPointCursor Is Nothing Then
+                System.Runtime.InteropServices.Marshal.ReleaseComObject(pPointCursor)
+                pPointCursor = Nothing
+            End If
+            If Not pLongestFlowPathCursor Is Nothing Then
+                System.Runtime.InteropServices.Marshal.ReleaseComObject(pLongestFlowPathCursor)
+                pLongestFlowPathCursor = Nothing
+            End If
+            ' The view is refreshed on both success and failure, so deleted or added features are
+            ' redrawn.
+            m_activeview.Refresh()
+        End Try
+
+    End Function
+
+End Class
