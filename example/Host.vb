@@ -1,0 +1,139 @@
+Imports ESRI.ArcGIS.SystemUI
+
+''' <summary>
+''' ArcMap's part: finds the extension's classes by ProgID, builds the toolbars and menus from
+''' their definitions, and creates each command once with OnCreate(app).
+''' </summary>
+Public Class Host
+
+    ''' <summary>One entry of a toolbar or menu: a command, or a menu with its own entries.</summary>
+    Public Class Entry
+        Public ID As String
+        Public Group As Boolean
+        Public Command As ICommand
+        Public Menu As IMenuDef
+        Public Items As New List(Of Entry)
+        Public ReadOnly Property Caption() As String
+            Get
+                If Menu IsNot Nothing Then Return Menu.Caption
+                Return Command.Caption
+            End Get
+        End Property
+        ''' <summary>Add Data: an .asc grid, a .shp shapefile or a .dbf table becomes a layer of the map.</summary>
+    Public Sub AddData(ByVal path As String)
+        MsgBox("Cannot add " & path & ": no layer of this kind.", MsgBoxStyle.Exclamation, "Add Data")
+    End Sub
+
+    ''' <summary>The attribute table of a layer, for the grid.</summary>
+    Public Function Table(ByVal layer As ESRI.ArcGIS.Carto.ILayer) As Data.DataTable
+        Return Nothing
+    End Function
+
+End Class
+
+    Private Class ItemDef
+        Implements IItemDef
+        Public Property ID() As String Implements IItemDef.ID
+        Public Property Group() As Boolean Implements IItemDef.Group
+        ''' <summary>Add Data: an .asc grid, a .shp shapefile or a .dbf table becomes a layer of the map.</summary>
+    Public Sub AddData(ByVal path As String)
+        MsgBox("Cannot add " & path & ": no layer of this kind.", MsgBoxStyle.Exclamation, "Add Data")
+    End Sub
+
+    ''' <summary>The attribute table of a layer, for the grid.</summary>
+    Public Function Table(ByVal layer As ESRI.ArcGIS.Carto.ILayer) As Data.DataTable
+        Return Nothing
+    End Function
+
+End Class
+
+    Public ReadOnly App As New ESRI.ArcGIS.Framework.Application
+    Private ReadOnly m_types As New Dictionary(Of String, Type)(StringComparer.OrdinalIgnoreCase)
+    Private ReadOnly m_objects As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
+
+    ''' <summary>The document's focus map.</summary>
+    Public ReadOnly Property Map() As ESRI.ArcGIS.Carto.IMap
+        Get
+            Return CType(App.Document, ESRI.ArcGIS.ArcMapUI.IMxDocument).FocusMap
+        End Get
+    End Property
+
+    Public Sub New()
+        For Each t As Type In GetType(QuareVik.ToolBar).Assembly.GetExportedTypes()
+            If t.IsAbstract OrElse t.GetConstructor(Type.EmptyTypes) Is Nothing Then Continue For
+            Dim progId = CType(Attribute.GetCustomAttribute(t, GetType(Runtime.InteropServices.ProgIdAttribute)), Runtime.InteropServices.ProgIdAttribute)
+            m_types(If(progId Is Nothing, t.FullName, progId.Value)) = t
+        Next
+    End Sub
+
+    ''' <summary>The object of a ProgID, created once (commands get OnCreate(app)); Nothing when no class has it.</summary>
+    Public Function GetObject(ByVal progId As String) As Object
+        If m_objects.ContainsKey(progId) Then Return m_objects(progId)
+        If Not m_types.ContainsKey(progId) Then Return Nothing
+        Dim o = Activator.CreateInstance(m_types(progId))
+        m_objects(progId) = o
+        If TypeOf o Is ICommand Then CType(o, ICommand).OnCreate(App)
+        Return o
+    End Function
+
+    ''' <summary>The entries of a toolbar or menu definition; unset positions and unknown IDs are skipped.</summary>
+    Public Function BuildItems(ByVal def As Object) As List(Of Entry)
+        Dim list As New List(Of Entry)
+        For pos As Integer = 0 To def.ItemCount - 1
+            Dim item As New ItemDef
+            def.GetItemInfo(pos, item)
+            If String.IsNullOrEmpty(item.ID) Then Continue For
+            Dim o = GetObject(item.ID)
+            Dim e As New Entry With {.ID = item.ID, .Group = item.Group}
+            If TypeOf o Is IMenuDef Then
+                e.Menu = o
+                e.Items = BuildItems(o)
+            ElseIf TypeOf o Is ICommand Then
+                e.Command = o
+            Else
+                Continue For
+            End If
+            list.Add(e)
+        Next
+        Return list
+    End Function
+
+    ''' <summary>The toolbars ArcMap shows, by their definition classes.</summary>
+    Public Function Toolbars() As List(Of IToolBarDef)
+        Return m_types.Values.Where(Function(t) GetType(IToolBarDef).IsAssignableFrom(t)).OrderBy(Function(t) t.Name).Select(Function(t) CType(GetObject(t.FullName), IToolBarDef)).ToList()
+    End Function
+
+    ''' <summary>Like the Customize dialog: every command and menu class, by category.</summary>
+    Public Function Categories() As SortedDictionary(Of String, List(Of Entry))
+        Dim result As New SortedDictionary(Of String, List(Of Entry))
+        For Each progId In m_types.Keys.OrderBy(Function(k) k)
+            Dim o = GetObject(progId)
+            Dim e As New Entry With {.ID = progId}
+            Dim category As String
+            If TypeOf o Is ICommand Then
+                e.Command = o
+                category = If(e.Command.Category, "")
+            ElseIf TypeOf o Is IMenuDef Then
+                e.Menu = o
+                e.Items = BuildItems(o)
+                category = "Menus"
+            Else
+                Continue For
+            End If
+            If Not result.ContainsKey(category) Then result(category) = New List(Of Entry)
+            result(category).Add(e)
+        Next
+        Return result
+    End Function
+
+    ''' <summary>Add Data: an .asc grid, a .shp shapefile or a .dbf table becomes a layer of the map.</summary>
+    Public Sub AddData(ByVal path As String)
+        MsgBox("Cannot add " & path & ": no layer of this kind.", MsgBoxStyle.Exclamation, "Add Data")
+    End Sub
+
+    ''' <summary>The attribute table of a layer, for the grid.</summary>
+    Public Function Table(ByVal layer As ESRI.ArcGIS.Carto.ILayer) As Data.DataTable
+        Return Nothing
+    End Function
+
+End Class

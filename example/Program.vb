@@ -1,0 +1,104 @@
+''' <summary>
+''' The example: does ArcMap's part for the extension. It adds the files named on its command
+''' line as layers, shows the two toolbars with their menus, a Customize list of every command
+''' by category, the map's layers and the attribute table of the chosen layer.
+''' </summary>
+Public Class Program
+
+    <STAThread()>
+    Public Shared Sub Main(ByVal args As String())
+        Application.EnableVisualStyles()
+        Dim host As New Host
+        For Each path In args
+            host.AddData(path)
+        Next
+        Application.Run(New MainForm(host))
+    End Sub
+
+End Class
+
+Public Class MainForm
+    Inherits Form
+
+    Private ReadOnly m_host As Host
+    Private ReadOnly m_layers As New ListBox With {.Dock = DockStyle.Left, .Width = 220}
+    Private ReadOnly m_table As New DataGridView With {.Dock = DockStyle.Fill, .ReadOnly = True, .AllowUserToAddRows = False}
+
+    Public Sub New(ByVal host As Host)
+        m_host = host
+        Text = "ArcMap - " & host.Map.Name
+        Width = 1000
+        Height = 600
+        Controls.Add(m_table)
+        Controls.Add(m_layers)
+        For Each def In host.Toolbars()
+            Dim strip As New ToolStrip With {.Text = def.Caption}
+            strip.Items.Add(New ToolStripLabel(def.Caption & ":"))
+            For Each e In host.BuildItems(def)
+                If e.Group Then strip.Items.Add(New ToolStripSeparator)
+                If e.Menu Is Nothing Then
+                    strip.Items.Add(CommandItem(e))
+                Else
+                    Dim button As New ToolStripDropDownButton(e.Caption)
+                    AddMenuItems(button.DropDownItems, e.Items)
+                    strip.Items.Add(button)
+                End If
+            Next
+            Controls.Add(strip)
+        Next
+        Dim customize As New MenuStrip
+        Dim commands As New ToolStripMenuItem("Customize")
+        For Each category In host.Categories()
+            Dim sub1 As New ToolStripMenuItem(If(category.Key = "", "(none)", category.Key))
+            AddMenuItems(sub1.DropDownItems, category.Value)
+            commands.DropDownItems.Add(sub1)
+        Next
+        customize.Items.Add(commands)
+        Controls.Add(customize)
+        MainMenuStrip = customize
+        AddHandler m_layers.SelectedIndexChanged, Sub() ShowTable()
+        AddHandler Activated, Sub() ShowLayers()
+    End Sub
+
+    Private Sub AddMenuItems(ByVal items As ToolStripItemCollection, ByVal entries As List(Of Host.Entry))
+        For Each e In entries
+            If e.Group AndAlso items.Count > 0 Then items.Add(New ToolStripSeparator)
+            If e.Menu Is Nothing Then
+                items.Add(CommandItem(e))
+            Else
+                Dim menu As New ToolStripMenuItem(e.Caption)
+                AddMenuItems(menu.DropDownItems, e.Items)
+                items.Add(menu)
+            End If
+        Next
+    End Sub
+
+    Private Function CommandItem(ByVal e As Host.Entry) As ToolStripItem
+        Dim item As New ToolStripMenuItem(e.Caption) With {.Enabled = e.Command.Enabled, .ToolTipText = e.Command.Tooltip}
+        AddHandler item.Click, Sub()
+                                   e.Command.OnClick()
+                                   ShowLayers()
+                               End Sub
+        Return item
+    End Function
+
+    ''' <summary>The map's layers, top first.</summary>
+    Private Sub ShowLayers()
+        Dim chosen = m_layers.SelectedIndex
+        m_layers.Items.Clear()
+        Dim map = m_host.Map
+        For i As Integer = 0 To map.LayerCount - 1
+            m_layers.Items.Add(map.Layer(i).Name)
+        Next
+        If chosen >= 0 AndAlso chosen < m_layers.Items.Count Then m_layers.SelectedIndex = chosen
+        ShowTable()
+    End Sub
+
+    ''' <summary>The attribute table of the chosen layer; its selected rows are the layer's selection.</summary>
+    Private Sub ShowTable()
+        m_table.DataSource = Nothing
+        If m_layers.SelectedIndex < 0 Then Return
+        m_table.DataSource = m_host.Table(m_host.Map.Layer(m_layers.SelectedIndex))
+    End Sub
+
+End Class

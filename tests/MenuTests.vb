@@ -1,0 +1,20 @@
+Imports Example
+
+Public Class MenuTests
+
+    <Fact>
+    Public Sub ProjectToolbarHasItsFiveMenusWithTheItemsTheyName()
+        Dim host As New Host
+        Dim project = host.Toolbars().Single(Function(t) t.Name = "BrinoDor Project View")
+        Dim items = host.BuildItems(project)
+        Assert.Equal({"Basin Processing", "Basin Characteristics", "Hydrologic Parameters", "HMS", "Utility"},
+                     items.Where(Function(e) e.Menu IsNot Nothing).Select(Function(e) e.Caption).ToArray())
+        ' The HMS menu holds its legend sub-menu; IDs that no class has are left out.
+        Dim hms = items.Single(Function(e) e.Caption = "HMS")
+        Assert.Contains(hms.Items, Function(e) e.ID = "QuareVik.MenuHMSLegend" AndAlso e.Menu IsNot Nothing)
+        Assert.DoesNotContain(hms.Items, Function(e) e.ID = "QuareVik.MapToHMSUnits")
+        Dim main = host.Toolbars().Single(Function(t) t.Name = "BrinoDor Main View")
+        Assert.Equal("HMS Project Setup", host.BuildItems(main)(0).Caption)
+    End Sub
+
+End Class
