@@ -19,33 +19,13 @@ Public Class Host
                 Return Command.Caption
             End Get
         End Property
-        ''' <summary>Add Data: an .asc grid, a .shp shapefile or a .dbf table becomes a layer of the map.</summary>
-    Public Sub AddData(ByVal path As String)
-        MsgBox("Cannot add " & path & ": no layer of this kind.", MsgBoxStyle.Exclamation, "Add Data")
-    End Sub
-
-    ''' <summary>The attribute table of a layer, for the grid.</summary>
-    Public Function Table(ByVal layer As ESRI.ArcGIS.Carto.ILayer) As Data.DataTable
-        Return Nothing
-    End Function
-
-End Class
+    End Class
 
     Private Class ItemDef
         Implements IItemDef
         Public Property ID() As String Implements IItemDef.ID
         Public Property Group() As Boolean Implements IItemDef.Group
-        ''' <summary>Add Data: an .asc grid, a .shp shapefile or a .dbf table becomes a layer of the map.</summary>
-    Public Sub AddData(ByVal path As String)
-        MsgBox("Cannot add " & path & ": no layer of this kind.", MsgBoxStyle.Exclamation, "Add Data")
-    End Sub
-
-    ''' <summary>The attribute table of a layer, for the grid.</summary>
-    Public Function Table(ByVal layer As ESRI.ArcGIS.Carto.ILayer) As Data.DataTable
-        Return Nothing
-    End Function
-
-End Class
+    End Class
 
     Public ReadOnly App As New ESRI.ArcGIS.Framework.Application
     Private ReadOnly m_types As New Dictionary(Of String, Type)(StringComparer.OrdinalIgnoreCase)
@@ -58,8 +38,12 @@ End Class
         End Get
     End Property
 
+    ''' <summary>Starts ArcMap's part: the extensions loaded, the extension's classes found.</summary>
     Public Sub New()
-        For Each t As Type In GetType(QuareVik.ToolBar).Assembly.GetExportedTypes()
+        Dim extension = GetType(QuareVik.ToolBar).Assembly
+        ApFramework9.ApProgWorkMgr.Load(App, IO.Path.Combine(IO.Path.GetDirectoryName(extension.Location), "BrinoDor.xml"))
+        App.AddExtension("ApUniqueIDMgrExt.UniqueIDMgr", New ApUniqueIDMgrExt.UniqueIDMgr)
+        For Each t As Type In extension.GetExportedTypes()
             If t.IsAbstract OrElse t.GetConstructor(Type.EmptyTypes) Is Nothing Then Continue For
             Dim progId = CType(Attribute.GetCustomAttribute(t, GetType(Runtime.InteropServices.ProgIdAttribute)), Runtime.InteropServices.ProgIdAttribute)
             m_types(If(progId Is Nothing, t.FullName, progId.Value)) = t
@@ -128,12 +112,47 @@ End Class
 
     ''' <summary>Add Data: an .asc grid, a .shp shapefile or a .dbf table becomes a layer of the map.</summary>
     Public Sub AddData(ByVal path As String)
-        MsgBox("Cannot add " & path & ": no layer of this kind.", MsgBoxStyle.Exclamation, "Add Data")
+        Try
+            Select Case IO.Path.GetExtension(path).ToLowerInvariant()
+                Case ".shp"
+                    Dim layer As New ESRI.ArcGIS.Carto.FeatureLayer
+                    layer.FeatureClass = ESRI.ArcGIS.DataSourcesFile.DataLoader.LoadShapefile(path)
+                    Map.AddLayer(layer)
+                Case ".dbf"
+                    Dim table As New ESRI.ArcGIS.Carto.StandaloneTable(ESRI.ArcGIS.DataSourcesFile.DataLoader.LoadDbf(path))
+                    CType(Map, ESRI.ArcGIS.Carto.Map).AddStandaloneTable(table)
+                Case Else
+                    MsgBox("Cannot add " & path & ": no layer of this kind.", MsgBoxStyle.Exclamation, "Add Data")
+            End Select
+        Catch ex As Exception
+            MsgBox("Cannot add " & path & ": " & ex.Message, MsgBoxStyle.Exclamation, "Add Data")
+        End Try
     End Sub
 
-    ''' <summary>The attribute table of a layer, for the grid.</summary>
+    ''' <summary>The attribute table of a layer or table, for the grid: OBJECTID, the fields, the shape type.</summary>
     Public Function Table(ByVal layer As ESRI.ArcGIS.Carto.ILayer) As Data.DataTable
-        Return Nothing
+        If Not TypeOf layer Is ESRI.ArcGIS.Carto.IDisplayTable Then Return Nothing
+        Dim source As ESRI.ArcGIS.Geodatabase.ITable = CType(layer, ESRI.ArcGIS.Carto.IDisplayTable).DisplayTable
+        Dim shapeName As String = ""
+        If TypeOf source Is ESRI.ArcGIS.Geodatabase.IFeatureClass Then
+            shapeName = CType(source, ESRI.ArcGIS.Geodatabase.IFeatureClass).ShapeType.ToString().Replace("esriGeometry", "")
+        End If
+        Dim result As New Data.DataTable(layer.Name)
+        For i As Integer = 0 To source.Fields.FieldCount - 1
+            result.Columns.Add(source.Fields.Field(i).Name, GetType(Object))
+        Next
+        Dim cursor = source.Search(Nothing, False)
+        Dim row = cursor.NextRow()
+        While row IsNot Nothing
+            Dim values(source.Fields.FieldCount - 1) As Object
+            For i As Integer = 0 To values.Length - 1
+                values(i) = row.Value(i)
+                If TypeOf values(i) Is ESRI.ArcGIS.Geometry.IGeometry Then values(i) = shapeName
+            Next
+            result.Rows.Add(values)
+            row = cursor.NextRow()
+        End While
+        Return result
     End Function
 
 End Class

@@ -299,7 +299,7 @@ Public Class AddLatLong
             End While
             'This will free extra feature which is created on the last iteration form above loop.
             If Not (pCursor Is Nothing) Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(pCursor)
+                ReleaseComObject(pCursor)
                 pCursor = Nothing
             End If
 
@@ -307,7 +307,7 @@ Public Class AddLatLong
             ApConfig.Editor.StopOperation("")
             ApConfig.Editor.StopEditing(True)
             If Not (pCursor Is Nothing) Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(pCursor)
+                ReleaseComObject(pCursor)
                 pCursor = Nothing
             End If
             ' When isSelectedSet is false, the selection set obtained earlier is reassigned to the

@@ -317,7 +317,7 @@ Public Class BasinAutoName
             ' Runs on success and failure alike, so the cursor is released, the progress bar
             ' hidden and the view redrawn either way.
             If Not (fcursor Is Nothing) Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(fcursor)
+                ReleaseComObject(fcursor)
                 fcursor = Nothing
             End If
             If Not (pStepProg Is Nothing) Then

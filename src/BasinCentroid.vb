@@ -377,7 +377,7 @@ Public Class BasinCentroid
                         pFeatureOld = ifcursor.NextFeature
                     End While
                     If Not ifcursor Is Nothing Then
-                        System.Runtime.InteropServices.Marshal.ReleaseComObject(ifcursor)
+                        ReleaseComObject(ifcursor)
                         ifcursor = Nothing
                     End If
 
@@ -387,7 +387,7 @@ Public Class BasinCentroid
             ' The first cursor is exhausted by the deletion pass. A fresh cursor from the
             ' selection set drives the creation pass.
             If Not cursor Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(cursor)
+                ReleaseComObject(cursor)
                 cursor = Nothing
             End If
             ' A non-recycling cursor keeps each returned feature valid while new features are
@@ -460,7 +460,7 @@ Public Class BasinCentroid
                     cur = pFeatClass4.Search(pQueryFilter01, False)
                     Dim pFeature4 As IFeature = cur.NextFeature
                     If Not cur Is Nothing Then
-                        System.Runtime.InteropServices.Marshal.ReleaseComObject(cur)
+                        ReleaseComObject(cur)
                         cur = Nothing
                     End If
                     Dim HydroID4 As Object = pFeature4.Value(pFeatureHydroId4.index)
@@ -472,7 +472,7 @@ Public Class BasinCentroid
                     Dim cur4 As IFeatureCursor = pFeatClass4.Search(pQueryFilter01, False)
                     Dim pFeature5 As IFeature = cur4.NextFeature
                     If Not cur4 Is Nothing Then
-                        System.Runtime.InteropServices.Marshal.ReleaseComObject(cur4)
+                        ReleaseComObject(cur4)
                         cur4 = Nothing
                     End If
 
@@ -571,7 +571,7 @@ Public Class BasinCentroid
                             pPointDefault = pFeature.ShapeCopy
                         End If
                         If Not cursor3 Is Nothing Then
-                            System.Runtime.InteropServices.Marshal.ReleaseComObject(cursor3)
+                            ReleaseComObject(cursor3)
                             cursor3 = Nothing
                         End If
                     End If
@@ -626,7 +626,7 @@ Public Class BasinCentroid
 
                     End If
                     If Not cursor2 Is Nothing Then
-                        System.Runtime.InteropServices.Marshal.ReleaseComObject(cursor2)
+                        ReleaseComObject(cursor2)
                         cursor2 = Nothing
                     End If
                     Dim pFeature3 As IFeature
@@ -676,7 +676,7 @@ Public Class BasinCentroid
                                                 exportToShape, newPoint, dist_from_start, _
                                                  dist_from_point, bLeft)
                         pPointDefault = newPoint
-                        System.Runtime.InteropServices.Marshal.ReleaseComObject(p)
+                        ReleaseComObject(p)
                     End If
 
                     Dim pFeature3 As IFeature
@@ -705,7 +705,7 @@ Public Class BasinCentroid
                 m_hmsFunctions.ReAssignSelectionSet(m_map, pFeatLayer2, mySelectionSet)
             End If
             If Not cursor Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(cursor)
+                ReleaseComObject(cursor)
                 cursor = Nothing
             End If
             ' Stores the subbasin layer's alias as a tag on the centroid layer.
@@ -725,19 +725,19 @@ Public Class BasinCentroid
             If Not pstepProgressor Is Nothing Then pstepProgressor.Hide()
             m_activeview.Refresh()
             If Not cursor Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(cursor)
+                ReleaseComObject(cursor)
                 cursor = Nothing
             End If
             If Not cursor2 Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(cursor2)
+                ReleaseComObject(cursor2)
                 cursor2 = Nothing
             End If
             If Not cursor3 Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(cursor3)
+                ReleaseComObject(cursor3)
                 cursor3 = Nothing
             End If
             If Not cur Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(cur)
+                ReleaseComObject(cur)
                 cur = Nothing
             End If
             If Not rasEnv Is Nothing Then
@@ -746,7 +746,7 @@ Public Class BasinCentroid
                 ' mask.
                 rasEnv.Mask = geoDataSet
                 rasEnv.SetAsNewDefaultEnvironment()
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(rasEnv)
+                ReleaseComObject(rasEnv)
                 rasEnv = Nothing
             End If
         End Try

@@ -321,7 +321,7 @@ Public Class BasinSlope : Inherits BaseCommand
                     End If
                     ' Each search cursor is released inside the loop so per-feature cursors do not
                     ' pile up on large selections.
-                    Runtime.InteropServices.Marshal.ReleaseComObject(updateRowValue)
+                    ReleaseComObject(updateRowValue)
                     updateRowValue = Nothing
                     pFeature = pFeatureCursor.NextFeature
                 Loop
@@ -347,11 +347,11 @@ Public Class BasinSlope : Inherits BaseCommand
             ' This runs only when haveSelection is false.
             If Not haveSelection Then m_hmsFunctions.ReAssignSelectionSet(m_map, pFeatureTheme, selectionSet)
             If Not pFeatureCursor Is Nothing Then
-                Runtime.InteropServices.Marshal.ReleaseComObject(pFeatureCursor)
+                ReleaseComObject(pFeatureCursor)
                 pFeatureCursor = Nothing
             End If
             If Not updateRowValue Is Nothing Then
-                Runtime.InteropServices.Marshal.ReleaseComObject(updateRowValue)
+                ReleaseComObject(updateRowValue)
                 updateRowValue = Nothing
             End If
 

@@ -404,7 +404,7 @@ Public Class CNBasinStatistics
                     total_area = total_area + nextCount
                     iRow = rowcursor1.NextRow
                 Loop
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(rowcursor1)
+                ReleaseComObject(rowcursor1)
                 rowcursor1 = Nothing
 
                 rowcursor1 = itable1.Search(Nothing, False)
@@ -445,7 +445,7 @@ Public Class CNBasinStatistics
                         nSort.Add(nextValue1, nCollRec)
                         nCollRec = Nothing
                     End If
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(cur1)
+                    ReleaseComObject(cur1)
                     cur1 = Nothing
                     iRow = rowcursor1.NextRow
                 Loop
@@ -466,7 +466,7 @@ Public Class CNBasinStatistics
                     nextRow.Store()
                 Next nextValue1
                 nSort = Nothing
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(rowcursor1)
+                ReleaseComObject(rowcursor1)
                 rowcursor1 = Nothing
                 searchSubbasinRow = pFCursor.NextFeature
                 If ssCount > 1 Then
@@ -487,7 +487,7 @@ Public Class CNBasinStatistics
             ApConfig.Editor.StopOperation("")
             ApConfig.Editor.StopEditing(True)
             LUSoilCNStatisticsWk = 0
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(pFCursor)
+            ReleaseComObject(pFCursor)
             pFCursor = Nothing
         Catch ex As Exception
             ' Stop only a session that is still open; StopEditing(False) discards rows not yet
@@ -503,15 +503,15 @@ Public Class CNBasinStatistics
                 pStepProgressor.Hide()
             End If
             If (Not pFCursor Is Nothing) Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(pFCursor)
+                ReleaseComObject(pFCursor)
                 pFCursor = Nothing
             End If
             If (Not rowcursor1 Is Nothing) Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(rowcursor1)
+                ReleaseComObject(rowcursor1)
                 rowcursor1 = Nothing
             End If
             If (Not cur1 Is Nothing) Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(cur1)
+                ReleaseComObject(cur1)
                 cur1 = Nothing
             End If
             ' Runs on success and failure alike, so temporary files are removed and the view is

@@ -333,7 +333,7 @@ Public Class CentroidElevationUpdate
       Loop
       '****** Release
       If Not pFeatureCursor Is Nothing Then
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(pFeatureCursor)
+        ReleaseComObject(pFeatureCursor)
         pFeatureCursor = Nothing
       End If
       ApConfig.Editor.StopOperation("")
@@ -358,7 +358,7 @@ Public Class CentroidElevationUpdate
       ' The success path already released the cursor and set it to Nothing. This runs only when an
       ' exception left it open.
       If Not pFeatureCursor Is Nothing Then
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(pFeatureCursor)
+        ReleaseComObject(pFeatureCursor)
         pFeatureCursor = Nothing
       End If
     End Try

@@ -25,7 +25,9 @@ Public Class CentroidMethod
 
   Private Sub CentroidMethod_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
     ' Clear the shared reference on a user close, including the window's close box.
-    If e.CloseReason = CloseReason.UserClosing Then
+    ' OK hides the form; under Mono that closes a modal form too, already hidden, so only a
+    ' visible form is closed by the user.
+    If e.CloseReason = CloseReason.UserClosing AndAlso Me.Visible Then
       HMSCentroidMethodForms.CentroidMethodForm = Nothing
     End If
   End Sub

@@ -19,8 +19,6 @@ Imports System.Xml
 ''' centroid and stores the rest as a new feature. ClassId must stay equal to the Guid attribute,
 ''' and none of the three IDs may change, or existing COM registrations stop matching.
 ''' </summary>
-<Guid("9F1D9019-B6A3-455A-96FC-DE8A2D3852C5")> _
-<ClassInterface(ClassInterfaceType.None)> _
 <ComClass(CentroidalFlowPath.ClassId, CentroidalFlowPath.InterfaceId, CentroidalFlowPath.EventsId)> _
 Public Class CentroidalFlowPath
     Inherits ESRI.ArcGIS.Utility.BaseClasses.BaseCommand
@@ -353,7 +351,7 @@ Public Class CentroidalFlowPath
                     End If
                     ' Each cursor is released inside the loop so one is not held open per
                     ' subbasin.
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(pLongestFlowPathCursor)
+                    ReleaseComObject(pLongestFlowPathCursor)
                     pLongestFlowPathCursor = Nothing
 
                     queryFilter = New QueryFilter
@@ -365,7 +363,7 @@ Public Class CentroidalFlowPath
                         strMessage = "Compute centroid for the drainage area and try again!"
                         Throw New System.ApplicationException(strMessage)
                     End If
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(pPointCursor)
+                    ReleaseComObject(pPointCursor)
                     pPointCursor = Nothing
 
                 End If
@@ -391,7 +389,7 @@ Public Class CentroidalFlowPath
                     pTestFeature = pTestCursor.NextFeature
                 Loop
                 If Not pTestCursor Is Nothing Then
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(pTestCursor)
+                    ReleaseComObject(pTestCursor)
                     pTestCursor = Nothing
                 End If
 
@@ -417,7 +415,7 @@ Public Class CentroidalFlowPath
                 pSubbasinFeature = pFeatCursor.NextFeature
             Loop
             If Not pFeatCursor Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(pFeatCursor)
+                ReleaseComObject(pFeatCursor)
                 pFeatCursor = Nothing
             End If
 
@@ -452,15 +450,15 @@ Public Class CentroidalFlowPath
             Throw ex
         Finally
             If Not pFeatCursor Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(pFeatCursor)
+                ReleaseComObject(pFeatCursor)
                 pFeatCursor = Nothing
             End If
             If Not pPointCursor Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(pPointCursor)
+                ReleaseComObject(pPointCursor)
                 pPointCursor = Nothing
             End If
             If Not pLongestFlowPathCursor Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(pLongestFlowPathCursor)
+                ReleaseComObject(pLongestFlowPathCursor)
                 pLongestFlowPathCursor = Nothing
             End If
             ' The view is refreshed on both success and failure, so deleted or added features are

@@ -407,7 +407,7 @@ Public Class ComputeHMSParams
                     ' The cursor is released before the joins are removed. It is set to Nothing so
                     ' the Finally block does not release it a second time.
                     If Not pcursor Is Nothing Then
-                        Runtime.InteropServices.Marshal.ReleaseComObject(pcursor)
+                        ReleaseComObject(pcursor)
                         pcursor = Nothing
                     End If
                     gp.SetupEditSession(fc)
@@ -427,7 +427,7 @@ Public Class ComputeHMSParams
             ' This covers the cancel, failure and exception exits, where the loop's own release
             ' never runs.
             If Not pcursor Is Nothing Then
-                Runtime.InteropServices.Marshal.ReleaseComObject(pcursor)
+                ReleaseComObject(pcursor)
                 pcursor = Nothing
             End If
             ' Forcing collection and finalizers frees the COM wrappers left by the geoprocessing

@@ -475,7 +475,7 @@ Public Class DesignGage
             End While
             ' The cursor is released explicitly so its COM resources are freed now rather than at
             ' garbage collection.
-            Call System.Runtime.InteropServices.Marshal.ReleaseComObject(pFeatCursor)
+            Call ReleaseComObject(pFeatCursor)
             pFeatCursor = Nothing
 
             'Show null subbasin msg

@@ -79,7 +79,9 @@ Public Class DssFileSelection
     Private Sub DssFileSelection_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
         ' Only a user-initiated close clears the shared reference; hiding after OK raises no
         ' FormClosing, so the reference survives for the caller.
-        If e.CloseReason = CloseReason.UserClosing Then
+        ' OK hides the form; under Mono that closes a modal form too, already hidden, so only a
+        ' visible form is closed by the user.
+        If e.CloseReason = CloseReason.UserClosing AndAlso Me.Visible Then
             HMSDSSFileSelectionForms.DSSFilePathForm = Nothing
         End If
     End Sub

@@ -316,7 +316,7 @@ Public Class GageThiessenPolygon
             Return ex.ToString
         Finally
             If Not workCursor Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(workCursor)
+                ReleaseComObject(workCursor)
                 workCursor = Nothing
             End If
             ' Runs after success and failure alike, so the map redraws and temporary files are

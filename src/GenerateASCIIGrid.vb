@@ -20,8 +20,7 @@ Imports ESRI.ArcGIS.Utility.BaseClasses
 Imports Microsoft.VisualBasic
 Imports ApHydro
 
-<Guid("F3086C84-EA8D-4B92-9B83-2B1076FA52C8"), ClassInterface(ClassInterfaceType.None), _
- ComClass(GenerateASCIIGrid.ClassId, GenerateASCIIGrid.InterfaceId, GenerateASCIIGrid.EventsId)> _
+<ComClass(GenerateASCIIGrid.ClassId, GenerateASCIIGrid.InterfaceId, GenerateASCIIGrid.EventsId)> _
  Public NotInheritable Class GenerateASCIIGrid
     Inherits BaseCommand
 
@@ -363,7 +362,7 @@ Imports ApHydro
             Loop
             sortedCellX.Sort()
             sortedCellY.Sort()
-            Marshal.ReleaseComObject(paramPolyFeatCursor)
+            ReleaseComObject(paramPolyFeatCursor)
             paramPolyFeatCursor = Nothing
 
             '-- Get cell size
@@ -461,12 +460,12 @@ Imports ApHydro
                         stepProgressor.Message = "Creating parameter grid cell: " & m_lookupParam & " " & cntX & "," & cntY & ".. Hit Esc to Cancel"
                     End If
 
-                    Marshal.ReleaseComObject(paramPolyFeatCursor)
+                    ReleaseComObject(paramPolyFeatCursor)
                 Next
                 w.WriteLine(outStr)
             Next
             GenerateASCIIGridsWk = 0
-            Marshal.ReleaseComObject(paramPolyFeatCursor)
+            ReleaseComObject(paramPolyFeatCursor)
             MsgBox("ASCII grid file " & srcdir & " is successfully created!", MsgBoxStyle.OkOnly, title)
         Catch ex As Exception
             ' The return code is set but the exception is rethrown, so the caller's Catch shows

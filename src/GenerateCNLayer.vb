@@ -284,7 +284,7 @@ Public Class GenerateCNLayer : Inherits ESRI.ArcGIS.Utility.BaseClasses.BaseComm
             Loop
             ' The cursors are released explicitly so their COM references do not wait for garbage
             ' collection.
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(pCursor)
+            ReleaseComObject(pCursor)
             ' Only the currently selected polygons are updated. A non-zero result stops the run
             ' before any edit session is opened.
             Dim returnres As Long = m_hmsFunctions.GetSelectionFeatureLayer(pSLUVLayer, pCatchmentCur, rowCount, Nothing, False)
@@ -385,7 +385,7 @@ Public Class GenerateCNLayer : Inherits ESRI.ArcGIS.Utility.BaseClasses.BaseComm
             ApConfig.Editor.StopOperation("")
             ApConfig.Editor.StopEditing(True)
             GenerateCNWk = 0
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(pCatchmentCur)
+            ReleaseComObject(pCatchmentCur)
         Catch ex As Exception
             ' On failure or cancel this discards only the edits since the last batch save. Earlier
             ' batches were already saved with StopEditing(True).

@@ -464,7 +464,7 @@ Public Class GenerateLUSTGrid
 
             GenerateLUSTWk = 0 'completed successfully
 
-            Call Runtime.InteropServices.Marshal.ReleaseComObject(pCursor)
+            Call ReleaseComObject(pCursor)
 
 
         Catch ex As Exception

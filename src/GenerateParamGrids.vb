@@ -410,7 +410,7 @@ Public Class GenerateParamGrids
             End While
 
             ' Releasing the cursor at once frees the table before the edit session starts.
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(pTabCur)
+            ReleaseComObject(pTabCur)
 
             lResults = Me.m_hmsFunctions.GetSelectionFeatureLayer(pFeatureLayer, _
                                                                   pFeatCur, _
@@ -536,7 +536,7 @@ Public Class GenerateParamGrids
             GenerateparamGridsWk = 0
 
             ' The feature cursor is released before the class is queried again.
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(pFeatCur)
+            ReleaseComObject(pFeatCur)
 
             ' A null filter selects every feature in the class, not only the processed selection.
             ' The grid therefore also carries the existing CN values of features that were not

@@ -19,9 +19,7 @@ Imports ESRI.ArcGIS.ArcMapUI
 ''' Toolbar command that exports the focus map's geodatabase into a grid cell parameter file in the
 ''' map's raster workspace.
 ''' </summary>
-<Guid("A82F3DBB-3A15-44B7-A339-DD74BB8AF38B"), _
-ClassInterface(ClassInterfaceType.None), _
-ComClass(GridCellParameter.ClassId, GridCellParameter.InterfaceId, GridCellParameter.EventsId)> _
+<ComClass(GridCellParameter.ClassId, GridCellParameter.InterfaceId, GridCellParameter.EventsId)> _
 Public Class GridCellParameter
     Inherits ESRI.ArcGIS.Utility.BaseClasses.BaseCommand
 

@@ -10,9 +10,7 @@ Imports System.Text
 ''' The GUIDs here must stay identical to ClassId, InterfaceId and EventsId below, or the COM
 ''' registration and the constants refer to different classes.
 ''' </summary>
-<Guid("DCE6BBA9-6EEF-41DB-951C-8FC1819A1D27"), _
-ClassInterface(ClassInterfaceType.None), _
-ComClass("DCE6BBA9-6EEF-41DB-951C-8FC1819A1D27", "FBD212E0-BFA2-4584-8A75-2731D4B25C1C", "891D1719-7209-4546-9D33-E08C8D4CD69F")> _
+<ComClass("DCE6BBA9-6EEF-41DB-951C-8FC1819A1D27", "FBD212E0-BFA2-4584-8A75-2731D4B25C1C", "891D1719-7209-4546-9D33-E08C8D4CD69F")> _
 Public Class HMSProjectSetup
     Inherits ESRI.ArcGIS.Utility.BaseClasses.BaseCommand
 

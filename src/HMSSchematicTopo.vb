@@ -21,7 +21,7 @@ Imports ApFramework9
 ''' The Guid in this attribute is the same string as ClassId below, so change both together or
 ''' neither.
 ''' </summary>
-<Guid("23AA006E-C5E5-4211-A258-5449D61E9745"), ClassInterface(ClassInterfaceType.None), ComClass(HMSSchematicTopo.ClassId, HMSSchematicTopo.InterfaceId, HMSSchematicTopo.EventsId)> _
+<ComClass(HMSSchematicTopo.ClassId, HMSSchematicTopo.InterfaceId, HMSSchematicTopo.EventsId)> _
 Public Class HMSSchematicTopo
     Inherits ESRI.ArcGIS.Utility.BaseClasses.BaseCommand
 

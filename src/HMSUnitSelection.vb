@@ -19,7 +19,9 @@ Public Class HMSUnitSelection
     ''' Only a user-initiated close clears the shared instance; closes for any other reason keep it.
     ''' </summary>
     Private Sub HMSUnitSelection_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
-        If e.CloseReason = CloseReason.UserClosing Then
+        ' OK hides the form; under Mono that closes a modal form too, already hidden, so only a
+        ' visible form is closed by the user.
+        If e.CloseReason = CloseReason.UserClosing AndAlso Me.Visible Then
             HMSUnitSelectionForms.UnitSelectionForm = Nothing
         End If
     End Sub

@@ -12,8 +12,7 @@ Imports ESRI.ArcGIS.esriSystem
 ''' <summary>
 ''' Toolbar command that opens the extension's help file through the ApFramework9 work manager.
 ''' </summary>
-<Guid("3F6D5634-A15B-4B18-B5CE-DC936F5EFFCC"), ClassInterface(ClassInterfaceType.None), _
- ComClass(Help.ClassId, Help.InterfaceId, Help.EventsId)> _
+<ComClass(Help.ClassId, Help.InterfaceId, Help.EventsId)> _
 Public Class Help
     Inherits ESRI.ArcGIS.Utility.BaseClasses.BaseCommand
 

@@ -278,7 +278,7 @@ Public Class HypotheticalRainfall
                         End If
                         ' Each zone cursor is released inside the loop, so one open cursor per
                         ' subbasin does not pile up until garbage collection.
-                        System.Runtime.InteropServices.Marshal.ReleaseComObject(pZoneCursor)
+                        ReleaseComObject(pZoneCursor)
                         pZoneCursor = Nothing
                         'get the next feature
                         pSubbasinFeature = pSubbasinCursor.NextFeature
@@ -307,11 +307,11 @@ Public Class HypotheticalRainfall
                 End If
 
                 If Not pSubbasinCursor Is Nothing Then
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(pSubbasinCursor)
+                    ReleaseComObject(pSubbasinCursor)
                     pSubbasinCursor = Nothing
                 End If
                 If Not pZoneCursor Is Nothing Then
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(pZoneCursor)
+                    ReleaseComObject(pZoneCursor)
                     pZoneCursor = Nothing
                 End If
 

@@ -11,8 +11,7 @@ Imports ESRI.ArcGIS.Editor
 Imports ApFramework9
 Imports ApUniqueIDMgrExt
 
-<ComClass(LongestFlowPath.ClassId, LongestFlowPath.InterfaceId, LongestFlowPath.EventsId), _
- Guid("6FF0A871-7F14-4A52-8954-1A26B1C740BF"), ClassInterface(ClassInterfaceType.None)> _
+<ComClass(LongestFlowPath.ClassId, LongestFlowPath.InterfaceId, LongestFlowPath.EventsId)> _
 Public Class LongestFlowPath
     Inherits ESRI.ArcGIS.Utility.BaseClasses.BaseCommand
 
@@ -385,13 +384,13 @@ Public Class LongestFlowPath
                 If Not pLineCursor Is Nothing Then
                     ' The cursor is released right away rather than left for garbage collection,
                     ' before more edits are made on the same class.
-                    Marshal.ReleaseComObject(pLineCursor)
+                    ReleaseComObject(pLineCursor)
                     pLineCursor = Nothing
                 End If
                 sbFeature = featureCursor.NextFeature
             Loop
             If Not featureCursor Is Nothing Then
-                Marshal.ReleaseComObject(featureCursor)
+                ReleaseComObject(featureCursor)
                 featureCursor = Nothing
             End If
 
@@ -490,7 +489,7 @@ Public Class LongestFlowPath
 
             Loop
             If Not ptempPointWfeat Is Nothing Then
-                Marshal.ReleaseComObject(ptempPointWfeat)
+                ReleaseComObject(ptempPointWfeat)
                 ptempPointWfeat = Nothing
             End If
 
@@ -536,7 +535,7 @@ Public Class LongestFlowPath
                         pFeatExtend.Delete()
                         pFeatExtend = featWsCur.NextFeature
                     Loop
-                    Marshal.ReleaseComObject(featWsCur)
+                    ReleaseComObject(featWsCur)
                     featWsCur = Nothing
                 End If
                 featWsCur = Nothing
@@ -619,7 +618,7 @@ Public Class LongestFlowPath
                         End If
                         pfeat = pFeatwStreamCur.NextFeature
                     Loop
-                    Marshal.ReleaseComObject(pFeatwStreamCur)
+                    ReleaseComObject(pFeatwStreamCur)
                     pFeatwStreamCur = Nothing
                 End If
                 'Keep one flowpath per subbasin, delete the others
@@ -636,14 +635,14 @@ Public Class LongestFlowPath
                         featCount = featCount + 1
                         pFeatExtend = featWsCur.NextFeature
                     Loop
-                    Marshal.ReleaseComObject(featWsCur)
+                    ReleaseComObject(featWsCur)
                     featWsCur = Nothing
                 End If
 
                 sbFeature = featureCursor.NextFeature
             End While
             If Not featureCursor Is Nothing Then
-                Marshal.ReleaseComObject(featureCursor)
+                ReleaseComObject(featureCursor)
                 featureCursor = Nothing
             End If
             tempSubbasinPointFeatclass = Nothing
@@ -688,25 +687,25 @@ Public Class LongestFlowPath
             ' resets the raster mask to the full flow-direction grid.
             m_activeview.Refresh()
             If Not pFeatwStreamCur Is Nothing Then
-                Marshal.ReleaseComObject(pFeatwStreamCur)
+                ReleaseComObject(pFeatwStreamCur)
                 pFeatwStreamCur = Nothing
             End If
             If Not featWsCur Is Nothing Then
-                Marshal.ReleaseComObject(featWsCur)
+                ReleaseComObject(featWsCur)
                 featWsCur = Nothing
             End If
             If Not featureCursor Is Nothing Then
-                Marshal.ReleaseComObject(featureCursor)
+                ReleaseComObject(featureCursor)
                 featureCursor = Nothing
             End If
             If Not ptempPointWfeat Is Nothing Then
-                Marshal.ReleaseComObject(ptempPointWfeat)
+                ReleaseComObject(ptempPointWfeat)
                 ptempPointWfeat = Nothing
             End If
             If Not modelEnv Is Nothing Then
                 modelEnv.Mask = srsFlowdirGrid
                 modelEnv.SetAsNewDefaultEnvironment()
-                Marshal.ReleaseComObject(modelEnv)
+                ReleaseComObject(modelEnv)
                 modelEnv = Nothing
             End If
         End Try

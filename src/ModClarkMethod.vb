@@ -56,11 +56,11 @@ Partial Public Class ModClarkMethod
             If Not pSRDlg Is Nothing Then
                 ' A live dialog reaches this point only when an exception skipped the clean-up
                 ' above.
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(pSRDlg)
+                ReleaseComObject(pSRDlg)
                 pSRDlg = Nothing
             End If
             If Not pSRDlg Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(pNewSR)
+                ReleaseComObject(pNewSR)
                 pNewSR = Nothing
             End If
         End Try
@@ -92,7 +92,9 @@ Partial Public Class ModClarkMethod
     Private Sub ModClarkMethod_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         ' Only closes reported as UserClosing drop the shared form reference; other close reasons
         ' leave it set.
-        If e.CloseReason = CloseReason.UserClosing Then
+        ' OK hides the form; under Mono that closes a modal form too, already hidden, so only a
+        ' visible form is closed by the user.
+        If e.CloseReason = CloseReason.UserClosing AndAlso Me.Visible Then
             HMSModClarkMethodForms.ModClarkMethodForm = Nothing
         End If
     End Sub

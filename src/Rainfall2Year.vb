@@ -305,7 +305,7 @@ Public Class Rainfall2Year
                         pFeature.Store()
                     End If
                     'release the cursor
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(cursor)
+                    ReleaseComObject(cursor)
                     ' Cleared so the cleanup after the loop does not release it a second time.
                     cursor = Nothing
 
@@ -339,12 +339,12 @@ Public Class Rainfall2Year
             End If
 
             If featureCursor Is Nothing = False Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(featureCursor)
+                ReleaseComObject(featureCursor)
                 featureCursor = Nothing
             End If
 
             If cursor Is Nothing = False Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(cursor)
+                ReleaseComObject(cursor)
                 cursor = Nothing
             End If
 

@@ -326,7 +326,7 @@ Imports ApFramework9
                 ApConfig.Editor.StopEditing(True)
 
                 If Not fCursor Is Nothing Then
-                    Call System.Runtime.InteropServices.Marshal.ReleaseComObject(fCursor)
+                    Call ReleaseComObject(fCursor)
                     ' Setting the cursor to Nothing keeps the Finally block from releasing it a
                     ' second time.
                     fCursor = Nothing ' dereference the pointer to RELEASE :-)
@@ -350,7 +350,7 @@ Imports ApFramework9
             End If
             'release the explicitly instantiated cursor
             If Not fCursor Is Nothing Then
-                Call System.Runtime.InteropServices.Marshal.ReleaseComObject(fCursor)
+                Call ReleaseComObject(fCursor)
                 fCursor = Nothing ' dereference the pointer to RELEASE :-)
             End If
             ' The refresh runs after success and failure, so the map shows the current names

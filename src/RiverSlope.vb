@@ -20,9 +20,7 @@ Imports ApUniqueIDMgrExt
 Imports ESRI.ArcGIS.Geoprocessing
 Imports ApFramework9
 
-<Guid("9E1DA7FC-A76D-4035-8B1E-094BA553292A"), _
-    ClassInterface(ClassInterfaceType.None), _
-    ComClass(RiverSlope.ClassId, RiverSlope.InterfaceId, RiverSlope.EventsId)> _
+<ComClass(RiverSlope.ClassId, RiverSlope.InterfaceId, RiverSlope.EventsId)> _
 Public Class RiverSlope
     Inherits ESRI.ArcGIS.Utility.BaseClasses.BaseCommand
 
@@ -289,7 +287,7 @@ Public Class RiverSlope
             ApConfig.Editor.StopOperation("")
             ' True saves the edits made in the session.
             ApConfig.Editor.StopEditing(True)
-            Runtime.InteropServices.Marshal.ReleaseComObject(pFeatureCursor)
+            ReleaseComObject(pFeatureCursor)
             pFeatureCursor = Nothing
             Return 0
         Catch ex As Exception

@@ -93,7 +93,9 @@ Public Class SelectHMSProcess
     ''' leave the shared reference in place.
     ''' </summary>
     Private Sub SelectHMSProcess_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
-        If e.CloseReason = System.Windows.Forms.CloseReason.UserClosing Then
+        ' OK hides the form; under Mono that closes a modal form too, already hidden, so only a
+        ' visible form is closed by the user.
+        If e.CloseReason = System.Windows.Forms.CloseReason.UserClosing AndAlso Me.Visible Then
             HMSSelectHMSProcessForms.SelectHMSProcessForm = Nothing
         End If
     End Sub

@@ -66,7 +66,9 @@ Public Class SelectLookupParam
     End Sub
 
     Private Sub SelectLookupParam_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
-        If e.CloseReason = System.Windows.Forms.CloseReason.UserClosing Then
+        ' OK hides the form; under Mono that closes a modal form too, already hidden, so only a
+        ' visible form is closed by the user.
+        If e.CloseReason = System.Windows.Forms.CloseReason.UserClosing AndAlso Me.Visible Then
             HMSParamSelectionForms.SelectLookupForm = Nothing
         End If
     End Sub

@@ -342,7 +342,7 @@ Imports ESRI.APWR.ApHydro
 
 
             If Not pSubbasinFeatureCursor Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(pSubbasinFeatureCursor)
+                ReleaseComObject(pSubbasinFeatureCursor)
                 pSubbasinFeatureCursor = Nothing
             End If
 
@@ -396,7 +396,7 @@ Imports ESRI.APWR.ApHydro
             End While
 
             If Not pRiverFeatureCursor Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(pRiverFeatureCursor)
+                ReleaseComObject(pRiverFeatureCursor)
                 pRiverFeatureCursor = Nothing
             End If
 

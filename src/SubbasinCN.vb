@@ -314,7 +314,7 @@ Public Class SubbasinCN
 
                     ' Each pass opens a new cursor on the statistics table, so it is released here
                     ' rather than left for garbage collection.
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(pCursor)
+                    ReleaseComObject(pCursor)
                     pCursor = Nothing
 
                     pDAFeature = DAFeatureCursor.NextFeature
@@ -347,11 +347,11 @@ Public Class SubbasinCN
             End If
 
             If Not DAFeatureCursor Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(DAFeatureCursor)
+                ReleaseComObject(DAFeatureCursor)
                 DAFeatureCursor = Nothing
             End If
             If Not pCursor Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(pCursor)
+                ReleaseComObject(pCursor)
                 pCursor = Nothing
             End If
 

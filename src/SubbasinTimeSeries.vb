@@ -413,7 +413,7 @@ Public Class SubbasinTimeSeries
             Loop
 
             'release the cursor
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(fsRef_FeatCur)
+            ReleaseComObject(fsRef_FeatCur)
             fsRef_FeatCur = Nothing
 
             ' This exits before the success dialog, but Finally still flushes and closes both

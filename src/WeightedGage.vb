@@ -398,7 +398,7 @@ Public Class WeightedGage
                     polyGagesFeat = polyGagesCursor.NextFeature
                 End While
                 ' We can manually release the cursor
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(polyGagesCursor)
+                ReleaseComObject(polyGagesCursor)
                 polyGagesCursor = Nothing
 
                 metStreamW.WriteLine("Precip Method Parameters: " & modelname)
@@ -504,7 +504,7 @@ Public Class WeightedGage
                     End If
                 End While
                 ' We can manually release the cursor
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(subbasinsCursor)
+                ReleaseComObject(subbasinsCursor)
                 subbasinsCursor = Nothing
                 ' Throw out a message if any subbasin with null names are skipped and inform the user
                 If bSucceeded Then
@@ -541,11 +541,11 @@ Public Class WeightedGage
             If Not pStepProg Is Nothing Then pStepProg.Hide()
             ' Clear the cursor
             If Not polyGagesCursor Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(polyGagesCursor)
+                ReleaseComObject(polyGagesCursor)
                 polyGagesCursor = Nothing
             End If
             If Not subbasinsCursor Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(subbasinsCursor)
+                ReleaseComObject(subbasinsCursor)
                 subbasinsCursor = Nothing
             End If
             If Not metStreamW Is Nothing Then

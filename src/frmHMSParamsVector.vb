@@ -35,7 +35,9 @@ Public Class frmHMSParamsVector
     End Sub
 
     Private Sub frmHMSParamsVector_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
-        If e.CloseReason = CloseReason.UserClosing Then
+        ' OK hides the form; under Mono that closes a modal form too, already hidden, so only a
+        ' visible form is closed by the user.
+        If e.CloseReason = CloseReason.UserClosing AndAlso Me.Visible Then
             ' Clearing the shared reference only on user closing lets the next open build a new
             ' form.
             HMSParamsVectorForms.ParamsVectorForm = Nothing

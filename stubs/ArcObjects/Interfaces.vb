@@ -125,6 +125,7 @@ Namespace ESRI.ArcGIS.Carto
     End Interface
 
     Public Interface ILayer
+        Property Name As String
     End Interface
 
     Public Interface IMap
@@ -167,6 +168,9 @@ Namespace ESRI.ArcGIS.Geodatabase
     End Interface
 
     Public Interface ICodedValueDomain
+        ReadOnly Property CodeCount As Integer
+        ReadOnly Property Name(ByVal Index As Integer) As String
+        ReadOnly Property Value(ByVal Index As Integer) As Object
     End Interface
 
     Public Interface ICursor
@@ -223,6 +227,7 @@ Namespace ESRI.ArcGIS.Geodatabase
 
     Public Interface IGeoDataset
         ReadOnly Property Extent As IEnvelope
+        ReadOnly Property SpatialReference As ISpatialReference
     End Interface
 
     Public Interface IQueryFilter
@@ -250,6 +255,7 @@ Namespace ESRI.ArcGIS.Geodatabase
     Public Interface IRow
         ReadOnly Property OID As Integer
         Sub Store()
+        Sub Delete()
         Property Value(ByVal Index As Integer) As Object
     End Interface
 
@@ -300,6 +306,11 @@ Namespace ESRI.ArcGIS.Geodatabase
         esriFieldTypeDouble = 3
         esriFieldTypeSmallInteger = 0
         esriFieldTypeString = 4
+        esriFieldTypeInteger = 1
+        esriFieldTypeSingle = 2
+        esriFieldTypeDate = 5
+        esriFieldTypeOID = 6
+        esriFieldTypeGeometry = 7
     End Enum
 
     Public Enum esriRelCardinality
@@ -317,6 +328,11 @@ Namespace ESRI.ArcGIS.Geodatabase
     Public Enum esriSpatialRelEnum
         esriSpatialRelContains = 8
         esriSpatialRelIntersects = 1
+        esriSpatialRelEnvelopeIntersects = 2
+        esriSpatialRelTouches = 4
+        esriSpatialRelOverlaps = 5
+        esriSpatialRelCrosses = 6
+        esriSpatialRelWithin = 7
     End Enum
 
     Public Interface IObjectClass
@@ -351,6 +367,7 @@ Namespace ESRI.ArcGIS.Geometry
         Sub GetSubcurve(ByVal fromDistance As Double, ByVal toDistance As Double, ByVal asRatio As Boolean, ByRef outSubcurve As ICurve)
         ReadOnly Property Length As Double
         Sub QueryFromPoint(ByVal from As IPoint)
+        Sub QueryToPoint(ByVal [to] As IPoint)
         Sub QueryPoint(ByVal extension As esriSegmentExtension, ByVal DistanceAlongCurve As Double, ByVal asRatio As Boolean, ByVal outPoint As IPoint)
         Sub QueryPointAndDistance(ByVal extension As esriSegmentExtension, ByVal inPoint As IPoint, ByVal asRatio As Boolean, ByVal outPoint As IPoint, ByRef DistanceAlongCurve As Double, ByRef distanceFromCurve As Double, ByRef bRightSide As Boolean)
         Sub ReverseOrientation()
@@ -366,6 +383,8 @@ Namespace ESRI.ArcGIS.Geometry
     End Interface
 
     Public Interface IGeometry
+        ReadOnly Property Envelope As IEnvelope
+        Sub Project(ByVal newReferenceSystem As ISpatialReference)
     End Interface
 
     Public Interface IGeometryCollection
@@ -413,6 +432,8 @@ Namespace ESRI.ArcGIS.Geometry
     Public Interface ITopologicalOperator
         Function Buffer(ByVal distance As Double) As IGeometry
         Function Intersect(ByVal other As IGeometry, ByVal resultDimension As esriGeometryDimension) As IGeometry
+        Property IsKnownSimple As Boolean
+        Sub Simplify()
     End Interface
 
     Public Interface ITopologicalOperator2
@@ -440,6 +461,7 @@ Namespace ESRI.ArcGIS.Geometry
 
     Public Enum esriGeometryType
         esriGeometryPoint = 1
+        esriGeometryMultipoint = 2
         esriGeometryPolygon = 4
         esriGeometryPolyline = 3
     End Enum
@@ -528,6 +550,7 @@ Namespace ESRI.ArcGIS.esriSystem
 
     Public Enum esriLicenseStatus
         esriLicenseAvailable = 10
+        esriLicenseNotLicensed = 20
     End Enum
 
     Public Interface IAoInitialize
@@ -578,6 +601,7 @@ Namespace ESRI.ArcGIS.Editor
 
     Public Enum esriEditState
         esriStateEditing = 1
+        esriStateNotEditing = 0
     End Enum
 
 End Namespace

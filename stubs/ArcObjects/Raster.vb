@@ -116,6 +116,11 @@ End Namespace
 Namespace ESRI.ArcGIS.DataSourcesRaster
     Public Class Raster
         Implements IRaster, IGeoDataset, IRasterProps, IRasterBandCollection
+        Public ReadOnly Property SpatialReference As ISpatialReference Implements IGeoDataset.SpatialReference
+            Get
+                Throw New NotImplementedException()
+            End Get
+        End Property
         Public ReadOnly Property Extent As IEnvelope Implements IGeoDataset.Extent
             Get
                 Throw New NotImplementedException()
@@ -180,6 +185,11 @@ Namespace ESRI.ArcGIS.DataSourcesRaster
             End Get
         End Property
         Public ReadOnly Property Workspace As IWorkspace Implements IDataset.Workspace
+            Get
+                Throw New NotImplementedException()
+            End Get
+        End Property
+        Public ReadOnly Property SpatialReference As ISpatialReference Implements IGeoDataset.SpatialReference
             Get
                 Throw New NotImplementedException()
             End Get
