@@ -155,6 +155,9 @@ Public NotInheritable Class AsciiToDSS
                 ' resolve there.
                 asc2dssGridProcess.StartInfo.WorkingDirectory = ApConfig.appPath
                 Dim bSuccess As Boolean = asc2dssGridProcess.Start()
+                ' The DSS file is written only when the converter has finished with exit code 0.
+                asc2dssGridProcess.WaitForExit()
+                bSuccess = bSuccess AndAlso asc2dssGridProcess.ExitCode = 0
 
                 If bSuccess = True Then
                     MsgBox("DSS file " & HMSASCIIToDSSForms.AsciiToDSSForm.txtDSS.Text & " is successfully created!", MsgBoxStyle.OkOnly, m_caption)

@@ -410,7 +410,7 @@ Public Class ComputeHMSParams
                         ReleaseComObject(pcursor)
                         pcursor = Nothing
                     End If
-                    gp.SetupEditSession(fc)
+                    gp.CleanupEditSession(False)
                     ' Removing the join restores the layer's own fields, so the next grid's join
                     ' gets clean "table:field" names.
                     ESRI.APWR.ApHydro.GDBHelper.RemoveAllJoinsLayer(fLayer, errorMsg)

@@ -174,7 +174,7 @@ Public Class DesignGage
             Out_Themes_1(0) = Tool_Title
             ' Spaces in the topic become underscores, so "Meteorologic Model" becomes the anchor
             ' "#Meteorologic_Model".
-            Out_Themes_1(1) = appconfigbasic.GetAppPath & apConfig.helpFileName & "::/BrinoDor4.2.htm#" & Replace(Trim(m_helpTopic), " ", "_")
+            Out_Themes_1(1) = ApConfigBasic.getAppPath & apConfig.helpFileName & "::/BrinoDor4.2.htm#" & Replace(Trim(m_helpTopic), " ", "_")
             Out_Themes_1(2) = ""
             Out_Themes_1(3) = Out_Theme_Tags_Index
             Out_Themes_1(4) = sMapName
@@ -424,8 +424,8 @@ Public Class DesignGage
             With BasinString
                 .WriteLine("Meteorology: " & strBasinName)
                 .WriteLine("   Description: Subbasin precipitation")
-                .WriteLine("   Last Modified Date: " & System.DateTime.Now.Date)
-                .WriteLine("   Last Modified Time: " & System.DateTime.Now.ToString("hh:mm:ss"))
+                .WriteLine("   Last Modified Date: " & System.DateTime.Now.ToString("d MMMM yyyy", Globalization.CultureInfo.InvariantCulture))
+                .WriteLine("   Last Modified Time: " & System.DateTime.Now.ToString("HH:mm:ss"))
                 .WriteLine("   Version: " & hmsversion)
                 .WriteLine("   Unit System: " & hmsUnit)
                 ' With Specified Average, each subbasin block below must name its gage and total

@@ -174,13 +174,13 @@ Public Class GageSubbasinIntersect
             apInputFrameworkLayers = New ApFramework9.ApLayers
             ' The tag names GagePoly, Subbasin and IntersectPoly must match the
             ' GetApLayerByTagName lookups in GageSubbasinIntersectWk.
-            layer = apInputFrameworkLayers.Create("GagePoly", True, Nothing, Nothing, Nothing, ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPoint, ESRI.ArcGIS.Geodatabase.esriFeatureType.esriFTSimple, False, "", "", "", "", Nothing, Nothing, "", True)
+            layer = apInputFrameworkLayers.Create("GagePoly", True, Nothing, Nothing, Nothing, ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPolygon, ESRI.ArcGIS.Geodatabase.esriFeatureType.esriFTSimple, False, "", "", "", "", Nothing, Nothing, "", True)
             apInputFrameworkLayers.Add(layer, layer.TagName)
 
-            layer = apInputFrameworkLayers.Create("Subbasin", True, Nothing, Nothing, Nothing, ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPoint, ESRI.ArcGIS.Geodatabase.esriFeatureType.esriFTSimple, False, "", "", "", "", Nothing, Nothing, "", True)
+            layer = apInputFrameworkLayers.Create("Subbasin", True, Nothing, Nothing, Nothing, ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPolygon, ESRI.ArcGIS.Geodatabase.esriFeatureType.esriFTSimple, False, "", "", "", "", Nothing, Nothing, "", True)
             apInputFrameworkLayers.Add(layer, layer.TagName)
 
-            layer = apInputFrameworkLayers.Create("IntersectPoly", False, Nothing, ApFramework9.ApLayerCreation.[Input], Nothing, ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPoint, ESRI.ArcGIS.Geodatabase.esriFeatureType.esriFTSimple, False, "", "", "", "", Nothing, Nothing, "", True)
+            layer = apInputFrameworkLayers.Create("IntersectPoly", False, Nothing, ApFramework9.ApLayerCreation.[Input], Nothing, ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPolygon, ESRI.ArcGIS.Geodatabase.esriFeatureType.esriFTSimple, False, "", "", "", "", Nothing, Nothing, "", True)
             apInputFrameworkLayers.Add(layer, layer.TagName)
 
             'populate the input collections for the data input expression

@@ -194,7 +194,7 @@ Public Class GageThiessenPolygon
             pLayers.Add(pLayer, pLayer.TagName)
 
             ' GagePoly is the output and is made new; NAME and FEATUREID are added when absent.
-            pLayer = pLayers.Create("GagePoly", False, ApLayerType.FeatureLayer, ApLayerCreation.NewLayer, Nothing, esriGeometryType.esriGeometryPoint, esriFeatureType.esriFTSimple, False, "", "", "", "", ApHas.No, ApHas.No, "", True)
+            pLayer = pLayers.Create("GagePoly", False, ApLayerType.FeatureLayer, ApLayerCreation.NewLayer, Nothing, esriGeometryType.esriGeometryPolygon, esriFeatureType.esriFTSimple, False, "", "", "", "", ApHas.No, ApHas.No, "", True)
             pFields = pLayer.Fields
             pField = pFields.Create("NAME", ApFieldMustExist.CreateIfNotExist, esriFieldType.esriFieldTypeString, Nothing, Nothing, 0, 0, Nothing, 1)
             pFields.Add(pField, pField.TagName)

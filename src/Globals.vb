@@ -126,6 +126,30 @@ Public Module Globals
         End Get
     End Property
 
+    ''' <summary>
+    ''' The terrain preprocessing method form, held by HMSTerrainPreproSelectionForms.
+    ''' </summary>
+    Public Property TerrainMethodForm() As TerrainPreProSelection
+        Get
+            Return HMSTerrainPreproSelectionForms.TerrainMethodForm
+        End Get
+        Set(ByVal value As TerrainPreProSelection)
+            HMSTerrainPreproSelectionForms.TerrainMethodForm = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' The Subbasin Parameters from Features dialog kept between clicks, held by HMSParamsVectorForms.
+    ''' </summary>
+    Public Property ParamsVectorForm() As frmHMSParamsVector
+        Get
+            Return HMSParamsVectorForms.ParamsVectorForm
+        End Get
+        Set(ByVal value As frmHMSParamsVector)
+            HMSParamsVectorForms.ParamsVectorForm = value
+        End Set
+    End Property
+
     Public Function configNodeName(Optional ByVal configFile As String = "") As String
         Return ApConfig.configNodeName(configFile)
     End Function
@@ -194,4 +218,10 @@ Public Class BrinoDor_Globals
         BrinoDor_CancelSelected = 20000
         BrinoDor_GdbOperNotStarted = 20003
     End Enum
+End Class
+
+''' <summary>
+''' General helpers; GageThiessenPolygon declares a field of this type and uses none.
+''' </summary>
+Public Class Utils
 End Class

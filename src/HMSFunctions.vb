@@ -161,4 +161,29 @@ Public Class HMSFunctions
         Next
     End Sub
 
+    ''' <summary>
+    ''' The unit system of the HMS project: the field of the first row of the table, "" when the
+    ''' table has no row or the value is null.
+    ''' </summary>
+    Public Function ReturnHMSUnit(ByVal ws As IWorkspace, ByVal tableName As String, ByVal fieldName As String) As String
+        Dim pTable As ITable = CType(ws, IFeatureWorkspace).OpenTable(tableName)
+        Dim pRow As IRow = pTable.Search(Nothing, False).NextRow
+        If pRow Is Nothing Then Return ""
+        Dim unit As Object = pRow.Value(pTable.FindField(fieldName))
+        If IsDBNull(unit) Then Return ""
+        Return CStr(unit)
+    End Function
+
+    ''' <summary>
+    ''' A folder chosen by the user, without a trailing separator; "" when cancelled.
+    ''' </summary>
+    Public Function ReturnPath(ByVal initialPath As String, ByVal title As String) As String
+        Using dlg As New System.Windows.Forms.FolderBrowserDialog
+            dlg.Description = title
+            If initialPath <> "" Then dlg.SelectedPath = initialPath
+            If dlg.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then Return ""
+            Return dlg.SelectedPath.TrimEnd("\"c, "/"c)
+        End Using
+    End Function
+
 End Class

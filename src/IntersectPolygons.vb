@@ -10,6 +10,7 @@ Imports ESRI.ArcGIS.DataSourcesGDB
 Imports ESRI.ArcGIS.Geometry
 Imports ESRI.ArcGIS.SpatialAnalyst
 Imports ESRI.ArcGIS.Geoprocessing
+Imports ApFramework9
 
 ''' <summary>
 ''' ArcMap command that overlays the parameter polygon layer with the subbasin layer by running the

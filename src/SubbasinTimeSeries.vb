@@ -346,10 +346,8 @@ Public Class SubbasinTimeSeries
             'write metfile header
             csvWriter.WriteLine("Meteorology: " & mapName)
             csvWriter.WriteLine("   Description: Subbasin precipitation")
-            csvWriter.WriteLine("   Last Modified Date: " & Date.Now.Date)
-            ' "hh" is a 12-hour hour with no AM/PM marker. The date line above uses the current
-            ' culture's short date format.
-            csvWriter.WriteLine("   Last Modified Time: " & Date.Now.ToString("hh:mm:ss"))
+            csvWriter.WriteLine("   Last Modified Date: " & Date.Now.ToString("d MMMM yyyy", Globalization.CultureInfo.InvariantCulture))
+            csvWriter.WriteLine("   Last Modified Time: " & Date.Now.ToString("HH:mm:ss"))
             csvWriter.WriteLine("   Version: " & app_version)
             csvWriter.WriteLine("   Unit System: " & unitString)
             csvWriter.WriteLine("   Precipitation Method: Specified Average")

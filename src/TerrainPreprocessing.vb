@@ -298,8 +298,8 @@ Public Class TerrainPreprocessing
             gpVariant = New ESRI.ArcGIS.esriSystem.VarArray
             ' The model takes two arguments in this order: the raster path, then the cell
             ' threshold.
-            gpVariant.Add(workspace.PathName & inputData.Name)
-            gpVariant.Add(stringDefinitionParam)
+            gpVariant.Add(System.IO.Path.Combine(workspace.PathName, inputData.Name))
+            gpVariant.Add(TerrainMethodForm.txtCells.Text)
 
             m_mousecursor.SetCursor(2)
             m_app.StatusBar.Message(0) = "Running the model " & gpString & "..."

@@ -352,10 +352,8 @@ Public Class WeightedGage
             ' Begin writing the Weighted file
             metStreamW.WriteLine("Meteorology: " & metName)
             metStreamW.WriteLine("   Description: Met model created with BrinoDor v4.0")
-            ' The date is written in the current culture's default date format.
-            metStreamW.WriteLine("   Last Modified Date: " & System.DateTime.Now.Date)
-            ' The "hh" format gives a 12-hour clock with no AM/PM marker.
-            metStreamW.WriteLine("   Last Modified Time: " & System.DateTime.Now.ToString("hh:mm:ss"))
+            metStreamW.WriteLine("   Last Modified Date: " & System.DateTime.Now.ToString("d MMMM yyyy", Globalization.CultureInfo.InvariantCulture))
+            metStreamW.WriteLine("   Last Modified Time: " & System.DateTime.Now.ToString("HH:mm:ss"))
             metStreamW.WriteLine("   Version: " & version)
             ' Write the unit used
             metStreamW.WriteLine("   Unit System: " & hmsUnit)

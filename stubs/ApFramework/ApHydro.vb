@@ -1,5 +1,5 @@
 ' Stand-in for ESRI.APWR.ApHydro (the Arc Hydro helper library): RasterHelper and GDBHelper, the
-' raster and join helpers the extension calls.
+' raster and join helpers the extension calls (joins of a table to a layer, relationships in memory).
 Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.Geodatabase
 Imports ESRI.ArcGIS.Geometry
@@ -44,19 +44,170 @@ Namespace ESRI.APWR.ApHydro
     ''' <summary>Join helpers.</summary>
     Public Class GDBHelper
 
-        ''' <summary>Joins table to the layer on layerField = tableField. err is "" on success.</summary>
+        ''' <summary>
+        ''' Joins table to the layer on layerField = tableField: the layer's display table then has
+        ''' the fields of table as "BrowseName:FIELD" (see JoinedTable). err is "" on success.
+        ''' </summary>
         Public Shared Sub JoinTableToLayer(ByVal layer As IGeoFeatureLayer, ByVal table As ITable, ByVal layerField As String, ByVal tableField As String, ByRef err As String)
-            Throw New NotImplementedException()
+            err = ""
+            Dim shown As FeatureLayer = CType(layer, FeatureLayer)
+            Dim baseTable As ITable = shown.DisplayTable
+            If baseTable.FindField(layerField) < 0 OrElse table.FindField(tableField) < 0 Then
+                err = "Cannot join on " & layerField & " = " & tableField & ": a field is missing."
+                Exit Sub
+            End If
+            shown.JoinedTable = New JoinedTable(baseTable, table, layerField, tableField)
         End Sub
 
         ''' <summary>Removes every join from the layer. err is "" on success.</summary>
         Public Shared Sub RemoveAllJoinsLayer(ByVal layer As IFeatureLayer, ByRef err As String)
-            Throw New NotImplementedException()
+            err = ""
+            CType(layer, FeatureLayer).JoinedTable = Nothing
         End Sub
 
         ''' <summary>A relationship class in memory between origin and destination on the two keys.</summary>
         Public Shared Function JoinObjectClassesInMemory(ByVal origin As IObjectClass, ByVal destination As IObjectClass, ByVal cardinality As esriRelCardinality, ByVal originKey As String, ByVal destinationKey As String, ByVal relName As String) As IRelationshipClass
-            Throw New NotImplementedException()
+            Return New RelationshipClass(origin, destination, originKey, destinationKey)
+        End Function
+
+    End Class
+
+    ''' <summary>
+    ''' A table joined to another: the rows (and OIDs) of the base table, each with the values of
+    ''' the first row of the joined table whose key equals its key (compared as text; nulls when
+    ''' there is none), read when searched. The joined fields are named "BrowseName:FIELD".
+    ''' </summary>
+    Friend Class JoinedTable
+        Implements ITable, IFields
+
+        Private ReadOnly m_base As ITable
+        Private ReadOnly m_joined As ITable
+        Private ReadOnly m_baseKey As Integer
+        Private ReadOnly m_joinedKey As Integer
+        Private ReadOnly m_fields As New List(Of IField)
+
+        Friend Sub New(ByVal base As ITable, ByVal joined As ITable, ByVal baseField As String, ByVal joinedField As String)
+            m_base = base
+            m_joined = joined
+            m_baseKey = base.FindField(baseField)
+            m_joinedKey = joined.FindField(joinedField)
+            For i As Integer = 0 To base.Fields.FieldCount - 1
+                m_fields.Add(base.Fields.Field(i))
+            Next
+            For i As Integer = 0 To joined.Fields.FieldCount - 1
+                m_fields.Add(New Field(CType(joined, IDataset).BrowseName & ":" & joined.Fields.Field(i).Name, joined.Fields.Field(i).Type))
+            Next
+        End Sub
+
+        Public ReadOnly Property Fields As IFields Implements IClass.Fields
+            Get
+                Return Me
+            End Get
+        End Property
+
+        Public ReadOnly Property Field(ByVal Index As Integer) As IField Implements IFields.Field
+            Get
+                Return m_fields(Index)
+            End Get
+        End Property
+
+        Public ReadOnly Property FieldCount As Integer Implements IFields.FieldCount
+            Get
+                Return m_fields.Count
+            End Get
+        End Property
+
+        Public Function FindField(ByVal Name As String) As Integer Implements IClass.FindField
+            Return m_fields.FindIndex(Function(f) String.Equals(f.Name, Name, StringComparison.OrdinalIgnoreCase))
+        End Function
+
+        Public Function CreateRow() As IRow Implements ITable.CreateRow
+            Throw New NotSupportedException("Rows cannot be added to a joined table.")
+        End Function
+
+        ''' <summary>The base rows that pass the filter, joined.</summary>
+        Public Function Search(ByVal QueryFilter As IQueryFilter, ByVal Recycling As Boolean) As ICursor Implements ITable.Search
+            Dim joinedRows As New Dictionary(Of String, IRow)
+            Dim cursor As ICursor = m_joined.Search(Nothing, False)
+            Dim row As IRow = cursor.NextRow()
+            While row IsNot Nothing
+                If Not IsDBNull(row.Value(m_joinedKey)) AndAlso Not joinedRows.ContainsKey(CStr(row.Value(m_joinedKey))) Then joinedRows(CStr(row.Value(m_joinedKey))) = row
+                row = cursor.NextRow()
+            End While
+            Dim rows As New Queue(Of IRow)
+            cursor = m_base.Search(QueryFilter, False)
+            row = cursor.NextRow()
+            While row IsNot Nothing
+                Dim values(m_fields.Count - 1) As Object
+                For i As Integer = 0 To values.Length - 1
+                    values(i) = DBNull.Value
+                Next
+                For i As Integer = 0 To m_base.Fields.FieldCount - 1
+                    values(i) = row.Value(i)
+                Next
+                Dim match As IRow = Nothing
+                If Not IsDBNull(row.Value(m_baseKey)) AndAlso joinedRows.TryGetValue(CStr(row.Value(m_baseKey)), match) Then
+                    For i As Integer = 0 To m_joined.Fields.FieldCount - 1
+                        values(m_base.Fields.FieldCount + i) = match.Value(i)
+                    Next
+                End If
+                rows.Enqueue(New JoinedRow(row.OID, values))
+                row = cursor.NextRow()
+            End While
+            Return New JoinedCursor(rows)
+        End Function
+
+    End Class
+
+    ''' <summary>A row of a joined table: its values can be read, not stored.</summary>
+    Friend Class JoinedRow
+        Implements IRow
+
+        Private ReadOnly m_oid As Integer
+        Private ReadOnly m_values As Object()
+
+        Friend Sub New(ByVal oid As Integer, ByVal values As Object())
+            m_oid = oid
+            m_values = values
+        End Sub
+
+        Public ReadOnly Property OID As Integer Implements IRow.OID
+            Get
+                Return m_oid
+            End Get
+        End Property
+
+        Public Property Value(ByVal Index As Integer) As Object Implements IRow.Value
+            Get
+                Return m_values(Index)
+            End Get
+            Set(ByVal value As Object)
+                m_values(Index) = value
+            End Set
+        End Property
+
+        Public Sub Store() Implements IRow.Store
+            Throw New NotSupportedException("A row of a joined table cannot be stored.")
+        End Sub
+
+        Public Sub Delete() Implements IRow.Delete
+            Throw New NotSupportedException("A row of a joined table cannot be deleted.")
+        End Sub
+
+    End Class
+
+    Friend Class JoinedCursor
+        Implements ICursor
+
+        Private ReadOnly m_rows As Queue(Of IRow)
+
+        Friend Sub New(ByVal rows As Queue(Of IRow))
+            m_rows = rows
+        End Sub
+
+        Public Function NextRow() As IRow Implements ICursor.NextRow
+            If m_rows.Count = 0 Then Return Nothing
+            Return m_rows.Dequeue()
         End Function
 
     End Class

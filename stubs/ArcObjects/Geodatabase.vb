@@ -13,7 +13,7 @@ Namespace ESRI.ArcGIS.Geodatabase
 
     ''' <summary>The datasets of one folder, kept in memory for as long as the program runs.</summary>
     Public Class Workspace
-        Implements IWorkspace, IWorkspaceEdit
+        Implements IWorkspace, IWorkspaceEdit, IFeatureWorkspace
 
         Private Shared ReadOnly s_workspaces As New Dictionary(Of String, Workspace)(StringComparer.OrdinalIgnoreCase)
 
@@ -81,6 +81,13 @@ Namespace ESRI.ArcGIS.Geodatabase
             Return ds
         End Function
 
+        ''' <summary>The table or feature class of this name; throws when there is none.</summary>
+        Public Function OpenTable(ByVal name As String) As ITable Implements IFeatureWorkspace.OpenTable
+            Dim table As ITable = TryCast(OpenDataset(name), ITable)
+            If table Is Nothing Then Throw New ArgumentException("The table " & name & " does not exist in " & PathName & ".")
+            Return table
+        End Function
+
         ''' <summary>Stand-in only: removes the dataset from the workspace and its layers from the map.</summary>
         Public Sub DeleteDataset(ByVal name As String)
             Dim ds As IDataset = OpenDataset(name)
@@ -101,6 +108,11 @@ Namespace ESRI.ArcGIS.Geodatabase
                 If t IsNot Nothing Then m_snapshot(t) = t.TakeSnapshot()
             Next
         End Sub
+
+        ''' <summary>Stand-in only (as IWorkspaceEdit.IsBeingEdited): whether an edit session is open.</summary>
+        Public Function IsBeingEdited() As Boolean
+            Return m_snapshot IsNot Nothing
+        End Function
 
         ''' <summary>Keeps the edits, or puts every table's rows back as they were at StartEditing.</summary>
         Friend Sub StopEditing(ByVal saveChanges As Boolean)
@@ -1028,11 +1040,41 @@ Namespace ESRI.ArcGIS.Geodatabase
 
     End Class
 
+    ''' <summary>
+    ''' Relates the rows of two classes whose key values are equal (compared as text); the
+    ''' cardinality is not enforced, so a row may have many related rows.
+    ''' </summary>
     Public Class RelationshipClass
         Implements IRelationshipClass
+
+        Private ReadOnly m_origin As TableBase
+        Private ReadOnly m_destination As TableBase
+        Private ReadOnly m_originKey As String
+        Private ReadOnly m_destinationKey As String
+
+        ''' <summary>Stand-in only: the relationship origin.originKey = destination.destinationKey.</summary>
+        Public Sub New(ByVal origin As IObjectClass, ByVal destination As IObjectClass, ByVal originKey As String, ByVal destinationKey As String)
+            m_origin = CType(origin, TableBase)
+            m_destination = CType(destination, TableBase)
+            m_originKey = originKey
+            m_destinationKey = destinationKey
+        End Sub
+
+        ''' <summary>The rows of the other class whose key equals this row's key (none for a null key).</summary>
         Public Function GetObjectsRelatedToObject(ByVal anObject As IObject) As ISet Implements IRelationshipClass.GetObjectsRelatedToObject
-            Throw New NotImplementedException()
+            Dim fromOrigin As Boolean = CType(anObject, Row).Table Is m_origin
+            Dim other As TableBase = If(fromOrigin, m_destination, m_origin)
+            Dim key As Object = anObject.Value(CType(anObject, Row).Table.FindField(If(fromOrigin, m_originKey, m_destinationKey)))
+            Dim otherKey As Integer = other.FindField(If(fromOrigin, m_destinationKey, m_originKey))
+            Dim related As New SetClass
+            If IsDBNull(key) Then Return related
+            For Each oid In other.Oids()
+                Dim value As Object = other.StoredValues(oid)(otherKey)
+                If Not IsDBNull(value) AndAlso CStr(value) = CStr(key) Then related.Add(other.GetRowObject(oid))
+            Next
+            Return related
         End Function
+
     End Class
 
 End Namespace

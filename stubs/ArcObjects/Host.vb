@@ -303,8 +303,13 @@ Namespace ESRI.ArcGIS.Carto
             End Set
         End Property
 
+        ''' <summary>Stand-in only: the feature class with the tables joined to the layer (Nothing: no join).</summary>
+        Public Property JoinedTable As ITable
+
+        ''' <summary>The feature class, or with a join the joined table.</summary>
         Public ReadOnly Property DisplayTable As ITable Implements IDisplayTable.DisplayTable
             Get
+                If JoinedTable IsNot Nothing Then Return JoinedTable
                 Return CType(m_featureClass, ITable)
             End Get
         End Property

@@ -288,6 +288,10 @@ Namespace ESRI.ArcGIS.Geodatabase
     Public Interface IWorkspaceEdit
     End Interface
 
+    Public Interface IFeatureWorkspace
+        Function OpenTable(ByVal Name As String) As ITable
+    End Interface
+
     <ComImport(), Guid("fc1bfe18-7819-50e1-9fcd-4a4df749aabc"), CoClass(GetType(QueryFilterClass))>
     Public Interface QueryFilter
         Inherits IQueryFilter
