@@ -50,13 +50,14 @@ Public Class Host
         Next
     End Sub
 
-    ''' <summary>The object of a ProgID, created once (commands get OnCreate(app)); Nothing when no class has it.</summary>
+    ''' <summary>The object of a ProgID, created once (commands and dockable windows get OnCreate(app)); Nothing when no class has it.</summary>
     Public Function GetObject(ByVal progId As String) As Object
         If m_objects.ContainsKey(progId) Then Return m_objects(progId)
         If Not m_types.ContainsKey(progId) Then Return Nothing
         Dim o = Activator.CreateInstance(m_types(progId))
         m_objects(progId) = o
         If TypeOf o Is ICommand Then CType(o, ICommand).OnCreate(App)
+        If TypeOf o Is ESRI.ArcGIS.Framework.IDockableWindowDef Then CType(o, ESRI.ArcGIS.Framework.IDockableWindowDef).OnCreate(App)
         Return o
     End Function
 
@@ -87,6 +88,21 @@ Public Class Host
         Return m_types.Values.Where(Function(t) GetType(IToolBarDef).IsAssignableFrom(t)).OrderBy(Function(t) t.Name).Select(Function(t) CType(GetObject(t.FullName), IToolBarDef)).ToList()
     End Function
 
+    ''' <summary>The dockable windows ArcMap creates, by their definition classes.</summary>
+    Public Function DockableWindows() As List(Of ESRI.ArcGIS.Framework.IDockableWindowDef)
+        Return m_types.Values.Where(Function(t) GetType(ESRI.ArcGIS.Framework.IDockableWindowDef).IsAssignableFrom(t)).OrderBy(Function(t) t.Name).Select(Function(t) CType(GetObject(t.FullName), ESRI.ArcGIS.Framework.IDockableWindowDef)).ToList()
+    End Function
+
+    ''' <summary>File > New (no files) or File > Open of data files: a new map in focus, with the files as layers.</summary>
+    Public Sub NewDocument(ByVal ParamArray paths As String())
+        Dim doc = CType(App.Document, ESRI.ArcGIS.ArcMapUI.MxDocument)
+        doc.FocusMap = New ESRI.ArcGIS.Carto.Map
+        For Each path In paths
+            AddData(path)
+        Next
+        doc.DocumentStarted(paths.Length > 0)
+    End Sub
+
     ''' <summary>Like the Customize dialog: every command and menu class, by category.</summary>
     Public Function Categories() As SortedDictionary(Of String, List(Of Entry))
         Dim result As New SortedDictionary(Of String, List(Of Entry))
@@ -114,6 +130,10 @@ Public Class Host
     Public Sub AddData(ByVal path As String)
         Try
             Select Case IO.Path.GetExtension(path).ToLowerInvariant()
+                Case ".asc"
+                    Dim layer As New ESRI.ArcGIS.Carto.RasterLayerClass
+                    layer.CreateFromRaster(ESRI.ArcGIS.DataSourcesRaster.RasterDataset.LoadAscii(path).CreateDefaultRaster())
+                    Map.AddLayer(layer)
                 Case ".shp"
                     Dim layer As New ESRI.ArcGIS.Carto.FeatureLayer
                     layer.FeatureClass = ESRI.ArcGIS.DataSourcesFile.DataLoader.LoadShapefile(path)
@@ -129,10 +149,16 @@ Public Class Host
         End Try
     End Sub
 
-    ''' <summary>The attribute table of a layer or table, for the grid: OBJECTID, the fields, the shape type.</summary>
+    ''' <summary>The attribute table of a layer or table (of a raster layer, its value attribute table), for the grid: OBJECTID, the fields, the shape type.</summary>
     Public Function Table(ByVal layer As ESRI.ArcGIS.Carto.ILayer) As Data.DataTable
-        If Not TypeOf layer Is ESRI.ArcGIS.Carto.IDisplayTable Then Return Nothing
-        Dim source As ESRI.ArcGIS.Geodatabase.ITable = CType(layer, ESRI.ArcGIS.Carto.IDisplayTable).DisplayTable
+        Dim source As ESRI.ArcGIS.Geodatabase.ITable
+        If TypeOf layer Is ESRI.ArcGIS.Carto.IRasterLayer Then
+            source = CType(CType(layer, ESRI.ArcGIS.Carto.IRasterLayer).Raster, ESRI.ArcGIS.Geodatabase.IRasterBandCollection).Item(0)
+        ElseIf TypeOf layer Is ESRI.ArcGIS.Carto.IDisplayTable Then
+            source = CType(layer, ESRI.ArcGIS.Carto.IDisplayTable).DisplayTable
+        Else
+            Return Nothing
+        End If
         Dim shapeName As String = ""
         If TypeOf source Is ESRI.ArcGIS.Geodatabase.IFeatureClass Then
             shapeName = CType(source, ESRI.ArcGIS.Geodatabase.IFeatureClass).ShapeType.ToString().Replace("esriGeometry", "")

@@ -54,6 +54,8 @@ Public Class MainForm
             commands.DropDownItems.Add(sub1)
         Next
         customize.Items.Add(commands)
+        customize.Items.Insert(0, FileMenu())
+        customize.Items.Add(WindowsMenu())
         Controls.Add(customize)
         MainMenuStrip = customize
         AddHandler m_layers.SelectedIndexChanged, Sub() ShowTable()
@@ -80,6 +82,44 @@ Public Class MainForm
                                    ShowLayers()
                                End Sub
         Return item
+    End Function
+
+    ''' <summary>File: New (an empty map) and Open (data files as the layers of a new map).</summary>
+    Private Function FileMenu() As ToolStripMenuItem
+        Dim file As New ToolStripMenuItem("File")
+        file.DropDownItems.Add("New", Nothing, Sub()
+                                                   m_host.NewDocument()
+                                                   ShowLayers()
+                                               End Sub)
+        file.DropDownItems.Add("Open...", Nothing, Sub()
+                                                       Using dlg As New OpenFileDialog With {.Multiselect = True, .Filter = "Data (*.asc;*.shp;*.dbf)|*.asc;*.shp;*.dbf"}
+                                                           If dlg.ShowDialog(Me) = DialogResult.OK Then m_host.NewDocument(dlg.FileNames)
+                                                       End Using
+                                                       ShowLayers()
+                                                   End Sub)
+        Return file
+    End Function
+
+    ''' <summary>Windows: each dockable window, shown with the control its definition hands over; closing hides it.</summary>
+    Private Function WindowsMenu() As ToolStripMenuItem
+        Dim windows As New ToolStripMenuItem("Windows")
+        For Each def In m_host.DockableWindows()
+            Dim window As Form = Nothing
+            windows.DropDownItems.Add(def.Caption, Nothing, Sub()
+                                                                If window Is Nothing Then
+                                                                    Dim child = If(Control.FromHandle(New IntPtr(def.ChildHWND)), CType(def.UserData, Control))
+                                                                    child.Dock = DockStyle.Fill
+                                                                    window = New Form With {.Text = def.Caption, .Owner = Me, .Width = 400, .Height = 300}
+                                                                    window.Controls.Add(child)
+                                                                    AddHandler window.FormClosing, Sub(s, e)
+                                                                                                       e.Cancel = e.CloseReason = CloseReason.UserClosing
+                                                                                                       window.Hide()
+                                                                                                   End Sub
+                                                                End If
+                                                                window.Show()
+                                                            End Sub)
+        Next
+        Return windows
     End Function
 
     ''' <summary>The map's layers, top first.</summary>

@@ -224,6 +224,7 @@ Public Class BasinCentroid
 
                 End If
                 If HMSCentroidMethodForms.CentroidMethodForm.optArea.Checked Then
+                    .Add("River,HYDROID, 1, 3, 12, 2, 1, HydroID, HydroID, HydroID")
                     .Add("River,DRAINID, 1, 3, 12, 2, 1, DrainID, DrainID, DrainID")
                     .Add("River,NEXTDOWNID, 1, 3, 12, 2, 1, NextDownID, NextDownID, NextDownID")
                 End If
@@ -436,6 +437,7 @@ Public Class BasinCentroid
                 End If
 
                 While Not pFeature2 Is Nothing
+                    pPointDefault = Nothing
                     ' Narrows the analysis extent to this subbasin's envelope, so each raster step
                     ' covers only that area rather than the whole grid.
                     rasEnv.SetExtent(esriRasterEnvSettingEnum.esriRasterEnvValue, _
@@ -542,9 +544,9 @@ Public Class BasinCentroid
                     End If
 
                     Dim geoDataSet2 As IGeoDataset
-                    ' Takes the minority flow-accumulation value over that one zone and ignores
+                    ' Takes the minimum flow-accumulation value over that one zone and ignores
                     ' NoData. The later steps keep only the cells that equal this value.
-                    geoDataSet2 = zonalOp.ZonalStatistics(geoDataSet4, geoDataSet, esriGeoAnalysisStatisticsEnum.esriGeoAnalysisStatsMinority, True)
+                    geoDataSet2 = zonalOp.ZonalStatistics(geoDataSet4, geoDataSet, esriGeoAnalysisStatisticsEnum.esriGeoAnalysisStatsMinimum, True)
                     If ApConfig.apProgMgr.iProgDebug > 0 Then
                         m_utilsGen.AddRasterLayer(m_app, geoDataSet2, "geoMin", True, True)
                     End If
@@ -604,6 +606,7 @@ Public Class BasinCentroid
                 pFeatureDrainId4 = apLayer4.Fields.GetApFieldByTagName("DRAINID")
 
                 While Not pFeature2 Is Nothing
+                    pPointDefault = Nothing
                     aFeatureCount = aFeatureCount + 1
                     If cancel.Continue = False Then
                         msgReturn = ""

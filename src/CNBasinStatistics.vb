@@ -138,7 +138,7 @@ Public Class CNBasinStatistics
             With argIdfs
                 ' The field tags here (HYDROID, LANDUSE and the rest) must match those passed to
                 ' GetApFieldByTagName in the worker.
-                .Add("Subbasin,HYDROID, 1, 3, 12, 2, 1, DrainID, DrainID, DrainID")
+                .Add("Subbasin,HYDROID, 1, 3, 12, 2, 1, HydroID, HydroID, HydroID")
                 .Add("CNStat,LANDUSE, 0, 3, 12, 2, 1, LandUse, LandUse, LandUse")
                 .Add("CNStat,SOILCODE, 0, 4, 50, 2, 1, SoilCode, SoilCode, SoilCode")
                 .Add("CNStat,BASINCN, 0, 3, 12, 2, 1, BasinCN, BasinCN, BasinCN")

@@ -314,19 +314,17 @@ Public Class CentroidElevationUpdate
           ' Only the first identify result is read. Any further elements are ignored.
           hs = pIdentifyObjects.Element(0)
 
-          ' When identify returns nothing or NoData, dElev is not reset. The previous centroid's
-          ' value (0 for the first) is then written by the store below.
+          ' When identify returns nothing or NoData, the centroid keeps its elevation.
           If hs.MapTip <> "NoData" Then
             ' CDbl parses the map tip with the current culture's number format.
             dElev = CDbl(hs.MapTip)
             ' This scales the cell value by cz = csz / dz. For example, csz 0.3048 and dz 1 give
             ' cz 0.3048, so a cell value of 100 becomes 30.48.
             dElev = dElev * cz
+            pFeature.Value(apField.index) = dElev  'get the elevation value
+            pFeature.Store()
           End If
         End If
-
-        pFeature.Value(apField.index) = dElev  'get the elevation value
-        pFeature.Store()
 
         '*** Next point
         pFeature = pFeatureCursor.NextFeature

@@ -393,6 +393,8 @@ Public Class CentroidalFlowPath
                     pTestCursor = Nothing
                 End If
 
+                ' A subbasin without HydroID gets no centroidal path.
+                If Not IsDBNull(Flag) Then
                 pOrgAColl = CType(pLongestFlowpathFeature.ShapeCopy, ESRI.ArcGIS.Geometry.ICurve)
                 pTmpPoint = New ESRI.ArcGIS.Geometry.Point
                 ' The third argument is the as-ratio flag and gets bRightSide, which is never
@@ -412,6 +414,7 @@ Public Class CentroidalFlowPath
                 ' The stored length is in the units of the flow path's coordinate system.
                 pNewFeature.Value(pCentroidalFLField.index) = pNewPath.Length
                 pNewFeature.Store()
+                End If
                 pSubbasinFeature = pFeatCursor.NextFeature
             Loop
             If Not pFeatCursor Is Nothing Then

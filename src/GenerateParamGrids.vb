@@ -114,6 +114,7 @@ Public Class GenerateParamGrids
                 m_paramPolygon = "SoilLUPoly"
                 m_paramLookup = "CNLookup"
                 m_paramGrid = "CNGrid"
+                m_lookupParam = m_paramField
                 GenerateparamGridsWp(0)
 
             Catch ex As Exception

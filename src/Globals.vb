@@ -13,14 +13,8 @@ Public NotInheritable Class ApConfigData
     Public Const OPERATION_CANCELLED_ERROR As Integer = 20000
     Private Const CONFIG_FILE As String = "BrinoDor.xml"
 
-    Private m_app As IApplication
-
-    ''' <summary>
-    ''' Remembers the application the commands were created in. Nothing never replaces it.
-    ''' </summary>
-    Friend Sub SetApplication(ByVal app As IApplication)
-        If Not app Is Nothing Then m_app = app
-    End Sub
+    ''' <summary>The running application.</summary>
+    Private ReadOnly m_app As IApplication = New AppRefClass
 
     ''' <summary>
     ''' The work manager extension, looked up on each call, so it is found once it is loaded.
@@ -41,7 +35,6 @@ Public NotInheritable Class ApConfigData
     End Property
 
     Private Function FindExtension(ByVal progId As String) As Object
-        If m_app Is Nothing Then Return Nothing
         Dim aUid As UID = New UIDClass
         aUid.Value = progId
         Return m_app.FindExtensionByCLSID(aUid)
@@ -219,6 +212,13 @@ Public Class BrinoDor_Globals
         BrinoDor_GdbOperNotStarted = 20003
     End Enum
 End Class
+
+''' <summary>
+''' Resource ids of the work manager's key strings: 102 is the help-topic param name.
+''' </summary>
+Public Enum apResId
+    HelpTopic_NotFound = 102
+End Enum
 
 ''' <summary>
 ''' General helpers; GageThiessenPolygon declares a field of this type and uses none.

@@ -16,11 +16,9 @@ Public Class HMSConfig
     Private m_projectID As Long = 999
 
     ''' <summary>
-    ''' The application primes ApConfig; Nothing leaves what ApConfig already holds. The project
-    ''' is the configured GenerateProject/ActiveProjectID, 999 when none is set.
+    ''' The project is the configured GenerateProject/ActiveProjectID, 999 when none is set.
     ''' </summary>
     Public Sub New(ByVal app As IApplication, Optional ByVal b As Boolean = True, Optional ByVal key As String = "hms")
-        ApConfig.SetApplication(app)
         Dim progMgr As ApFramework9.ApProgWorkMgr = ApConfig.apProgMgr
         If progMgr Is Nothing Then Exit Sub
         Dim activeProjectID As String = progMgr.GetFunctionParam(ApConfig.configNodeName, "GenerateProject", "ActiveProjectID", "")

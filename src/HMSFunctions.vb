@@ -186,4 +186,165 @@ Public Class HMSFunctions
         End Using
     End Function
 
+    ''' <summary>
+    ''' Writes an HMS text file from the map's layers. The dump file xmlForXmlDump lists Layer
+    ''' elements (Tag, and Name: the layer in the map, "[ProjectID]" standing for the active HMS
+    ''' project) with their Field elements. Their rows go to xmlFileName in storePath as XML: GDB
+    ''' (Name = the map's element name) / Layer (Tag) / Row / one element per field with a value, a
+    ''' coded value as its name, Shape_Area from the shape when the layer has no such field. The
+    ''' XSL xslForXmlSmart turns that into xmlPathName, the XSL xslForAscii that into the text file
+    ''' outFile. A file name without a folder is one of the extension's folder. Returns the status.
+    ''' </summary>
+    Public Function ExportFromGDB(ByVal xmlFileName As String, ByVal xmlPathName As String, ByVal outFile As String, _
+                                  ByVal xmlForXmlDump As String, ByVal xslForXmlSmart As String, ByVal xslForAscii As String, _
+                                  ByVal storePath As String, ByVal title As String) As String
+        Try
+            Dim progMgr As ApProgWorkMgr = ApConfig.apProgMgr
+            Dim pMap As IMap = progMgr.pMap
+            Dim projectID As String = CStr(New HMSConfig(Nothing).ProjectID)
+            Dim dumpDoc As New System.Xml.XmlDocument
+            dumpDoc.Load(ExtensionFile(xmlForXmlDump))
+
+            Dim rawDoc As New System.Xml.XmlDocument
+            Dim gdbNode As System.Xml.XmlElement = rawDoc.AppendChild(rawDoc.CreateElement("GDB"))
+            gdbNode.SetAttribute("Name", progMgr.pUtils.GetMapElementName(progMgr.pMxDoc, pMap.Name, Nothing))
+            For Each dumpLayer As System.Xml.XmlElement In dumpDoc.DocumentElement.SelectNodes("Layer")
+                Dim layerName As String = Replace(dumpLayer.GetAttribute("Name"), "[ProjectID]", projectID)
+                Dim pFeatureLayer As IFeatureLayer = HMSConfig.ReturnFeatureLayerByDatabaseName(pMap, layerName)
+                If pFeatureLayer Is Nothing Then Throw New ApplicationException("The layer " & layerName & " is not in the map.")
+                Dim pTable As ITable = pFeatureLayer.FeatureClass
+                Dim layerNode As System.Xml.XmlElement = gdbNode.AppendChild(rawDoc.CreateElement("Layer"))
+                layerNode.SetAttribute("Tag", dumpLayer.GetAttribute("Tag"))
+                Dim pCursor As ICursor = pTable.Search(Nothing, False)
+                Dim pRow As IRow = pCursor.NextRow
+                While Not pRow Is Nothing
+                    Dim rowNode As System.Xml.XmlElement = layerNode.AppendChild(rawDoc.CreateElement("Row"))
+                    For Each dumpField As System.Xml.XmlElement In dumpLayer.SelectNodes("Field")
+                        Dim value As Object = DumpValue(pTable, pRow, dumpField.GetAttribute("Name"))
+                        If Not value Is Nothing AndAlso Not IsDBNull(value) Then
+                            rowNode.AppendChild(rawDoc.CreateElement(System.Xml.XmlConvert.EncodeLocalName(dumpField.GetAttribute("Name")))).InnerText = _
+                                Convert.ToString(value, System.Globalization.CultureInfo.InvariantCulture)
+                        End If
+                    Next
+                    pRow = pCursor.NextRow
+                End While
+            Next
+            rawDoc.Save(storePath & xmlFileName)
+
+            Dim smartXsl As New System.Xml.Xsl.XslCompiledTransform
+            smartXsl.Load(ExtensionFile(xslForXmlSmart))
+            Dim smartDoc As New System.Xml.XmlDocument
+            Using pWriter As System.Xml.XmlWriter = smartDoc.CreateNavigator.AppendChild
+                smartXsl.Transform(rawDoc, pWriter)
+            End Using
+            smartDoc.Save(xmlPathName)
+
+            Dim asciiXsl As New System.Xml.Xsl.XslCompiledTransform
+            asciiXsl.Load(ExtensionFile(xslForAscii))
+            Using pText As New System.IO.StreamWriter(outFile)
+                asciiXsl.Transform(smartDoc, Nothing, pText)
+            End Using
+            Return "Export completed."
+        Catch ex As Exception
+            Return "Export failed: " & ex.Message
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' A file of the extension's folder; a path with a folder stays as it is.
+    ''' </summary>
+    Private Function ExtensionFile(ByVal fileName As String) As String
+        If System.IO.Path.IsPathRooted(fileName) Then Return fileName
+        Return ApConfig.appPath & fileName
+    End Function
+
+    ''' <summary>
+    ''' A field's value for the XML dump: a coded value as its name; for Shape_Area of a layer
+    ''' without such a field, the area of the shape; Nothing for any other field the layer lacks.
+    ''' </summary>
+    Private Function DumpValue(ByVal pTable As ITable, ByVal pRow As IRow, ByVal fieldName As String) As Object
+        Dim i As Integer = pTable.FindField(fieldName)
+        If i < 0 Then
+            If StrComp(fieldName, "Shape_Area", CompareMethod.Text) = 0 AndAlso TypeOf pRow Is IFeature Then
+                Dim pArea As IArea = CType(pRow, IFeature).Shape
+                Return pArea.Area
+            End If
+            Return Nothing
+        End If
+        Dim pDomain As ICodedValueDomain = TryCast(pTable.Fields.Field(i).Domain, ICodedValueDomain)
+        If Not pDomain Is Nothing AndAlso Not IsDBNull(pRow.Value(i)) Then
+            For j As Integer = 0 To pDomain.CodeCount - 1
+                If CStr(pDomain.Value(j)) = CStr(pRow.Value(i)) Then Return pDomain.Name(j)
+            Next
+        End If
+        Return pRow.Value(i)
+    End Function
+
+    ''' <summary>
+    ''' A raster analysis environment with the cell size and extent of the grid, writing to the
+    ''' grid's own folder, set as the default of the Spatial Analyst operations.
+    ''' </summary>
+    Public Shared Function SetNewDefaultEnvironment(ByVal pGeoDataset As IGeoDataset) As ESRI.ArcGIS.GeoAnalyst.IRasterAnalysisEnvironment
+        Dim pEnv As ESRI.ArcGIS.GeoAnalyst.IRasterAnalysisEnvironment = New ESRI.ArcGIS.GeoAnalyst.RasterAnalysis
+        pEnv.SetCellSize(ESRI.ArcGIS.GeoAnalyst.esriRasterEnvSettingEnum.esriRasterEnvValue, pGeoDataset)
+        pEnv.SetExtent(ESRI.ArcGIS.GeoAnalyst.esriRasterEnvSettingEnum.esriRasterEnvValue, pGeoDataset)
+        Dim pRaster2 As ESRI.ArcGIS.DataSourcesRaster.IRaster2 = pGeoDataset
+        Dim pDataset As IDataset = pRaster2.RasterDataset
+        If Not pDataset Is Nothing Then pEnv.OutWorkspace = pDataset.Workspace
+        pEnv.SetAsNewDefaultEnvironment()
+        Return pEnv
+    End Function
+
+    ''' <summary>
+    ''' The zonal statistics table (VALUE = the zone, MEAN, ...) of the value grid over the zones,
+    ''' from the cells whose centres fall in a zone (iCoverage 0, the only coverage made); Nothing
+    ''' when it could not be made.
+    ''' </summary>
+    Public Function GetZonalTable(ByVal pZonalOp As ESRI.ArcGIS.SpatialAnalyst.IZonalOp, ByVal pZones As IGeoDataset, ByVal pValues As IGeoDataset, _
+                                  ByVal bIgnoreNoData As Boolean, Optional ByVal iCoverage As Integer = 0) As ITable
+        Try
+            Return pZonalOp.ZonalStatisticsAsTable(pZones, pValues, bIgnoreNoData)
+        Catch ex As Exception
+            Return Nothing
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' The meters per unit of the map (dMapUnit) and of the DEM (dDemUnit), whose values are in
+    ''' its linear unit: the callers scale DEM values by dDemUnit / dMapUnit into map units. A map
+    ''' without a projected coordinate system takes the DEM's. A DEM without one is an error when
+    ''' bRequired, else counts as meters. Returns "" or the error text.
+    ''' </summary>
+    Public Function ReturnMetersPerUnit(ByVal pGeoDataset As IGeoDataset, ByVal pMap As IMap, ByRef dMapUnit As Double, ByRef dDemUnit As Double, _
+                                        ByVal bRequired As Boolean) As String
+        Try
+            dDemUnit = MetersPerUnit(pGeoDataset.SpatialReference)
+            dMapUnit = MetersPerUnit(pMap.SpatialReference)
+            If dDemUnit = 0 AndAlso bRequired Then Return "The DEM has no projected coordinate system, its units are unknown!"
+            If dDemUnit = 0 Then dDemUnit = 1
+            If dMapUnit = 0 Then dMapUnit = dDemUnit
+            Return ""
+        Catch ex As Exception
+            Return ex.Message
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' The meters per unit of a projected coordinate system; 0 for any other.
+    ''' </summary>
+    Private Function MetersPerUnit(ByVal pSpatialReference As ISpatialReference) As Double
+        If TypeOf pSpatialReference Is IProjectedCoordinateSystem Then
+            Dim pProjected As IProjectedCoordinateSystem = pSpatialReference
+            Return pProjected.CoordinateUnit.MetersPerUnit
+        End If
+        Return 0
+    End Function
+
+    ''' <summary>
+    ''' Gives a new output layer its symbology. The example draws no map, so the layer keeps its
+    ''' default drawing and there is nothing to set.
+    ''' </summary>
+    Public Sub setApLayerRenderer(ByVal pApLayer As ApLayer, ByVal pRenderer As Object, ByVal sLayerFile As String)
+    End Sub
+
 End Class

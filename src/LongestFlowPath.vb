@@ -447,7 +447,7 @@ Public Class LongestFlowPath
 
             m_mousecursor.SetCursor(2)
             ' This takes the maximum flow length per subbasin zone, ignoring NoData cells.
-            pMaxFlowLength = pZonalOp.ZonalStatistics(tempPolyDS, pFlowLength, esriGeoAnalysisStatisticsEnum.esriGeoAnalysisStatisticsMaximum, True)
+            pMaxFlowLength = pZonalOp.ZonalStatistics(tempPolyDS, pFlowLength, esriGeoAnalysisStatisticsEnum.esriGeoAnalysisStatsMaximum, True)
             If (ApConfig.apProgMgr.iProgDebug > 0) Then
                 m_utilsGen.AddRasterLayer(m_app, pMaxFlowLength, "MaxFlowLength", True, True)
             End If
@@ -471,6 +471,7 @@ Public Class LongestFlowPath
                     tmpoDS.Delete()
                 Else
                     strError = "Delete TempPoint from " & longestFlowpathApLayer.TargetLocation & " and try again!"
+                    Throw New System.ApplicationException(strError)
                 End If
             End If
             m_mousecursor.SetCursor(2)
@@ -582,9 +583,11 @@ Public Class LongestFlowPath
                                 pPoint = pCurve.ToPoint
 
                                 'enter FromPoint Elevation
+                                lFromElevAP = Double.NaN
+                                lToElevAP = Double.NaN
                                 pArray = pIdentify.Identify(pPointFromID)
                                 ' MapTip holds the cell value as text. NoData leaves the elevation
-                                ' variable unchanged.
+                                ' NaN, and the path's elevations and slope are not written.
                                 If Not pArray Is Nothing Then
                                     pRasterIdentifyObj = pArray.Element(0)
                                     If pRasterIdentifyObj.MapTip <> "NoData" Then
@@ -609,9 +612,11 @@ Public Class LongestFlowPath
                                 ' elevations of 120 and 100 over a length of 2000 give (120 - 100)
                                 ' / 2000 = 0.01.
                                 flOutValue = (lFromElevAP - lToElevAP) / pCurve.Length
-                                pfeat.Value(slopeField.index) = flOutValue
-                                pfeat.Value(fromElevField.index) = lFromElevAP
-                                pfeat.Value(toElevField.index) = lToElevAP
+                                If Not (Double.IsNaN(lFromElevAP) OrElse Double.IsNaN(lToElevAP)) Then
+                                    pfeat.Value(slopeField.index) = flOutValue
+                                    pfeat.Value(fromElevField.index) = lFromElevAP
+                                    pfeat.Value(toElevField.index) = lToElevAP
+                                End If
                                 pfeat.Store()
                                 pGeometry = Nothing
                             End If

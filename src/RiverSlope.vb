@@ -253,13 +253,15 @@ Public Class RiverSlope
                 pCurve = pFeature.ShapeCopy
                 pPointLeft = pCurve.FromPoint
                 pPointRt = pCurve.ToPoint
+                dfElevUP = Double.NaN
+                dfElevDS = Double.NaN
                 'get the elevations for the left and right points to get down slope
                 pPointArr = pIdentify.Identify(pPointLeft)
                 If Not pPointArr Is Nothing Then
                     ' Only the first identify result at the point is read.
                     pRasterIdfObj = pPointArr.Element(0)
                     ' The elevation is parsed from the identify map tip text. A "NoData" cell
-                    ' leaves the elevation unassigned for this end.
+                    ' leaves the elevation of this end NaN, and the river keeps its values.
                     If pRasterIdfObj.MapTip <> "NoData" Then
                         dfElevUP = CDbl(pRasterIdfObj.MapTip)
                         dfElevUP = dfElevUP * dfConvFactor
@@ -278,10 +280,12 @@ Public Class RiverSlope
                 ' 100 down and a length of 2000 give 0.01. A zero-length curve gives Infinity or
                 ' NaN under Double division, not an exception.
                 dfSlope = (dfElevUP - dfElevDS) / pCurve.Length
-                pFeature.Value(iSlpIndex) = dfSlope
-                pFeature.Value(iElevUPIndex) = dfElevUP
-                pFeature.Value(iElevDSIndex) = dfElevDS
-                pFeature.Store()
+                If Not (Double.IsNaN(dfElevUP) OrElse Double.IsNaN(dfElevDS)) Then
+                    pFeature.Value(iSlpIndex) = dfSlope
+                    pFeature.Value(iElevUPIndex) = dfElevUP
+                    pFeature.Value(iElevDSIndex) = dfElevDS
+                    pFeature.Store()
+                End If
                 pFeature = pFeatureCursor.NextFeature
             Loop
             ApConfig.Editor.StopOperation("")

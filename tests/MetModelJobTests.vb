@@ -152,4 +152,58 @@ Public Class MetModelJobTests
         Assert.Equal(" 8 5", lines(lines.Length - 2))
     End Sub
 
+    ''' <summary>Subbasins W10 and W20, gage polygons G1 and G2, and the pieces where they overlap.</summary>
+    Private Shared Sub AddGageLayers(ByVal host As Host, ByVal folder As String, ByVal pctTo As Object)
+        AddLayer(host, folder, "Subbasin", "HydroID:Integer,Name:String", {Square(0, 0), 1, "W10"}, {Square(10, 0), 2, "W20"})
+        AddLayer(host, folder, "GagePoly", "HydroID:Integer,Name:String", {Square(0, 0, 20), 101, "G1"}, {Square(5, 0, 5), 102, "G2"})
+        AddLayer(host, folder, "IntersectPoly", "KeyFrom:Integer,KeyTo:Integer,PctTo:Double",
+                 {Square(0, 0, 3), 101, 1, 33.333}, {Square(3, 0, 3), 102, 1, pctTo}, {Square(10, 0), 101, 2, 100.0})
+        AddBasinHeader(folder)
+    End Sub
+
+    <Fact>
+    Public Sub WeightedGageWritesWeightsThatSumToOnePerSubbasin()
+        Dim host As New Host
+        Dim folder = NewFolder()
+        AddGageLayers(host, folder, 66.667)
+        Using New Dialogs(Dialogs.Click("OK"))
+            Run(host, "QuareVik.WeightedGage")
+        End Using
+        Dim met = FileLines(folder, "Layers.met")
+        Assert.Contains("   Precipitation Method: Weighted Gages", met)
+        Dim w10 = Array.IndexOf(met, "Subbasin: W10")
+        Assert.Equal({"   Gage: G1", "   Volume Weight: 0.3333", "   Temporal Distribution Weight: ", "   Gage: G2", "   Volume Weight: 0.6667"}, met.Skip(w10 + 1).Take(5))
+        Dim w20 = Array.IndexOf(met, "Subbasin: W20")
+        Assert.Equal({"   Gage: G1", "   Volume Weight: 1"}, met.Skip(w20 + 1).Take(2))
+        Assert.Equal({"Gage: G1", "Gage: G2"}, FileLines(folder, "Layers.gage").Where(Function(l) l.StartsWith("Gage:")))
+    End Sub
+
+    <Fact>
+    Public Sub WeightedGageStopsAtAPieceWithoutPctTo()
+        Dim host As New Host
+        Dim folder = NewFolder()
+        AddGageLayers(host, folder, Nothing)
+        Using dialogs As New Dialogs(Dialogs.Click("OK"))
+            Run(host, "QuareVik.WeightedGage")
+            Assert.Equal("Weighted Gage: Intersect polygon with Null value found for PctTo field. Please run the intersection and try again!", dialogs.Messages.Last())
+        End Using
+        Assert.DoesNotContain("Subbasin: W20", FileLines(folder, "Layers.met"))
+    End Sub
+
+    <Fact>
+    Public Sub BackgroundShapeFileWritesTheSubbasinsAndRiversAsShapefiles()
+        Dim host As New Host
+        Dim folder = NewFolder()
+        AddLayer(host, folder, "Subbasin", "HydroID:Integer,Name:String", {Square(0, 0), 1, "W10"})
+        AddLayer(host, folder, "River", "HydroID:Integer", {"LINESTRING(0 0, 5 5)", 7})
+        Using dialogs As New Dialogs(Dialogs.Click("OK"))
+            Run(host, "QuareVik.ExportShapeFiles")
+            Assert.Equal("Background Shape File: Subbasin and River shape files successfully created!", dialogs.Messages.Last())
+        End Using
+        Dim subbasin = NetTopologySuite.IO.Esri.Shapefile.ReadAllFeatures(IO.Path.Combine(folder, "Subbasin.shp")).Single()
+        Assert.Equal("W10", subbasin.Attributes("Name"))
+        Assert.Equal(100.0, subbasin.Geometry.Area, 6)
+        Assert.True(IO.File.Exists(IO.Path.Combine(folder, "River.shp")))
+    End Sub
+
 End Class

@@ -43,6 +43,39 @@ Public Module TestData
         Return layer
     End Function
 
+    ''' <summary>A standalone table of the map: fields as for AddLayer, rows of values.</summary>
+    Public Function AddTable(ByVal host As Host, ByVal folder As String, ByVal name As String, ByVal fields As String, ParamArray rows As Object()()) As ITable
+        Dim table = Workspace.Open(folder).CreateTable(name)
+        Dim names = fields.Split(","c)
+        For Each f In names
+            table.AddField(New Field(f.Split(":"c)(0), [Enum].Parse(GetType(esriFieldType), "esriFieldType" & f.Split(":"c)(1))))
+        Next
+        For Each cells In rows
+            Dim row = table.CreateRow()
+            For i = 0 To names.Length - 1
+                row.Value(i + 1) = If(cells(i), DBNull.Value)
+            Next
+            row.Store()
+        Next
+        CType(host.Map, Map).AddStandaloneTable(New StandaloneTable(table))
+        Return table
+    End Function
+
+    ''' <summary>A projected coordinate system in meters (UTM zone 15N), the content of a .prj file.</summary>
+    Public Const Utm As String = "PROJCS[""NAD_1983_UTM_Zone_15N"",GEOGCS[""GCS_North_American_1983"",DATUM[""D_North_American_1983"",SPHEROID[""GRS_1980"",6378137.0,298.257222101]],PRIMEM[""Greenwich"",0.0],UNIT[""Degree"",0.0174532925199433]],PROJECTION[""Transverse_Mercator""],PARAMETER[""False_Easting"",500000.0],PARAMETER[""False_Northing"",0.0],PARAMETER[""Central_Meridian"",-93.0],PARAMETER[""Scale_Factor"",0.9996],PARAMETER[""Latitude_Of_Origin"",0.0],UNIT[""Meter"",1.0]]"
+
+    ''' <summary>
+    ''' A grid added through Add Data: an ESRI ASCII file name.asc, lower left corner at 0 0, rows of
+    ''' values from the top ("1 2 -9999", -9999 for NoData), with a .prj when one is given.
+    ''' </summary>
+    Public Sub AddGrid(ByVal host As Host, ByVal folder As String, ByVal name As String, ByVal cellSize As Double, ByVal rows As String(), Optional ByVal prj As String = Utm)
+        Dim path = IO.Path.Combine(folder, name & ".asc")
+        IO.File.WriteAllLines(path, {"ncols " & rows(0).Split(" "c).Length, "nrows " & rows.Length, "xllcorner 0", "yllcorner 0",
+                                     "cellsize " & cellSize.ToString(Globalization.CultureInfo.InvariantCulture), "NODATA_value -9999"}.Concat(rows))
+        If prj IsNot Nothing Then IO.File.WriteAllText(IO.Path.ChangeExtension(path, ".prj"), prj)
+        host.AddData(path)
+    End Sub
+
     ''' <summary>The values of a field, in OID order.</summary>
     Public Function Values(ByVal layer As IFeatureLayer, ByVal field As String) As Object()
         Dim fc = layer.FeatureClass

@@ -4,6 +4,7 @@ Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.Geodatabase
 Imports ESRI.ArcGIS.Geometry
 Imports ESRI.ArcGIS.GeoAnalyst
+Imports ESRI.ArcGIS.DataSourcesRaster
 
 Namespace ESRI.APWR.ApHydro
 
@@ -18,25 +19,63 @@ Namespace ESRI.APWR.ApHydro
         ''' default. msg is "" on success, the error text on failure.
         ''' </summary>
         Public Shared Function SetNewDefaultEnvironment(ByVal ras As IGeoDataset, ByRef msg As String) As IRasterAnalysisEnvironment
-            Throw New NotImplementedException()
+            Try
+                msg = ""
+                Return New ApFramework9.ApUtilsGen().SetAnalysisEnvironment(ras, Nothing)
+            Catch ex As Exception
+                msg = ex.Message
+                Return Nothing
+            End Try
         End Function
 
         ''' <summary>The mean cell size of the raster. msg is "" on success.</summary>
         Public Shared Function GetMeanCellSize(ByVal raster As IRaster, ByRef msg As String) As Double
-            Throw New NotImplementedException()
+            Try
+                msg = ""
+                Return CType(raster, IRasterProps).MeanCellSize.X
+            Catch ex As Exception
+                msg = ex.Message
+                Return 0
+            End Try
         End Function
 
         ''' <summary>The value of the raster layer's cell under pt. msg is "" on success.</summary>
         Public Shared Function GetCellValue(ByVal pt As IPoint, ByVal rasterLayer As IRasterLayer, ByRef msg As String) As Double
-            Throw New NotImplementedException()
+            Dim v As Double = CType(rasterLayer.Raster, Raster).ValueAt(pt)
+            msg = If(Double.IsNaN(v), "No data at " & pt.X & ", " & pt.Y & " in " & rasterLayer.Name & ".", "")
+            Return If(Double.IsNaN(v), 0, v)
         End Function
 
         ''' <summary>
-        ''' Zonal statistics of the grid at valueRasterFullPath over the zones fc/zoneField, written to
-        ''' the table outTablePath (zone column VALUE, one column per statistic). errorMsg is "" on success.
+        ''' Zonal statistics of the grid at valueRasterFullPath ("folder\name") over the zones fc/zoneField,
+        ''' NoData cells left out, written to the table outTablePath ("folder\name"): VALUE (the zone)
+        ''' and the statistics COUNT, AREA, MIN, MAX, RANGE, MEAN, STD, SUM. errorMsg is "" on success.
+        ''' flag is not used.
         ''' </summary>
         Public Shared Function ZonalStatsAsTableGP(ByVal fc As IFeatureClass, ByVal zoneField As String, ByVal valueRasterFullPath As String, ByVal outTablePath As String, ByRef errorMsg As String, ByVal flag As Boolean) As ITable
-            Throw New NotImplementedException()
+            errorMsg = ""
+            Try
+                Dim name As String = Nothing
+                Dim grid As RasterDataset = TryCast(PathWorkspace(valueRasterFullPath, name).OpenDataset(name), RasterDataset)
+                If grid Is Nothing Then
+                    errorMsg = "ERROR 000865: Input value raster: " & valueRasterFullPath & " does not exist."
+                    Return Nothing
+                End If
+                Dim zones As New FeatureClassDescriptorClass
+                zones.Create(fc, Nothing, zoneField)
+                Dim ws As Workspace = PathWorkspace(outTablePath, name)
+                Return ESRI.ArcGIS.SpatialAnalyst.RasterZonalOpClass.ZonalStatisticsTable(zones, grid, True, ws, name)
+            Catch ex As Exception
+                errorMsg = ex.Message
+                Return Nothing
+            End Try
+        End Function
+
+        ''' <summary>The workspace of the folder of a path "folder\name", and the name.</summary>
+        Private Shared Function PathWorkspace(ByVal path As String, ByRef name As String) As Workspace
+            Dim local As String = path.Replace("\"c, IO.Path.DirectorySeparatorChar).TrimEnd(IO.Path.DirectorySeparatorChar)
+            name = IO.Path.GetFileName(local)
+            Return Workspace.Open(IO.Path.GetDirectoryName(local))
         End Function
 
     End Class
@@ -120,6 +159,10 @@ Namespace ESRI.APWR.ApHydro
         Public Function FindField(ByVal Name As String) As Integer Implements IClass.FindField
             Return m_fields.FindIndex(Function(f) String.Equals(f.Name, Name, StringComparison.OrdinalIgnoreCase))
         End Function
+
+        Public Sub AddField(ByVal Field As IField) Implements IClass.AddField
+            Throw New NotSupportedException("Fields cannot be added to a joined table.")
+        End Sub
 
         Public Function CreateRow() As IRow Implements ITable.CreateRow
             Throw New NotSupportedException("Rows cannot be added to a joined table.")

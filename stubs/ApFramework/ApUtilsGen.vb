@@ -8,6 +8,7 @@ Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.Geodatabase
 Imports ESRI.ArcGIS.Geometry
 Imports ESRI.ArcGIS.GeoAnalyst
+Imports ESRI.ArcGIS.DataSourcesRaster
 
 Namespace ApFramework9
 
@@ -27,22 +28,31 @@ Namespace ApFramework9
 
         ''' <summary>Adds the raster to the focus map as a layer named name.</summary>
         Public Sub AddRasterLayer(ByVal app As IApplication, ByVal raster As Object, ByVal name As String, ByVal visible As Boolean, ByVal refresh As Boolean)
-            Throw New NotImplementedException()
+            Dim layer As IRasterLayer = New RasterLayer
+            layer.CreateFromRaster(CType(raster, IRaster))
+            layer.Name = name
+            CType(app.Document, IMxDocument).FocusMap.AddLayer(layer)
         End Sub
 
         ''' <summary>Makes (and sets as default) a raster analysis environment from the raster, with the extent given or the raster's.</summary>
         Public Function SetAnalysisEnvironment(ByVal ras As IGeoDataset, ByVal extent As IEnvelope) As IRasterAnalysisEnvironment
-            Throw New NotImplementedException()
+            Dim env As IRasterAnalysisEnvironment = New RasterAnalysis
+            env.SetCellSize(esriRasterEnvSettingEnum.esriRasterEnvValue, ras)
+            env.SetExtent(esriRasterEnvSettingEnum.esriRasterEnvValue, If(extent, ras.Extent), ras)
+            Dim ds As IDataset = CType(ras, IRaster2).RasterDataset
+            If ds IsNot Nothing Then env.OutWorkspace = ds.Workspace
+            env.SetAsNewDefaultEnvironment()
+            Return env
         End Function
 
         ''' <summary>Opens the raster workspace (folder) at path.</summary>
         Public Function OpenRasterWorkspace(ByVal path As String) As IWorkspace
-            Throw New NotImplementedException()
+            Return GdbAccess.OpenWorkspace(path)
         End Function
 
         ''' <summary>Opens the grid name in folder path, or Nothing when it does not exist.</summary>
         Public Function OpenRasterDataset(ByVal name As String, ByVal path As String, ByVal x As Object) As Object
-            Throw New NotImplementedException()
+            Return TryCast(GdbAccess.OpenDataset(GdbAccess.OpenWorkspace(path), name), IRasterDataset)
         End Function
 
         ''' <summary>Opens the feature class name in the workspace, or Nothing when it does not exist.</summary>

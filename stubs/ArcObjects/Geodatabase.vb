@@ -1,6 +1,7 @@
 ' Stand-in for ArcObjects: the in-memory geodatabase (ESRI.ArcGIS.Geodatabase): workspaces keyed by
 ' folder path, feature classes, tables, fields, coded-value domains, rows, cursors, query and spatial
-' filters, selection sets; and (ESRI.ArcGIS.DataSourcesFile) the loading of shapefiles and dBASE tables.
+' filters, selection sets, relationship classes in memory; and (ESRI.ArcGIS.DataSourcesFile) the
+' loading of shapefiles and dBASE tables.
 Imports System.Globalization
 Imports System.Text.RegularExpressions
 Imports ESRI.ArcGIS.Carto
@@ -151,8 +152,8 @@ Namespace ESRI.ArcGIS.Geodatabase
             m_fields.Add(New Field("OBJECTID", esriFieldType.esriFieldTypeOID))
         End Sub
 
-        ''' <summary>Stand-in only: adds a field; existing rows get a null value in it.</summary>
-        Public Sub AddField(ByVal field As IField)
+        ''' <summary>Adds a field; existing rows get a null value in it.</summary>
+        Public Sub AddField(ByVal field As IField) Implements IClass.AddField
             If FindField(field.Name) >= 0 Then Throw New ArgumentException("The field " & field.Name & " already exists in " & m_name & ".")
             m_fields.Add(field)
             For Each key In m_rows.Keys.ToList()
@@ -611,8 +612,8 @@ Namespace ESRI.ArcGIS.Geodatabase
     Public Class Field
         Implements IField
 
-        Private ReadOnly m_name As String
-        Private ReadOnly m_type As esriFieldType
+        Protected m_name As String
+        Protected m_type As esriFieldType
 
         ''' <summary>Stand-in only: a new field of a name and type, to add with AddField.</summary>
         Public Sub New(ByVal name As String, ByVal type As esriFieldType)
@@ -659,6 +660,36 @@ Namespace ESRI.ArcGIS.Geodatabase
                 Case Else : Return value
             End Select
         End Function
+
+    End Class
+
+    ''' <summary>A new field, a text field until its name, type and length are set through IFieldEdit.</summary>
+    Public Class FieldClass
+        Inherits Field
+        Implements IFieldEdit
+
+        Public Sub New()
+            MyBase.New("", esriFieldType.esriFieldTypeString)
+        End Sub
+
+        Public WriteOnly Property Name_2 As String Implements IFieldEdit.Name_2
+            Set(ByVal value As String)
+                m_name = value
+                AliasName = value
+            End Set
+        End Property
+
+        Public WriteOnly Property Type_2 As esriFieldType Implements IFieldEdit.Type_2
+            Set(ByVal value As esriFieldType)
+                m_type = value
+            End Set
+        End Property
+
+        Public WriteOnly Property Length_2 As Integer Implements IFieldEdit.Length_2
+            Set(ByVal value As Integer)
+                Length = value
+            End Set
+        End Property
 
     End Class
 

@@ -361,7 +361,7 @@ Namespace ESRI.ArcGIS.Geometry
 
     Public Class Polyline
         Inherits CurveBase
-        Implements IPolyline
+        Implements IPolyline, IPointCollection
 
         Public Sub New()
             m_nts = NtsGeometry.Factory.CreateMultiLineString(New NG.LineString() {})
@@ -369,6 +369,18 @@ Namespace ESRI.ArcGIS.Geometry
 
         Public Sub New(ByVal g As NG.Geometry)
             m_nts = g
+        End Sub
+
+        ''' <summary>Adds a vertex at the end of the line (of its last part).</summary>
+        Public Sub AddPoint(ByVal inPoint As IPoint, Optional ByRef before As Object = Nothing, Optional ByRef after As Object = Nothing) Implements IPointCollection.AddPoint
+            Dim coords As New List(Of NG.Coordinate)
+            If m_nts.NumGeometries > 0 Then coords.AddRange(m_nts.GetGeometryN(m_nts.NumGeometries - 1).Coordinates)
+            ' A line of one point is kept as that point twice; the second point replaces the copy.
+            If m_nts.Length = 0 AndAlso coords.Count > 1 Then coords.RemoveRange(1, coords.Count - 1)
+            coords.Add(New NG.Coordinate(inPoint.X, inPoint.Y))
+            If coords.Count < 2 Then coords.Add(coords(0))
+            m_nts = NtsGeometry.Factory.CreateLineString(coords.ToArray())
+            If SpatialReference Is Nothing Then SpatialReference = CType(inPoint, GeometryBase).SpatialReference
         End Sub
 
     End Class
@@ -467,6 +479,8 @@ Namespace ESRI.ArcGIS.Geometry
         Implements ISpatialReference
 
         Private ReadOnly m_cs As CoordinateSystem
+        ''' <summary>The text read by FromWkt (ProjNET writes PROJCS text that it cannot read back).</summary>
+        Private m_wkt As String
 
         Protected Sub New(ByVal cs As CoordinateSystem)
             m_cs = cs
@@ -475,9 +489,16 @@ Namespace ESRI.ArcGIS.Geometry
         ''' <summary>Stand-in only: the coordinate system of a WKT text (the content of a .prj file).</summary>
         Public Shared Function FromWkt(ByVal wkt As String) As ISpatialReference
             Dim cs As CoordinateSystem = CType(New CoordinateSystemFactory().CreateFromWkt(wkt), CoordinateSystem)
-            If TypeOf cs Is ProjNet.CoordinateSystems.ProjectedCoordinateSystem Then Return New ProjectedCoordinateSystem(CType(cs, ProjNet.CoordinateSystems.ProjectedCoordinateSystem))
-            If TypeOf cs Is ProjNet.CoordinateSystems.GeographicCoordinateSystem Then Return New GeographicCoordinateSystem(CType(cs, ProjNet.CoordinateSystems.GeographicCoordinateSystem))
-            Throw New ArgumentException("Not a projected or geographic coordinate system: " & wkt)
+            Dim sr As SpatialReference
+            If TypeOf cs Is ProjNet.CoordinateSystems.ProjectedCoordinateSystem Then
+                sr = New ProjectedCoordinateSystem(CType(cs, ProjNet.CoordinateSystems.ProjectedCoordinateSystem))
+            ElseIf TypeOf cs Is ProjNet.CoordinateSystems.GeographicCoordinateSystem Then
+                sr = New GeographicCoordinateSystem(CType(cs, ProjNet.CoordinateSystems.GeographicCoordinateSystem))
+            Else
+                Throw New ArgumentException("Not a projected or geographic coordinate system: " & wkt)
+            End If
+            sr.m_wkt = wkt
+            Return sr
         End Function
 
         ''' <summary>The ProjNET coordinate system.</summary>
@@ -487,9 +508,10 @@ Namespace ESRI.ArcGIS.Geometry
             End Get
         End Property
 
-        ''' <summary>The WKT text of the coordinate system.</summary>
+        ''' <summary>The WKT text of the coordinate system: the text it was read from, if any.</summary>
         Public ReadOnly Property Wkt As String
             Get
+                If m_wkt IsNot Nothing Then Return m_wkt
                 Return m_cs.WKT
             End Get
         End Property

@@ -52,6 +52,7 @@ Namespace ESRI.ArcGIS.Geoprocessing
                     Case "weightedaverage_archydro" : WeightedAverage(args)
                     Case "createthiessenpolygons_archydro" : CreateThiessenPolygons(args)
                     Case "featureclasstoshapefile_conversion" : FeatureClassToShapefile(args)
+                    Case "terrainpreprocessing_hydro" : TerrainModel.Run(args, result)
                     Case Else : Throw New ArgumentException("ERROR 000816: The tool " & Name & " is not valid.")
                 End Select
                 result.AddMessage(0, "Succeeded.")

@@ -61,6 +61,27 @@ Namespace ESRI.ArcGIS.Framework
 
     End Class
 
+    ''' <summary>AppRef: the running application; each member is the current application's.</summary>
+    Public Class AppRefClass
+        Implements IApplication
+
+        Public ReadOnly Property Document As IDocument Implements IApplication.Document
+            Get
+                Return Application.Current.Document
+            End Get
+        End Property
+
+        Public Function FindExtensionByCLSID(ByVal extensionCLSID As UID) As IExtension Implements IApplication.FindExtensionByCLSID
+            Return Application.Current.FindExtensionByCLSID(extensionCLSID)
+        End Function
+
+        Public ReadOnly Property StatusBar As IStatusBar Implements IApplication.StatusBar
+            Get
+                Return Application.Current.StatusBar
+            End Get
+        End Property
+    End Class
+
     Public Class StatusBar
         Implements IStatusBar
 
@@ -165,8 +186,26 @@ Namespace ESRI.ArcGIS.ArcMapUI
 
         Private ReadOnly m_commandBars As New CommandBars
 
-        Public Property FocusMap As IMap = New Map Implements IMxDocument.FocusMap
+        Private m_focusMap As IMap = New Map
         Public Property PageLayout As IPageLayout = New PageLayout Implements IMxDocument.PageLayout
+
+        ''' <summary>The map in focus; another map raises MapsChanged, then the layout's FocusMapChanged.</summary>
+        Public Property FocusMap As IMap Implements IMxDocument.FocusMap
+            Get
+                Return m_focusMap
+            End Get
+            Set(ByVal value As IMap)
+                If value Is m_focusMap Then Return
+                m_focusMap = value
+                RaiseEvent MapsChanged()
+                If TypeOf PageLayout Is PageLayout Then CType(PageLayout, PageLayout).OnFocusMapChanged()
+            End Set
+        End Property
+
+        ''' <summary>Stand-in only: ArcMap's File > New (opened False) or File > Open (True) is done; raises NewDocument or OpenDocument.</summary>
+        Public Sub DocumentStarted(ByVal opened As Boolean)
+            If opened Then RaiseEvent OpenDocument() Else RaiseEvent NewDocument()
+        End Sub
 
         ''' <summary>The table of contents is the host's to draw; nothing to do here.</summary>
         Public Sub UpdateContents() Implements IMxDocument.UpdateContents
@@ -197,9 +236,31 @@ Namespace ESRI.ArcGIS.Carto
 
         Public Property Name As String = "Layers" Implements IMap.Name
 
-        ''' <summary>Puts the layer on top.</summary>
+        ''' <summary>The coordinate system set, else that of the first layer added that has one.</summary>
+        Public Property SpatialReference As ISpatialReference Implements IMap.SpatialReference
+            Get
+                If m_spatialReference IsNot Nothing Then Return m_spatialReference
+                For i As Integer = m_layers.Count - 1 To 0 Step -1
+                    Dim geo As IGeoDataset = If(TypeOf m_layers(i) Is IRasterLayer, TryCast(CType(m_layers(i), IRasterLayer).Raster, IGeoDataset), TryCast(TryCast(m_layers(i), IFeatureLayer)?.FeatureClass, IGeoDataset))
+                    If geo IsNot Nothing AndAlso geo.SpatialReference IsNot Nothing Then Return geo.SpatialReference
+                Next
+                Return Nothing
+            End Get
+            Set(ByVal value As ISpatialReference)
+                m_spatialReference = value
+            End Set
+        End Property
+        Private m_spatialReference As ISpatialReference
+
+        ''' <summary>Puts the layer on top; a feature layer tells this map when its selection changes.</summary>
         Public Sub AddLayer(ByVal Layer As ILayer) Implements IMap.AddLayer
             m_layers.Insert(0, Layer)
+            If TypeOf Layer Is FeatureLayer Then CType(Layer, FeatureLayer).Map = Me
+        End Sub
+
+        ''' <summary>Raises SelectionChanged: the selection of a layer of this map was replaced.</summary>
+        Friend Sub OnSelectionChanged()
+            RaiseEvent SelectionChanged()
         End Sub
 
         ''' <summary>Stand-in only (ArcObjects' IMap.DeleteLayer): takes a layer off the map.</summary>
@@ -246,6 +307,7 @@ Namespace ESRI.ArcGIS.Carto
         ''' <summary>Takes off the map the layers and tables of a dataset that was deleted.</summary>
         Friend Sub RemoveDataset(ByVal dataset As IDataset)
             m_layers.RemoveAll(Function(l) TypeOf l Is IFeatureLayer AndAlso CType(l, IFeatureLayer).FeatureClass Is dataset)
+            m_layers.RemoveAll(Function(l) TypeOf l Is IRasterLayer AndAlso TryCast(CType(l, IRasterLayer).Raster, ESRI.ArcGIS.DataSourcesRaster.Raster)?.Dataset Is dataset)
             m_tables.RemoveAll(Function(t) t.Table Is dataset)
         End Sub
 
@@ -260,6 +322,12 @@ Namespace ESRI.ArcGIS.Carto
 
     Public Class PageLayout
         Implements IPageLayout, IActiveViewEvents_Event
+
+        ''' <summary>Raises FocusMapChanged: the document's focus map is another map.</summary>
+        Friend Sub OnFocusMapChanged()
+            RaiseEvent FocusMapChanged()
+        End Sub
+
         Public Event FocusMapChanged As IActiveViewEvents_FocusMapChangedEventHandler Implements IActiveViewEvents_Event.FocusMapChanged
         Public Event SelectionChanged As IActiveViewEvents_SelectionChangedEventHandler Implements IActiveViewEvents_Event.SelectionChanged
     End Class
@@ -271,6 +339,9 @@ Namespace ESRI.ArcGIS.Carto
         Private m_name As String
         Private m_featureClass As IFeatureClass
         Private m_selection As ISelectionSet
+
+        ''' <summary>The map the layer was added to, told of selection changes.</summary>
+        Friend Map As Map
 
         Public Property Name As String Implements ILayer.Name
             Get
@@ -300,6 +371,7 @@ Namespace ESRI.ArcGIS.Carto
             End Get
             Set(ByVal value As ISelectionSet)
                 m_selection = value
+                If Map IsNot Nothing Then Map.OnSelectionChanged()
             End Set
         End Property
 
@@ -335,55 +407,6 @@ Namespace ESRI.ArcGIS.Carto
             End Get
         End Property
 
-    End Class
-
-    Public Class RasterLayerClass
-        Implements RasterLayer, IIdentify, IDataset
-        Public Property LayerName As String Implements ILayer.Name
-        Public Sub CreateFromRaster(ByVal raster As IRaster) Implements IRasterLayer.CreateFromRaster
-            Throw New NotImplementedException()
-        End Sub
-        Public ReadOnly Property Raster As IRaster Implements IRasterLayer.Raster
-            Get
-                Throw New NotImplementedException()
-            End Get
-        End Property
-        Public Function Identify(ByVal pGeom As IGeometry) As IArray Implements IIdentify.Identify
-            Throw New NotImplementedException()
-        End Function
-        Public Property BrowseName As String Implements IDataset.BrowseName
-            Get
-                Throw New NotImplementedException()
-            End Get
-            Set(ByVal value As String)
-                Throw New NotImplementedException()
-            End Set
-        End Property
-        Public Function CanDelete() As Boolean Implements IDataset.CanDelete
-            Throw New NotImplementedException()
-        End Function
-        Public Sub Delete() Implements IDataset.Delete
-            Throw New NotImplementedException()
-        End Sub
-        Public ReadOnly Property Name As String Implements IDataset.Name
-            Get
-                Throw New NotImplementedException()
-            End Get
-        End Property
-        Public ReadOnly Property Workspace As IWorkspace Implements IDataset.Workspace
-            Get
-                Throw New NotImplementedException()
-            End Get
-        End Property
-    End Class
-
-    Public Class RasterIdentifyObj
-        Implements IRasterIdentifyObj
-        Public ReadOnly Property MapTip As String Implements IRasterIdentifyObj.MapTip
-            Get
-                Throw New NotImplementedException()
-            End Get
-        End Property
     End Class
 
     ''' <summary>Nobody cancels: Continue is always True.</summary>

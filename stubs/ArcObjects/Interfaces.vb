@@ -133,6 +133,7 @@ Namespace ESRI.ArcGIS.Carto
         ReadOnly Property Layer(ByVal Index As Integer) As ILayer
         ReadOnly Property LayerCount As Integer
         Property Name As String
+        Property SpatialReference As ISpatialReference
     End Interface
 
     Public Interface IRasterIdentifyObj
@@ -218,6 +219,13 @@ Namespace ESRI.ArcGIS.Geodatabase
         ReadOnly Property Editable As Boolean
         ReadOnly Property Name As String
         ReadOnly Property Type As esriFieldType
+    End Interface
+
+    Public Interface IFieldEdit
+        Inherits IField
+        WriteOnly Property Name_2 As String
+        WriteOnly Property Type_2 As esriFieldType
+        WriteOnly Property Length_2 As Integer
     End Interface
 
     Public Interface IFields
@@ -345,6 +353,7 @@ Namespace ESRI.ArcGIS.Geodatabase
     End Interface
 
     Public Interface IClass
+        Sub AddField(ByVal Field As IField)
         Function FindField(ByVal Name As String) As Integer
         ReadOnly Property Fields As IFields
     End Interface
@@ -629,6 +638,10 @@ Namespace ESRI.ArcGIS.DataSourcesRaster
         ReadOnly Property MeanCellSize As IPnt
     End Interface
 
+    Public Interface IRaster2
+        ReadOnly Property RasterDataset As IRasterDataset
+    End Interface
+
 End Namespace
 
 Namespace ESRI.ArcGIS.Geoprocessing
@@ -678,6 +691,7 @@ Namespace ESRI.ArcGIS.SpatialAnalyst
     End Interface
 
     Public Interface IExtractionOp
+        Function Polygon(ByVal inRaster As IGeoDataset, ByVal inPolygon As IPolygon, ByVal selectInside As Boolean) As IGeoDataset
     End Interface
 
     Public Interface IHydrologyOp
@@ -695,6 +709,7 @@ Namespace ESRI.ArcGIS.SpatialAnalyst
 
     Public Interface IZonalOp
         Function ZonalStatistics(ByVal zoneDataset As IGeoDataset, ByVal valueRaster As IGeoDataset, ByVal statisticsType As esriGeoAnalysisStatisticsEnum, ByVal ignoreNoData As Boolean) As IGeoDataset
+        Function ZonalStatisticsAsTable(ByVal zoneDataset As IGeoDataset, ByVal valueRaster As IGeoDataset, ByVal ignoreNoData As Boolean) As ITable
     End Interface
 
     <ComImport(), Guid("520bb0b3-fec8-5cc9-af3b-30cace9e5c28"), CoClass(GetType(RasterConditionalOpClass))>
@@ -749,12 +764,18 @@ Namespace ESRI.ArcGIS.GeoAnalyst
         Property OutWorkspace As IWorkspace
         Sub Reset()
         Sub SetAsNewDefaultEnvironment()
+        Sub SetCellSize(ByVal envType As esriRasterEnvSettingEnum, Optional ByRef cellSizeProvider As Object = Nothing)
         Sub SetExtent(ByVal envType As esriRasterEnvSettingEnum, Optional ByRef extentProvider As Object = Nothing, Optional ByRef snapRasterData As Object = Nothing)
     End Interface
 
     Public Interface IRasterConvertHelper
         Function ToRaster1(ByVal pIn1 As IGeoDataset, ByVal rasterFormat As String, ByVal rasterEnv As IRasterAnalysisEnvironment) As IRaster
         Function ToShapefile(ByVal inputRaster As IGeoDataset, ByVal geomType As esriGeometryType, ByVal environment As IRasterAnalysisEnvironment) As IFeatureClass
+    End Interface
+
+    <ComImport(), Guid("5d0c7cd4-8a1e-5b63-9d2e-41c6f0e7a911"), CoClass(GetType(RasterAnalysisClass))>
+    Public Interface RasterAnalysis
+        Inherits IRasterAnalysisEnvironment
     End Interface
 
     <ComImport(), Guid("a26b0204-f292-5549-ac05-9d3dcbd3eef3"), CoClass(GetType(RasterConversionOpClass))>
@@ -768,6 +789,8 @@ Namespace ESRI.ArcGIS.GeoAnalyst
     End Interface
 
     Public Enum esriGeoAnalysisStatisticsEnum
+        esriGeoAnalysisStatsMaximum = 2
+        esriGeoAnalysisStatsMinimum = 4
         esriGeoAnalysisStatsMinority = 6
     End Enum
 
