@@ -22,7 +22,8 @@ Public Class MainForm
 
     Private ReadOnly m_host As Host
     Private ReadOnly m_layers As New ListBox With {.Dock = DockStyle.Left, .Width = 220}
-    Private ReadOnly m_table As New DataGridView With {.Dock = DockStyle.Fill, .ReadOnly = True, .AllowUserToAddRows = False}
+    Private ReadOnly m_table As New DataGridView With {.Dock = DockStyle.Fill, .ReadOnly = True, .AllowUserToAddRows = False, .SelectionMode = DataGridViewSelectionMode.FullRowSelect}
+    Private m_showing As Boolean
 
     Public Sub New(ByVal host As Host)
         m_host = host
@@ -59,7 +60,9 @@ Public Class MainForm
         Controls.Add(customize)
         MainMenuStrip = customize
         AddHandler m_layers.SelectedIndexChanged, Sub() ShowTable()
+        AddHandler Shown, Sub() ShowLayers()
         AddHandler Activated, Sub() ShowLayers()
+        AddHandler m_table.SelectionChanged, Sub() SelectFeatures()
     End Sub
 
     Private Sub AddMenuItems(ByVal items As ToolStripItemCollection, ByVal entries As List(Of Host.Entry))
@@ -122,23 +125,53 @@ Public Class MainForm
         Return windows
     End Function
 
-    ''' <summary>The map's layers, top first.</summary>
+    ''' <summary>The map's layers, top first, then its standalone tables.</summary>
     Private Sub ShowLayers()
         Dim chosen = m_layers.SelectedIndex
         m_layers.Items.Clear()
-        Dim map = m_host.Map
+        Dim map = CType(m_host.Map, ESRI.ArcGIS.Carto.Map)
         For i As Integer = 0 To map.LayerCount - 1
-            m_layers.Items.Add(map.Layer(i).Name)
+            m_layers.Items.Add(New LayerItem With {.Layer = map.Layer(i)})
+        Next
+        For i As Integer = 0 To map.StandaloneTableCount - 1
+            m_layers.Items.Add(New LayerItem With {.Layer = map.StandaloneTable(i)})
         Next
         If chosen >= 0 AndAlso chosen < m_layers.Items.Count Then m_layers.SelectedIndex = chosen
         ShowTable()
     End Sub
 
+    Private Class LayerItem
+        Public Layer As ESRI.ArcGIS.Carto.ILayer
+        Public Overrides Function ToString() As String
+            Return Layer.Name
+        End Function
+    End Class
+
     ''' <summary>The attribute table of the chosen layer; its selected rows are the layer's selection.</summary>
     Private Sub ShowTable()
+        m_showing = True
         m_table.DataSource = Nothing
-        If m_layers.SelectedIndex < 0 Then Return
-        m_table.DataSource = m_host.Table(m_host.Map.Layer(m_layers.SelectedIndex))
+        If m_layers.SelectedIndex >= 0 Then
+            Dim layer = CType(m_layers.SelectedItem, LayerItem).Layer
+            m_table.DataSource = m_host.Table(layer)
+            m_table.ClearSelection()
+            If TypeOf layer Is ESRI.ArcGIS.Carto.IFeatureSelection Then
+                Dim selected = CType(CType(layer, ESRI.ArcGIS.Carto.IFeatureSelection).SelectionSet, ESRI.ArcGIS.Geodatabase.SelectionSet).IDs
+                For Each row As DataGridViewRow In m_table.Rows
+                    row.Selected = selected.Contains(CInt(row.Cells(0).Value))
+                Next
+            End If
+        End If
+        m_showing = False
+    End Sub
+
+    ''' <summary>Selecting rows in the table selects those features of the layer.</summary>
+    Private Sub SelectFeatures()
+        If m_showing OrElse m_layers.SelectedIndex < 0 Then Return
+        Dim layer = TryCast(CType(m_layers.SelectedItem, LayerItem).Layer, ESRI.ArcGIS.Carto.IFeatureLayer)
+        If layer Is Nothing Then Return
+        Dim oids = m_table.SelectedRows.Cast(Of DataGridViewRow).Select(Function(r) CInt(r.Cells(0).Value))
+        CType(layer, ESRI.ArcGIS.Carto.IFeatureSelection).SelectionSet = New ESRI.ArcGIS.Geodatabase.SelectionSet(layer.FeatureClass, oids)
     End Sub
 
 End Class

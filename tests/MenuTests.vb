@@ -9,6 +9,8 @@ Public Class MenuTests
         Dim items = host.BuildItems(project)
         Assert.Equal({"Basin Processing", "Basin Characteristics", "Hydrologic Parameters", "HMS", "Utility"},
                      items.Where(Function(e) e.Menu IsNot Nothing).Select(Function(e) e.Caption).ToArray())
+        Assert.Equal({"River Slope", "Basin Slope", "Longest Flow Path", "Basin Centroid", "Centroid Elevation", "Centroidal Flow Path"},
+                     items.Single(Function(e) e.Caption = "Basin Characteristics").Items.Select(Function(e) e.Caption).ToArray())
         ' The HMS menu holds its legend sub-menu; IDs that no class has are left out.
         Dim hms = items.Single(Function(e) e.Caption = "HMS")
         Assert.Contains(hms.Items, Function(e) e.ID = "QuareVik.MenuHMSLegend" AndAlso e.Menu IsNot Nothing)
