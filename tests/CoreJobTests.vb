@@ -100,14 +100,14 @@ Public Class CoreJobTests
                           Sub(f)
                               Dim loss = Dialogs.Find(Of ComboBox)(f, Function(c) c.Name = "cboLoss")
                               listed = loss.Items.Cast(Of Object).Select(Function(o) o.ToString()).ToArray()
-                              loss.SelectedItem = "SCS Curve Number"
+                              loss.SelectedItem = "SCS"
                               Dialogs.Find(Of ComboBox)(f, Function(c) c.Name = "cboRoute").SelectedItem = "Lag"
                               Dialogs.Click("OK")(f)
                           End Sub)
             Run(host, "QuareVik.StandardHMSProcess")
         End Using
         Assert.Contains("[Current Method]", listed)
-        Assert.Contains("Initial and Constant", listed)
+        Assert.Contains("Initial+Constant", listed)
         Assert.Equal({DBNull.Value, CObj("2")}, Values(subbasins, "LossMet"))
         Assert.Equal({DBNull.Value, CObj(0.0)}, Values(subbasins, "PctImp"))
         Assert.Equal({DBNull.Value, DBNull.Value}, Values(subbasins, "TransMet"))

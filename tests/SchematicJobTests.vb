@@ -60,7 +60,7 @@ Public Class SchematicJobTests
         RunSchematic(host)
         Using New Dialogs(Dialogs.Click("OK"),
                           Sub(f)
-                              Dialogs.Find(Of ComboBox)(f, Function(c) c.Name = "cboLoss").SelectedItem = "SCS Curve Number"
+                              Dialogs.Find(Of ComboBox)(f, Function(c) c.Name = "cboLoss").SelectedItem = "SCS"
                               Dialogs.Find(Of ComboBox)(f, Function(c) c.Name = "cboRoute").SelectedItem = "Lag"
                               Dialogs.Click("OK")(f)
                           End Sub)
@@ -75,7 +75,7 @@ Public Class SchematicJobTests
         Assert.StartsWith("Basin: Layers" & nl & "     Unit System: Metric" & nl & "End:" & nl, text)
         For Each subbasin In {"W10 J3", "W20 J3", "W30 Outlet4"}
             Assert.Contains(nl & "Subbasin: " & subbasin.Split(" "c)(0) & nl & "     Area: 0.0001" & nl & "     Downstream: " & subbasin.Split(" "c)(1) & nl &
-                            nl & "     LossRate: SCS Curve Number" & nl & "End:" & nl, text)
+                            nl & "     LossRate: SCS" & nl & "End:" & nl, text)
         Next
         Assert.Contains(nl & "Reach: R30" & nl & "     Downstream: Outlet4" & nl & nl & "     Route: Lag" & nl & "End:" & nl, text)
         Assert.Contains(nl & "Junction: J3" & nl & "     Downstream: R30" & nl & "End:" & nl, text)
