@@ -134,21 +134,61 @@ Namespace ESRI.ArcGIS.Geodatabase
     End Class
 
     ''' <summary>What feature classes and tables share: fields, stored rows, searches and the dataset.</summary>
-    Public MustInherit Class TableBase
-        Implements ITable, IDataset
+    ''' <summary>Stand-in only: a dataset stored under its name in a workspace.</summary>
+    Public MustInherit Class DatasetBase
+        Implements IDataset
 
-        Private ReadOnly m_workspace As Workspace
-        Private ReadOnly m_name As String
+        Protected ReadOnly m_workspace As Workspace
+        Protected ReadOnly m_name As String
         Private m_browseName As String
+
+        Protected Sub New(ByVal ws As Workspace, ByVal name As String)
+            m_workspace = ws
+            m_name = name
+            m_browseName = name
+        End Sub
+
+        Public Property BrowseName As String Implements IDataset.BrowseName
+            Get
+                Return m_browseName
+            End Get
+            Set(ByVal value As String)
+                m_browseName = value
+            End Set
+        End Property
+
+        Public Function CanDelete() As Boolean Implements IDataset.CanDelete
+            Return True
+        End Function
+
+        Public Sub Delete() Implements IDataset.Delete
+            m_workspace.DeleteDataset(m_name)
+        End Sub
+
+        Public ReadOnly Property Name As String Implements IDataset.Name
+            Get
+                Return m_name
+            End Get
+        End Property
+
+        Public ReadOnly Property Workspace As IWorkspace Implements IDataset.Workspace
+            Get
+                Return m_workspace
+            End Get
+        End Property
+
+    End Class
+
+    Public MustInherit Class TableBase
+        Inherits DatasetBase
+        Implements ITable
         Protected ReadOnly m_fields As New Fields
         ''' <summary>The stored rows: OID → values by field index.</summary>
         Private m_rows As New SortedDictionary(Of Integer, Object())
         Private m_nextOid As Integer = 1
 
         Protected Sub New(ByVal ws As Workspace, ByVal name As String)
-            m_workspace = ws
-            m_name = name
-            m_browseName = name
+            MyBase.New(ws, name)
             m_fields.Add(New Field("OBJECTID", esriFieldType.esriFieldTypeOID))
         End Sub
 
@@ -298,34 +338,6 @@ Namespace ESRI.ArcGIS.Geodatabase
             End Select
         End Function
 
-        Public Property BrowseName As String Implements IDataset.BrowseName
-            Get
-                Return m_browseName
-            End Get
-            Set(ByVal value As String)
-                m_browseName = value
-            End Set
-        End Property
-
-        Public Function CanDelete() As Boolean Implements IDataset.CanDelete
-            Return True
-        End Function
-
-        Public Sub Delete() Implements IDataset.Delete
-            m_workspace.DeleteDataset(m_name)
-        End Sub
-
-        Public ReadOnly Property Name As String Implements IDataset.Name
-            Get
-                Return m_name
-            End Get
-        End Property
-
-        Public ReadOnly Property Workspace As IWorkspace Implements IDataset.Workspace
-            Get
-                Return m_workspace
-            End Get
-        End Property
 
     End Class
 

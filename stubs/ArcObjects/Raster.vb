@@ -279,17 +279,13 @@ Namespace ESRI.ArcGIS.DataSourcesRaster
 
     ''' <summary>A grid stored under a name in the workspace of a folder.</summary>
     Public Class RasterDataset
-        Implements IRasterDataset, IDataset, IGeoDataset
+        Inherits DatasetBase
+        Implements IRasterDataset, IGeoDataset
 
-        Private ReadOnly m_workspace As Workspace
-        Private ReadOnly m_name As String
         Private ReadOnly m_raster As Raster
-        Private m_browseName As String
 
         Private Sub New(ByVal ws As Workspace, ByVal name As String, ByVal raster As Raster)
-            m_workspace = ws
-            m_name = name
-            m_browseName = name
+            MyBase.New(ws, name)
             m_raster = raster
             raster.Dataset = Me
         End Sub
@@ -318,34 +314,6 @@ Namespace ESRI.ArcGIS.DataSourcesRaster
             Return m_raster
         End Function
 
-        Public Property BrowseName As String Implements IDataset.BrowseName
-            Get
-                Return m_browseName
-            End Get
-            Set(ByVal value As String)
-                m_browseName = value
-            End Set
-        End Property
-
-        Public Function CanDelete() As Boolean Implements IDataset.CanDelete
-            Return True
-        End Function
-
-        Public Sub Delete() Implements IDataset.Delete
-            m_workspace.DeleteDataset(m_name)
-        End Sub
-
-        Public ReadOnly Property Name As String Implements IDataset.Name
-            Get
-                Return m_name
-            End Get
-        End Property
-
-        Public ReadOnly Property Workspace As IWorkspace Implements IDataset.Workspace
-            Get
-                Return m_workspace
-            End Get
-        End Property
 
         Public ReadOnly Property SpatialReference As ISpatialReference Implements IGeoDataset.SpatialReference
             Get
