@@ -150,4 +150,20 @@ Public Class FlowPathJobTests
         Assert.Empty(Shapes(MapLayer(host, "CentroidalLongestFlowpath999")))
     End Sub
 
+    <Fact>
+    Public Sub ARerunReplacesOnlyThePathsOfTheSubbasinsItProcesses()
+        Dim host As New Host
+        Dim folder = NewFolder()
+        AddGrid(host, folder, "FlowDirGrid", 10, {"2 4 4", "1 4 16", "1 4 8", "1 4 16"})
+        AddGrid(host, folder, "RawDEM", 10, {"50 45 40", "45 35 30", "30 25 20", "20 10 15"})
+        Dim subbasins = AddLayer(host, folder, "Subbasin", "HydroID:Integer", {"POLYGON((0 20, 0 40, 30 40, 30 20, 0 20))", 1},
+                                 {"POLYGON((0 0, 0 20, 30 20, 30 0, 0 0))", 2})
+        Using New Dialogs(Dialogs.Click("OK"), Dialogs.Click("OK"), Dialogs.Click("OK"))
+            Run(host, "QuareVik.LongestFlowPath")
+            CType(subbasins, IFeatureSelection).SelectionSet = New SelectionSet(subbasins.FeatureClass, {2})
+            Run(host, "QuareVik.LongestFlowPath")
+        End Using
+        Assert.Equal({1.0, 2.0}, Values(MapLayer(host, "LongestFlowpath999"), "DrainID").Cast(Of Double))
+    End Sub
+
 End Class

@@ -80,13 +80,15 @@ Namespace ApFramework9
                     If workFolder = "" Then workFolder = layer.TargetLocation
                 Next
                 If workFolder = "" Then workFolder = GetRasterLocation("", GetElementName(map))
+                ' Mode 0 asks for new outputs; otherwise an output that exists is written again.
+                Dim keepOutputs As Boolean = htLayers.GetValueString(GetResString(ApKeyConstants.apDlgLayerCount)) <> "0"
 
                 For Each layer As ApLayer In layers
                     If layer.ForInput Then Continue For
                     Dim name As String = dialog.ChosenName(layer)
                     If name = "" Then Return New ApError(ErrorFailed, "No name was given for " & layer.TagName & ".")
                     Dim item As Object = Nothing
-                    Dim failure As ApError = CreateOutput(layer, name, workFolder, map, item)
+                    Dim failure As ApError = CreateOutput(layer, name, workFolder, map, keepOutputs, item)
                     If failure IsNot Nothing Then Return failure
                     If item IsNot Nothing Then shown(layer) = item
                 Next
@@ -184,10 +186,11 @@ Namespace ApFramework9
         ''' <summary>
         ''' Creates an output in the work folder: a feature class of the layer's geometry type (a
         ''' polygon class when none is given) shown as a new layer of the map, or a table shown as a
-        ''' standalone table. A dataset of the same name is replaced. A raster output is only named:
+        ''' standalone table. An existing feature class is kept (or reported in mode 0), another dataset
+        ''' of the same name is replaced. A raster output is only named:
         ''' the command writes the grid. shown is the new layer or table.
         ''' </summary>
-        Private Function CreateOutput(ByVal layer As ApLayer, ByVal name As String, ByVal workFolder As String, ByVal map As IMap, ByRef shown As Object) As ApError
+        Private Function CreateOutput(ByVal layer As ApLayer, ByVal name As String, ByVal workFolder As String, ByVal map As IMap, ByVal keepOutputs As Boolean, ByRef shown As Object) As ApError
             layer.Name = name
             layer.Alias = name
             layer.TargetLocation = workFolder
@@ -195,6 +198,19 @@ Namespace ApFramework9
             If IsRaster(layer) Then Return Nothing
 
             Dim ws As Workspace = GdbAccess.OpenWorkspace(workFolder)
+            Dim existing As FeatureClass = TryCast(ws.OpenDataset(name), FeatureClass)
+            If existing IsNot Nothing AndAlso Not IsTable(layer) Then
+                ' An existing feature class output keeps its features, or is reported in mode 0.
+                If Not keepOutputs Then Return New ApError(ApReturnCode.eData_Already_Exists, name & " already exists.")
+                Dim failure As ApError = ResolveFields(layer, existing, True)
+                If failure IsNot Nothing Then Return failure
+                For i As Integer = 0 To map.LayerCount - 1
+                    If TypeOf map.Layer(i) Is IFeatureLayer AndAlso CType(map.Layer(i), IFeatureLayer).FeatureClass Is existing Then layer.pLayer = map.Layer(i)
+                Next
+                If layer.pLayer Is Nothing Then layer.pLayer = GdbAccess.AddFeatureLayer(map, existing, name)
+                shown = layer.pLayer
+                Return Nothing
+            End If
             GdbAccess.DeleteDataset(ws, name)
             If IsTable(layer) Then
                 Dim table As ITable = ws.CreateTable(name)
