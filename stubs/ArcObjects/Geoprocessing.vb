@@ -1,7 +1,7 @@
 ' Stand-in for ArcObjects: the geoprocessor (ESRI.ArcGIS.Geoprocessing) with the tools the extension
 ' runs by name (IntersectAreas_archydro, WeightedAverage_archydro, CreateThiessenPolygons_archydro,
-' FeatureClassToShapefile_conversion), done on the in-memory data with NetTopologySuite, its results
-' and messages, and the edit sessions of IGPUtilities2.
+' FeatureClassToShapefile_conversion, and the terrain model of TerrainModel.vb), done on the in-memory
+' data with NetTopologySuite, its results and messages, and the edit sessions of IGPUtilities2.
 Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.Geodatabase
 Imports ESRI.ArcGIS.Geometry
