@@ -78,14 +78,7 @@ Public NotInheritable Class ApConfigData
         Dim progMgr As ApProgWorkMgr = apProgMgr
         If progMgr Is Nothing Then Return Nothing
         If mapName = "" Then mapName = progMgr.GetElementName(progMgr.pMxDoc.FocusMap)
-        Dim dCol As New dCollection
-        dCol.Add(title, progMgr.GetResString(101))
-        dCol.Add(helpPath, progMgr.GetResString(136))
-        dCol.Add(message, progMgr.GetResString(102))
-        dCol.Add(level, progMgr.GetResString(105))
-        dCol.Add(mapName, progMgr.GetResString(103))
-        dCol.Add(configFile, progMgr.GetResString(132))
-        Return progMgr.GetApLayersByCollection(layers, dCol)
+        Return progMgr.GetApLayersByCollection(layers, HMSFunctions.DialogCollection(progMgr, {title, helpPath, message, CStr(level), mapName, configFile}))
     End Function
 
     Public Function MakeSureDirectoryPathExists(ByVal dirPath As String) As Boolean

@@ -44,8 +44,7 @@ Public Class HMSFunctions
                     If tokens.Length < 2 OrElse StrComp(Trim(tokens(0)), tag, CompareMethod.Text) <> 0 Then Continue For
                     Dim mustExist As ApFieldMustExist = IIf(SpecItem(fieldSpec, 2, "1") = "0", ApFieldMustExist.CreateIfNotExist, ApFieldMustExist.MustExist)
                     Dim pField As ApField = pFields.Create(Trim(tokens(1)), mustExist, CType(Val(SpecItem(fieldSpec, 3, "3")), esriFieldType), _
-                                                           Nothing, Nothing, Val(SpecItem(fieldSpec, 5, "0")), 0, Nothing, Val(SpecItem(fieldSpec, 4, "0")))
-                    pField.Name = SpecItem(fieldSpec, 7, Trim(tokens(1)))
+                                                           SpecItem(fieldSpec, 7, Trim(tokens(1))), Nothing, Val(SpecItem(fieldSpec, 5, "0")), 0, Nothing, Val(SpecItem(fieldSpec, 4, "0")))
                     pFields.Add(pField, pField.TagName)
                 Next
                 Dim pApLayer As ApLayer = pApLayers.Create(tag, SpecItem(procParams(1), i, "1") <> "0", layerType, _
@@ -54,15 +53,23 @@ Public Class HMSFunctions
                 pApLayers.Add(pApLayer, tag)
             Next
 
-            Dim dCol As New dCollection
-            Dim keys() As Integer = {101, 136, 102, 105, 103, 132}
-            For i As Integer = 0 To 5
-                dCol.Add(workParams(i), progMgr.GetResString(keys(i)))
-            Next
-            Return progMgr.GetApLayersByCollection(pApLayers, dCol)
+            Return progMgr.GetApLayersByCollection(pApLayers, DialogCollection(progMgr, workParams))
         Catch ex As Exception
             Return Nothing
         End Try
+    End Function
+
+    ''' <summary>
+    ''' The layer dialog's collection: title, help file, help topic, mode, map name and config,
+    ''' under the work manager's keys 101, 136, 102, 105, 103 and 132.
+    ''' </summary>
+    Friend Shared Function DialogCollection(ByVal progMgr As ApProgWorkMgr, ByVal values() As String) As dCollection
+        Dim dCol As New dCollection
+        Dim keys() As Integer = {101, 136, 102, 105, 103, 132}
+        For i As Integer = 0 To 5
+            dCol.Add(values(i), progMgr.GetResString(keys(i)))
+        Next
+        Return dCol
     End Function
 
     ''' <summary>

@@ -117,13 +117,13 @@ Namespace ESRI.APWR.ApHydro
     ''' there is none), read when searched. The joined fields are named "BrowseName:FIELD".
     ''' </summary>
     Friend Class JoinedTable
-        Implements ITable, IFields
+        Implements ITable
 
         Private ReadOnly m_base As ITable
         Private ReadOnly m_joined As ITable
         Private ReadOnly m_baseKey As Integer
         Private ReadOnly m_joinedKey As Integer
-        Private ReadOnly m_fields As New List(Of IField)
+        Private ReadOnly m_fields As New Fields
 
         Friend Sub New(ByVal base As ITable, ByVal joined As ITable, ByVal baseField As String, ByVal joinedField As String)
             m_base = base
@@ -140,24 +140,12 @@ Namespace ESRI.APWR.ApHydro
 
         Public ReadOnly Property Fields As IFields Implements IClass.Fields
             Get
-                Return Me
-            End Get
-        End Property
-
-        Public ReadOnly Property Field(ByVal Index As Integer) As IField Implements IFields.Field
-            Get
-                Return m_fields(Index)
-            End Get
-        End Property
-
-        Public ReadOnly Property FieldCount As Integer Implements IFields.FieldCount
-            Get
-                Return m_fields.Count
+                Return m_fields
             End Get
         End Property
 
         Public Function FindField(ByVal Name As String) As Integer Implements IClass.FindField
-            Return m_fields.FindIndex(Function(f) String.Equals(f.Name, Name, StringComparison.OrdinalIgnoreCase))
+            Return m_fields.IndexOf(Name)
         End Function
 
         Public Sub AddField(ByVal Field As IField) Implements IClass.AddField
@@ -181,7 +169,7 @@ Namespace ESRI.APWR.ApHydro
             cursor = m_base.Search(QueryFilter, False)
             row = cursor.NextRow()
             While row IsNot Nothing
-                Dim values(m_fields.Count - 1) As Object
+                Dim values(m_fields.FieldCount - 1) As Object
                 For i As Integer = 0 To values.Length - 1
                     values(i) = DBNull.Value
                 Next

@@ -63,7 +63,7 @@ Namespace ApFramework9
 
         ''' <summary>The value of the row's field fieldName.</summary>
         Public Function GetValue(ByVal row As IRow, ByVal fieldName As String) As Object
-            Return row.Value(ApField.FindFieldIgnoreCase(GdbAccess.RowTable(row), fieldName))
+            Return row.Value(GdbAccess.RowTable(row).FindField(fieldName))
         End Function
 
         ''' <summary>

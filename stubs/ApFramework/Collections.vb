@@ -71,14 +71,37 @@ Namespace ApFramework9
         End Function
     End Class
 
+    ''' <summary>Items kept under their tags, in the order they were added; a tag added again replaces its item.</summary>
+    Public MustInherit Class TagList(Of T As Class)
+        Implements IEnumerable
+
+        Protected ReadOnly m_items As New List(Of T)
+        Private ReadOnly m_byTag As New Dictionary(Of String, T)(StringComparer.OrdinalIgnoreCase)
+
+        Protected Sub AddItem(ByVal item As T, ByVal key As String)
+            Dim old As T = Nothing
+            If m_byTag.TryGetValue(key, old) Then m_items.Remove(old)
+            m_byTag(key) = item
+            m_items.Add(item)
+        End Sub
+
+        ''' <summary>The item added under tag, or Nothing.</summary>
+        Protected Function ItemByTag(ByVal tag As String) As T
+            Dim found As T = Nothing
+            If tag IsNot Nothing Then m_byTag.TryGetValue(tag, found)
+            Return found
+        End Function
+
+        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return m_items.GetEnumerator()
+        End Function
+    End Class
+
     ''' <summary>
     ''' The layers a command asks for, keyed by tag and kept in the order they were added.
     ''' </summary>
     Public Class ApLayers
-        Implements IEnumerable
-
-        Private ReadOnly m_layers As New List(Of ApLayer)
-        Private ReadOnly m_byTag As New Dictionary(Of String, ApLayer)(StringComparer.OrdinalIgnoreCase)
+        Inherits TagList(Of ApLayer)
 
         ''' <summary>
         ''' A new layer request (not yet added). bGISLayer True = an input layer, False = an output
@@ -115,31 +138,19 @@ Namespace ApFramework9
 
         ''' <summary>Adds layer under key (its tag).</summary>
         Public Sub Add(ByVal layer As ApLayer, ByVal key As String)
-            If layer Is Nothing Then Exit Sub
-            If key Is Nothing Then key = layer.TagName
-            Dim old As ApLayer = Nothing
-            If m_byTag.TryGetValue(key, old) Then m_layers.Remove(old)
-            m_byTag(key) = layer
-            m_layers.Add(layer)
+            If layer IsNot Nothing Then AddItem(layer, If(key, layer.TagName))
         End Sub
 
         ''' <summary>The layer added under tag, or Nothing.</summary>
         Public Function GetApLayerByTagName(ByVal tag As String) As ApLayer
-            Dim found As ApLayer = Nothing
-            If tag Is Nothing Then Return Nothing
-            If m_byTag.TryGetValue(tag, found) Then Return found
-            Return Nothing
+            Return ItemByTag(tag)
         End Function
 
         Public ReadOnly Property Count As Integer
             Get
-                Return m_layers.Count
+                Return m_items.Count
             End Get
         End Property
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return m_layers.GetEnumerator()
-        End Function
     End Class
 
     Public Class ApLayersClass
@@ -209,10 +220,7 @@ Namespace ApFramework9
 
     ''' <summary>The fields requested on one layer, keyed by tag and kept in the order they were added.</summary>
     Public Class ApFields
-        Implements IEnumerable
-
-        Private ReadOnly m_fields As New List(Of ApField)
-        Private ReadOnly m_byTag As New Dictionary(Of String, ApField)(StringComparer.OrdinalIgnoreCase)
+        Inherits TagList(Of ApField)
 
         ''' <summary>
         ''' A new field request (not yet added). FieldName is the field's name in the dataset
@@ -241,20 +249,12 @@ Namespace ApFramework9
 
         ''' <summary>Adds field under key (its tag).</summary>
         Public Sub Add(ByVal field As ApField, ByVal key As String)
-            If field Is Nothing Then Exit Sub
-            If key Is Nothing Then key = field.TagName
-            Dim old As ApField = Nothing
-            If m_byTag.TryGetValue(key, old) Then m_fields.Remove(old)
-            m_byTag(key) = field
-            m_fields.Add(field)
+            If field IsNot Nothing Then AddItem(field, If(key, field.TagName))
         End Sub
 
         ''' <summary>The field added under tag, or Nothing.</summary>
         Public Function GetApFieldByTagName(ByVal tag As String) As ApField
-            Dim found As ApField = Nothing
-            If tag Is Nothing Then Return Nothing
-            If m_byTag.TryGetValue(tag, found) Then Return found
-            Return Nothing
+            Return ItemByTag(tag)
         End Function
 
         ''' <summary>Sets index (and the actual Name) of every field from the feature class.</summary>
@@ -268,14 +268,10 @@ Namespace ApFramework9
         End Sub
 
         Friend Sub UpdateIndexes(ByVal cls As IClass)
-            For Each field As ApField In m_fields
+            For Each field As ApField In m_items
                 field.Resolve(cls)
             Next
         End Sub
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return m_fields.GetEnumerator()
-        End Function
     End Class
 
     ''' <summary>One requested field: its tag, its name in the dataset and its index there.</summary>
@@ -318,19 +314,9 @@ Namespace ApFramework9
         Friend Sub Resolve(ByVal cls As IClass)
             index = -1
             If cls Is Nothing Then Exit Sub
-            index = FindFieldIgnoreCase(cls, Name)
+            index = cls.FindField(Name)
             If index >= 0 Then Name = cls.Fields.Field(index).Name
         End Sub
-
-        Friend Shared Function FindFieldIgnoreCase(ByVal cls As IClass, ByVal fieldName As String) As Integer
-            Dim i As Integer = cls.FindField(fieldName)
-            If i >= 0 Then Return i
-            Dim fields As IFields = cls.Fields
-            For i = 0 To fields.FieldCount - 1
-                If String.Equals(fields.Field(i).Name, fieldName, StringComparison.OrdinalIgnoreCase) Then Return i
-            Next
-            Return -1
-        End Function
     End Class
 
 End Namespace

@@ -53,7 +53,7 @@ Namespace MSXML2
         End Property
     End Class
 
-    ''' <summary>A list of child elements.</summary>
+    ''' <summary>A list of child elements (or, as IXMLDOMNamedNodeMap, of attributes).</summary>
     Public Class IXMLDOMNodeList
         Private ReadOnly m_nodes As List(Of XmlNode)
 
@@ -67,32 +67,20 @@ Namespace MSXML2
             End Get
         End Property
 
-        ''' <summary>The i-th element (0-based), or Nothing past the end.</summary>
+        ''' <summary>The i-th node (0-based), or Nothing past the end.</summary>
         Public Function item(ByVal index As Integer) As IXMLDOMNode
             If index < 0 OrElse index >= m_nodes.Count Then Return Nothing
             Return New IXMLDOMNode(m_nodes(index))
         End Function
     End Class
 
-    ''' <summary>The attributes of an element.</summary>
+    ''' <summary>The attributes of an element, by position.</summary>
     Public Class IXMLDOMNamedNodeMap
-        Private ReadOnly m_nodes As List(Of XmlNode)
+        Inherits IXMLDOMNodeList
 
         Friend Sub New(ByVal nodes As List(Of XmlNode))
-            m_nodes = nodes
+            MyBase.New(nodes)
         End Sub
-
-        Public ReadOnly Property length As Integer
-            Get
-                Return m_nodes.Count
-            End Get
-        End Property
-
-        ''' <summary>The i-th attribute (0-based), or Nothing past the end.</summary>
-        Public Function item(ByVal index As Integer) As IXMLDOMNode
-            If index < 0 OrElse index >= m_nodes.Count Then Return Nothing
-            Return New IXMLDOMNode(m_nodes(index))
-        End Function
     End Class
 
 End Namespace

@@ -212,10 +212,7 @@ Namespace ESRI.ArcGIS.Geodatabase
 
         ''' <summary>The index of a field by name, ignoring case; -1 when there is none.</summary>
         Public Function FindField(ByVal Name As String) As Integer Implements IClass.FindField
-            For i As Integer = 0 To m_fields.FieldCount - 1
-                If String.Equals(m_fields.Field(i).Name, Name, StringComparison.OrdinalIgnoreCase) Then Return i
-            Next
-            Return -1
+            Return m_fields.IndexOf(Name)
         End Function
 
         Public Function CreateRow() As IRow Implements ITable.CreateRow
@@ -603,9 +600,15 @@ Namespace ESRI.ArcGIS.Geodatabase
 
         Private ReadOnly m_fields As New List(Of IField)
 
-        Friend Sub Add(ByVal field As IField)
+        ''' <summary>Stand-in only: adds a field at the end.</summary>
+        Public Sub Add(ByVal field As IField)
             m_fields.Add(field)
         End Sub
+
+        ''' <summary>Stand-in only: the position of the field with this name, ignoring case; -1 when there is none.</summary>
+        Public Function IndexOf(ByVal name As String) As Integer
+            Return m_fields.FindIndex(Function(f) String.Equals(f.Name, name, StringComparison.OrdinalIgnoreCase))
+        End Function
 
         Public ReadOnly Property Field(ByVal Index As Integer) As IField Implements IFields.Field
             Get
