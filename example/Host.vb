@@ -85,12 +85,17 @@ Public Class Host
 
     ''' <summary>The toolbars ArcMap shows, by their definition classes.</summary>
     Public Function Toolbars() As List(Of IToolBarDef)
-        Return m_types.Values.Where(Function(t) GetType(IToolBarDef).IsAssignableFrom(t)).OrderBy(Function(t) t.Name).Select(Function(t) CType(GetObject(t.FullName), IToolBarDef)).ToList()
+        Return Definitions(Of IToolBarDef)()
     End Function
 
     ''' <summary>The dockable windows ArcMap creates, by their definition classes.</summary>
     Public Function DockableWindows() As List(Of ESRI.ArcGIS.Framework.IDockableWindowDef)
-        Return m_types.Values.Where(Function(t) GetType(ESRI.ArcGIS.Framework.IDockableWindowDef).IsAssignableFrom(t)).OrderBy(Function(t) t.Name).Select(Function(t) CType(GetObject(t.FullName), ESRI.ArcGIS.Framework.IDockableWindowDef)).ToList()
+        Return Definitions(Of ESRI.ArcGIS.Framework.IDockableWindowDef)()
+    End Function
+
+    ''' <summary>The objects of every class of the extension that implements TDef, by class name.</summary>
+    Private Function Definitions(Of TDef)() As List(Of TDef)
+        Return m_types.Values.Where(Function(c) GetType(TDef).IsAssignableFrom(c)).OrderBy(Function(c) c.Name).Select(Function(c) CType(GetObject(c.FullName), TDef)).ToList()
     End Function
 
     ''' <summary>File > New (no files) or File > Open of data files: a new map in focus, with the files as layers.</summary>

@@ -682,13 +682,17 @@ Namespace ESRI.ArcGIS.SpatialAnalyst
             Return Compute(g, g.IsInteger, Function(x, y) g.ValueAt(x, y))
         End Function
 
-        ''' <summary>The column and row steps of a D8 flow direction (1 east, 2 south-east, … 128 north-east); False for any other value.</summary>
+        ''' <summary>The D8 flow direction codes and the column and row each points to: E, SE, S, SW, W, NW, N, NE.</summary>
+        Friend ReadOnly D8Codes As Integer() = {1, 2, 4, 8, 16, 32, 64, 128}
+        Friend ReadOnly D8ColumnSteps As Integer() = {1, 1, 0, -1, -1, -1, 0, 1}
+        Friend ReadOnly D8RowSteps As Integer() = {0, 1, 1, 1, 0, -1, -1, -1}
+
+        ''' <summary>The column and row steps of a D8 flow direction; False for any other value.</summary>
         Friend Function D8Step(ByVal code As Double, ByRef dc As Integer, ByRef dr As Integer) As Boolean
-            Dim codes As Double() = {1, 2, 4, 8, 16, 32, 64, 128}
-            Dim i As Integer = Array.IndexOf(codes, code)
+            Dim i As Integer = Array.FindIndex(D8Codes, Function(k) k = code)
             If i < 0 Then Return False
-            dc = {1, 1, 0, -1, -1, -1, 0, 1}(i)
-            dr = {0, 1, 1, 1, 0, -1, -1, -1}(i)
+            dc = D8ColumnSteps(i)
+            dr = D8RowSteps(i)
             Return True
         End Function
 

@@ -6,6 +6,7 @@ Imports System.Globalization
 Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.Geodatabase
 Imports ESRI.ArcGIS.DataSourcesRaster
+Imports ESRI.ArcGIS.SpatialAnalyst
 
 Namespace ESRI.ArcGIS.Geoprocessing
 
@@ -16,9 +17,9 @@ Namespace ESRI.ArcGIS.Geoprocessing
     Friend NotInheritable Class TerrainModel
 
         ''' <summary>The D8 codes and the row and column each points to: E, SE, S, SW, W, NW, N, NE.</summary>
-        Private Shared ReadOnly s_codes As Integer() = {1, 2, 4, 8, 16, 32, 64, 128}
-        Private Shared ReadOnly s_dr As Integer() = {0, 1, 1, 1, 0, -1, -1, -1}
-        Private Shared ReadOnly s_dc As Integer() = {1, 1, 0, -1, -1, -1, 0, 1}
+        Private Shared ReadOnly s_codes As Integer() = CellMath.D8Codes
+        Private Shared ReadOnly s_dr As Integer() = CellMath.D8RowSteps
+        Private Shared ReadOnly s_dc As Integer() = CellMath.D8ColumnSteps
         ''' <summary>The order an edge cell looks for a way out: straight out first.</summary>
         Private Shared ReadOnly s_outward As Integer() = {0, 2, 4, 6, 1, 3, 5, 7}
 
