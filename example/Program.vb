@@ -82,6 +82,9 @@ Public Class MainForm
         Dim item As New ToolStripMenuItem(e.Caption) With {.Enabled = e.Command.Enabled, .ToolTipText = e.Command.Tooltip}
         AddHandler item.Click, Sub()
                                    e.Command.OnClick()
+                                   ' Under Mono a dialog that hides itself on OK leaves this window disabled.
+                                   Enabled = False
+                                   Enabled = True
                                    ShowLayers()
                                End Sub
         Return item
