@@ -279,11 +279,16 @@ Public Class AddLatLong
                 ' Math.Round with zero digits rounds halves to even, so 30.5 seconds becomes 30
                 ' and 31.5 becomes 32.
                 secs = Math.Round(secs, 0)
+                ' 60 seconds carry into the minutes, 60 minutes into the degrees.
+                If secs = 60 Then secs = 0 : d = d + 1
+                If d = 60 Then d = 0 : m = m + Math.Sign(tempPnt.Y)
                 pFeature.Value(latFldIndex) = CStr(m) & "_" & CStr(d) & "_" & CStr(secs)
 
                 'Calculate Longitude(x)
                 pLatLonFormat.GetDMS(tempPnt.X, m, d, secs)
                 secs = Math.Round(secs, 0)
+                If secs = 60 Then secs = 0 : d = d + 1
+                If d = 60 Then d = 0 : m = m + Math.Sign(tempPnt.X)
                 pFeature.Value(longFldIndex) = CStr(m) & "_" & CStr(d) & "_" & CStr(secs)
 
                 pFeature.Store()

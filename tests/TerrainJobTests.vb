@@ -48,20 +48,22 @@ Public Class TerrainJobTests
     <Fact>
     Public Sub AddLatitudeLongitudeWritesTheDegreesMinutesSecondsOfEveryPoint()
         Dim host As New Host
-        ' 30°0'0.2"N 93°0'0.2"W and 30°15'20.2"N 93°40'10.2"W in UTM zone 15N; seconds are rounded.
+        ' 30°0'0.2"N 93°0'0.2"W, 30°15'20.2"N 93°40'10.2"W and 44°59'59.8"N 93°59'59.8"W in UTM zone 15N;
+        ' seconds are rounded, and 60 of them carry into the minutes and on into the degrees.
         Dim points = AddLayer(host, NewFolder(), "Point", "LatDMS:String,LongDMS:String",
-                              {"POINT(499994.642 3318791.508)", Nothing, Nothing}, {"POINT(435593.671 3347299.290)", Nothing, Nothing})
+                              {"POINT(499994.642 3318791.508)", Nothing, Nothing}, {"POINT(435593.671 3347299.290)", Nothing, Nothing},
+                              {"POINT(421189.000 4983430.543)", Nothing, Nothing})
         Dim fc = CType(points.FeatureClass, FeatureClass)
         fc.SpatialReference = SpatialReference.FromWkt(Utm)
-        For Each oid In {1, 2}
+        For Each oid In {1, 2, 3}
             fc.GetFeature(oid).Store()
         Next
         Using dialogs As New Dialogs(Dialogs.Click("OK"), Dialogs.Click("OK"))
             Run(host, "QuareVik.AddLatLong")
             Assert.Equal("Add Latitude Longitude: Latitude and Longitude added successfully!", dialogs.Messages.Last())
         End Using
-        Assert.Equal({"30_0_0", "30_15_20"}, Values(points, "LatDMS"))
-        Assert.Equal({"-93_0_0", "-93_40_10"}, Values(points, "LongDMS"))
+        Assert.Equal({"30_0_0", "30_15_20", "45_0_0"}, Values(points, "LatDMS"))
+        Assert.Equal({"-93_0_0", "-93_40_10", "-94_0_0"}, Values(points, "LongDMS"))
     End Sub
 
 End Class
