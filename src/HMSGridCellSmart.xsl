@@ -8,7 +8,7 @@
       <xsl:for-each select="Layer[@Tag='GridCell']/Row[generate-id() = generate-id(key('cells', Name)[1])]">
         <Subbasin Name="{Name}">
           <xsl:for-each select="key('cells', Name)">
-            <GridCell X="{CELL_X}" Y="{CELL_Y}" TravelLength="{TravelLength}" Area="{CELL_Area}"/>
+            <GridCell X="{CELL_X}" Y="{CELL_Y}" TravelLength="{TravelLen}" Area="{CELL_Area}"/>
           </xsl:for-each>
         </Subbasin>
       </xsl:for-each>

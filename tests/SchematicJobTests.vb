@@ -87,7 +87,8 @@ Public Class SchematicJobTests
     Public Sub GridCellParameterFileListsTheCellsOfEachSubbasin()
         Dim host As New Host
         Dim folder = NewFolder()
-        AddLayer(host, folder, "GridCell", "Name:String,CELL_X:Integer,CELL_Y:Integer,TravelLength:Double,CELL_Area:Double",
+        ' A shapefile, whose field names stop at 10 characters.
+        AddShapefile(host, folder, "GridCell", "Name,CELL_X,CELL_Y,TravelLen,CELL_Area",
                  {Square(0, 0, 2), "W10", 0, 0, 1.5, 4.0}, {Square(2, 0, 2), "W20", 1, 0, 0.5, 4.0}, {Square(0, 2, 2), "W10", 0, 1, 2.25, 3.5})
         Using dialogs As New Dialogs()
             Run(host, "QuareVik.GridCellParameter")

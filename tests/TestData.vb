@@ -43,6 +43,20 @@ Public Module TestData
         Return layer
     End Function
 
+    ''' <summary>
+    ''' A shapefile name.shp written in the folder and added through Add Data: field names
+    ''' "LossMet,TransMet", rows of {wkt, value, value, ...}, no null values. Returns its layer.
+    ''' </summary>
+    Public Function AddShapefile(ByVal host As Host, ByVal folder As String, ByVal name As String, ByVal fields As String, ParamArray rows As Object()()) As IFeatureLayer
+        Dim reader As New NetTopologySuite.IO.WKTReader
+        Dim names = fields.Split(","c)
+        Dim path = IO.Path.Combine(folder, name & ".shp")
+        NetTopologySuite.IO.Esri.Shapefile.WriteAllFeatures(rows.Select(Function(row) New NetTopologySuite.Features.Feature(reader.Read(CStr(row(0))),
+            New NetTopologySuite.Features.AttributesTable(names.Select(Function(n, i) New KeyValuePair(Of String, Object)(n, row(i + 1)))))), path)
+        host.AddData(path)
+        Return CType(host.Map.Layer(host.Map.LayerCount - 1), IFeatureLayer)
+    End Function
+
     ''' <summary>A standalone table of the map: fields as for AddLayer, rows of values.</summary>
     Public Function AddTable(ByVal host As Host, ByVal folder As String, ByVal name As String, ByVal fields As String, ParamArray rows As Object()()) As ITable
         Dim table = Workspace.Open(folder).CreateTable(name)
