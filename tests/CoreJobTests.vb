@@ -92,7 +92,8 @@ Public Class CoreJobTests
     Public Sub SelectHMSProcessesWritesTheChosenMethodsToTheSelectedSubbasinsAndAllRivers()
         Dim host As New Host
         Dim folder = NewFolder()
-        Dim subbasins = AddLayer(host, folder, "Subbasin", "HydroID:Integer", {Square(0, 0), 1}, {Square(10, 0), 2})
+        ' A shapefile that comes with the method fields, as Background Shape File writes them.
+        Dim subbasins = AddShapefile(host, folder, "Subbasin", "HydroID,LossMet,TransMet,BaseMet", {Square(0, 0), 1, "1", "1", "1"}, {Square(10, 0), 2, "1", "1", "1"})
         Dim rivers = AddLayer(host, folder, "River", "HydroID:Integer", {"LINESTRING(0 0, 5 5)", 3}, {"LINESTRING(5 5, 9 9)", 4})
         CType(subbasins, IFeatureSelection).SelectionSet = New SelectionSet(subbasins.FeatureClass, {2})
         Dim listed As String() = Nothing
@@ -108,9 +109,9 @@ Public Class CoreJobTests
         End Using
         Assert.Contains("[Current Method]", listed)
         Assert.Contains("Initial+Constant", listed)
-        Assert.Equal({DBNull.Value, CObj("2")}, Values(subbasins, "LossMet"))
+        Assert.Equal({"1", "2"}, Values(subbasins, "LossMet"))
         Assert.Equal({DBNull.Value, CObj(0.0)}, Values(subbasins, "PctImp"))
-        Assert.Equal({DBNull.Value, DBNull.Value}, Values(subbasins, "TransMet"))
+        Assert.Equal({"1", "1"}, Values(subbasins, "TransMet"))
         Assert.Equal({"3", "3"}, Values(rivers, "RouteMet"))
         Assert.Equal({2}, CType(CType(subbasins, IFeatureSelection).SelectionSet, SelectionSet).IDs)
     End Sub

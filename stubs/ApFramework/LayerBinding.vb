@@ -233,11 +233,14 @@ Namespace ApFramework9
         ''' <summary>
         ''' Finds each requested field by name (ignoring case) and sets its name and index. A missing
         ''' field is added (text fields 50 long when no longer length is asked), unless it is a
-        ''' must-exist field of an existing dataset: that is an error.
+        ''' must-exist field of an existing dataset: that is an error. A field that the config gives a
+        ''' domain gets it when it has none, as one read from a file.
         ''' </summary>
         Private Function ResolveFields(ByVal layer As ApLayer, ByVal table As ITable, ByVal isNew As Boolean) As ApError
             For Each field As ApField In layer.Fields
                 field.Resolve(table)
+                Dim existing As Field = If(field.index >= 0, TryCast(table.Fields.Field(field.index), Field), Nothing)
+                If existing IsNot Nothing AndAlso existing.Domain Is Nothing Then existing.Domain = ConfigDomain(field.Name)
                 If field.index >= 0 Then Continue For
                 If field.FieldMustExist = ApFieldMustExist.MustExist AndAlso Not isNew Then
                     Return New ApError(ErrorFailed, "Field " & field.Name & " is missing from " & layer.Name & ".")
