@@ -77,9 +77,10 @@ Partial Class HMSSchematicTopo
             fcLink = LayerClass(cApLayers, "HMSLink")
             fcNode = LayerClass(cApLayers, "HMSNode")
 
-            ' The two layers are created with no fields.
-            AddTextField(fcNode, "Name") : AddTextField(fcNode, "NodeType") : AddTextField(fcNode, "DSName")
-            AddTextField(fcLink, "Name") : AddTextField(fcLink, "LinkType") : AddTextField(fcLink, "DSName")
+            ' The two layers are created with no fields. SrcOID is the OID of the subbasin or river
+            ' that an element stands for: the basin file finds its row by it.
+            AddTextField(fcNode, "Name") : AddTextField(fcNode, "NodeType") : AddTextField(fcNode, "DSName") : AddTextField(fcNode, "SrcOID")
+            AddTextField(fcLink, "Name") : AddTextField(fcLink, "LinkType") : AddTextField(fcLink, "DSName") : AddTextField(fcLink, "SrcOID")
 
             pFCursor = fcRiver.Search(Nothing, False)
             pFeature = pFCursor.NextFeature
@@ -159,7 +160,7 @@ Partial Class HMSSchematicTopo
             Next
             For Each pRiver As IFeature In htRivers.Values
                 If htReaches.ContainsKey(pRiver.OID) Then
-                    StoreElement(fcLink, pRiver.ShapeCopy, "LinkType", ElementName(fcRiver, pRiver, "R"), C_REACH, htNames(CLng(m_utilsGen.GetValue(pRiver, "TO_NODE"))))
+                    StoreElement(fcLink, pRiver.ShapeCopy, "LinkType", ElementName(fcRiver, pRiver, "R"), C_REACH, htNames(CLng(m_utilsGen.GetValue(pRiver, "TO_NODE"))), pRiver.OID)
                 End If
             Next
 
@@ -195,8 +196,8 @@ Partial Class HMSSchematicTopo
                     Dim pLink As IPointCollection = New Polyline
                     pLink.AddPoint(pCentroid.ShapeCopy)
                     pLink.AddPoint(htPoints(nodeID))
-                    StoreElement(fcNode, pCentroid.ShapeCopy, "NodeType", sName, C_SUBBASIN, htNames(nodeID))
-                    StoreElement(fcLink, pLink, "LinkType", sName, C_SUBBASIN, htNames(nodeID))
+                    StoreElement(fcNode, pCentroid.ShapeCopy, "NodeType", sName, C_SUBBASIN, htNames(nodeID), pFeature.OID)
+                    StoreElement(fcLink, pLink, "LinkType", sName, C_SUBBASIN, htNames(nodeID), pFeature.OID)
                 End If
                 pFeature = pFCursor.NextFeature
             End While
@@ -265,15 +266,17 @@ Partial Class HMSSchematicTopo
     End Function
 
     ''' <summary>
-    ''' Stores a node or link with its name, its type in typeField and the name downstream of it.
+    ''' Stores a node or link with its name, its type in typeField, the name downstream of it and the
+    ''' OID of the subbasin or river it stands for.
     ''' </summary>
     Private Sub StoreElement(ByVal fc As IFeatureClass, ByVal pShape As IGeometry, ByVal typeField As String, _
-                             ByVal sName As String, ByVal sType As String, ByVal dsName As String)
+                             ByVal sName As String, ByVal sType As String, ByVal dsName As String, Optional ByVal srcOID As Object = Nothing)
         Dim pFeature As IFeature = fc.CreateFeature
         pFeature.Shape = pShape
         pFeature.Value(fc.FindField("Name")) = sName
         pFeature.Value(fc.FindField(typeField)) = sType
         pFeature.Value(fc.FindField("DSName")) = dsName
+        If Not srcOID Is Nothing Then pFeature.Value(fc.FindField("SrcOID")) = CStr(srcOID)
         pFeature.Store()
     End Sub
 

@@ -57,6 +57,13 @@ Public Class SchematicJobTests
     Public Sub DistributedBasinModelWritesEveryElementWithItsDownstreamAndMethods()
         Dim host As New Host
         Dim folder = Network(host)
+        ' W30 and R30 without a Name: the schematic names them W3 and R3 by their OIDs.
+        For Each name In {"Subbasin", "River"}
+            Dim fc = Layer(host, name).FeatureClass
+            Dim feature = fc.GetFeature(3)
+            feature.Value(fc.FindField("Name")) = DBNull.Value
+            feature.Store()
+        Next
         RunSchematic(host)
         Using New Dialogs(Dialogs.Click("OK"),
                           Sub(f)
@@ -73,12 +80,12 @@ Public Class SchematicJobTests
         Dim text = IO.File.ReadAllText(IO.Path.Combine(folder, "Layers.basin"))
         Dim nl = Environment.NewLine
         Assert.StartsWith("Basin: Layers" & nl & "     Unit System: Metric" & nl & "End:" & nl, text)
-        For Each subbasin In {"W10 J3", "W20 J3", "W30 Outlet4"}
+        For Each subbasin In {"W10 J3", "W20 J3", "W3 Outlet4"}
             Assert.Contains(nl & "Subbasin: " & subbasin.Split(" "c)(0) & nl & "     Area: 0.0001" & nl & "     Downstream: " & subbasin.Split(" "c)(1) & nl &
                             nl & "     LossRate: SCS" & nl & "End:" & nl, text)
         Next
-        Assert.Contains(nl & "Reach: R30" & nl & "     Downstream: Outlet4" & nl & nl & "     Route: Lag" & nl & "End:" & nl, text)
-        Assert.Contains(nl & "Junction: J3" & nl & "     Downstream: R30" & nl & "End:" & nl, text)
+        Assert.Contains(nl & "Reach: R3" & nl & "     Downstream: Outlet4" & nl & nl & "     Route: Lag" & nl & "End:" & nl, text)
+        Assert.Contains(nl & "Junction: J3" & nl & "     Downstream: R3" & nl & "End:" & nl, text)
         Assert.Contains(nl & "Sink: Outlet4" & nl & "End:" & nl, text)
         Assert.Equal(7, text.Split({"End:"}, StringSplitOptions.None).Length - 1)
     End Sub
