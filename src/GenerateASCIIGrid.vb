@@ -379,11 +379,10 @@ Imports ApHydro
             Dim minX As Double = sortedCellX(0) * dCellSize
             Dim minY As Double = sortedCellY(0) * dCellSize
 
-            ' Columns and rows are counted from the distinct index values, not from the index
-            ' range. With X indices 5, 6 and 8 the grid has 3 columns, and index 8 is written in
-            ' the third column.
-            w.WriteLine("ncols         " & sortedCellX.Count) 'n column
-            w.WriteLine("nrows         " & sortedCellY.Count) 'n row
+            ' Columns and rows span the index range, so with X indices 5, 6 and 8 the grid has 4
+            ' columns, index 8 is written in the fourth and the missing index 7 is NODATA.
+            w.WriteLine("ncols         " & (sortedCellX(sortedCellX.Count - 1) - sortedCellX(0) + 1)) 'n column
+            w.WriteLine("nrows         " & (sortedCellY(sortedCellY.Count - 1) - sortedCellY(0) + 1)) 'n row
             w.WriteLine("xllcorner     " & minX) 'lower left x 
             w.WriteLine("yllcorner     " & minY) 'lower left y
             w.WriteLine("cellsize      " & dCellSize) 'cell size
@@ -407,9 +406,9 @@ Imports ApHydro
             m_mousecursor.SetCursor(2)
             ' Rows go from the highest Y index down, because an ASCII grid lists its top row
             ' first. Columns go from the lowest X index up.
-            For cntY As Long = sortedCellY.Count - 1 To 0 Step -1
+            For cntY As Long = sortedCellY(sortedCellY.Count - 1) To sortedCellY(0) Step -1
                 outStr = ""
-                For cntX As Long = 0 To sortedCellX.Count - 1
+                For cntX As Long = sortedCellX(0) To sortedCellX(sortedCellX.Count - 1)
                     cellNumber = cellNumber + 1
                     ' Pressing Esc makes Continue false. The exception ends the run and its
                     ' message is shown by the wrapper.
@@ -418,8 +417,8 @@ Imports ApHydro
                         Dim err As New ApplicationException(errstr)
                         Throw (err)
                     End If
-                    cellX = sortedCellX(cntX)
-                    cellY = sortedCellY(cntY)
+                    cellX = cntX
+                    cellY = cntY
 
                     Dim qf As IQueryFilter = New QueryFilter
                     ' One query per grid cell, so the run makes ncols * nrows searches. The field
@@ -452,8 +451,9 @@ Imports ApHydro
                         ' of its pieces gets the -9999 NODATA value written in the header.
                         currValue = totWeightArea / totArea
                     End If
-                    ' Each value is preceded by a space, so every row starts with a space.
-                    outStr = outStr & " " & currValue
+                    ' Each value is preceded by a space, so every row starts with a space. The
+                    ' decimal separator is a point whatever the culture.
+                    outStr = outStr & " " & currValue.ToString(Globalization.CultureInfo.InvariantCulture)
 
                     If featCount > 1 Then
                         stepProgressor.Step()
@@ -461,11 +461,12 @@ Imports ApHydro
                     End If
 
                     ReleaseComObject(paramPolyFeatCursor)
+                    paramPolyFeatCursor = Nothing
                 Next
                 w.WriteLine(outStr)
             Next
             GenerateASCIIGridsWk = 0
-            ReleaseComObject(paramPolyFeatCursor)
+            If Not paramPolyFeatCursor Is Nothing Then ReleaseComObject(paramPolyFeatCursor)
             MsgBox("ASCII grid file " & srcdir & " is successfully created!", MsgBoxStyle.OkOnly, title)
         Catch ex As Exception
             ' The return code is set but the exception is rethrown, so the caller's Catch shows

@@ -20,6 +20,17 @@ Public Class MetModelJobTests
         Return IO.File.ReadAllLines(IO.Path.Combine(folder, name))
     End Function
 
+    ''' <summary>Clicks a command on a system whose decimal separator is a comma.</summary>
+    Private Shared Sub RunWithCommaCulture(ByVal host As Host, ByVal progId As String)
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Run(host, progId)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+    End Sub
+
     <Fact>
     Public Sub SubbasinTimeSeriesWritesOneGagePerNamedSubbasin()
         Dim host As New Host
@@ -83,20 +94,22 @@ Public Class MetModelJobTests
     Public Sub GenerateASCIIGridWritesTheAreaWeightedValueOfEachCell()
         Dim host As New Host
         Dim folder = NewFolder()
-        ' Cell (1,1): areas 300 and 100 with CN 10 and 2 give 8; cell (1,2) has no piece.
+        ' Cell (1,1): areas 300 and 100 with CN 10 and 2 give 8; cell (1,2) has no piece; no cell
+        ' has index 3, whose column and row hold NODATA.
         AddLayer(host, folder, "GridCell", "CELL_X:Integer,CELL_Y:Integer,CELL_Area:Double,CN:Double",
                  {"POLYGON((0 0, 0 30, 10 30, 10 0, 0 0))", 1, 1, 400.0, 10.0},
                  {"POLYGON((10 0, 10 10, 20 10, 20 0, 10 0))", 1, 1, 400.0, 2.0},
                  {Square(20, 0), 2, 1, 100.0, 5.0},
-                 {Square(20, 20), 2, 2, 100.0, 7.0})
+                 {Square(20, 20), 2, 2, 100.0, 7.0},
+                 {Square(40, 40), 4, 4, 100.0, 3.5})
         Using New Dialogs(Sub(f)
                               Dialogs.Find(Of ComboBox)(f, Function(c) c.Name = "cboParam").SelectedItem = "Curve Number"
                               Dialogs.Click("OK")(f)
                           End Sub, Dialogs.Click("OK"))
-            Run(host, "QuareVik.GenerateASCIIGrid")
+            RunWithCommaCulture(host, "QuareVik.GenerateASCIIGrid")
         End Using
-        Assert.Equal({"ncols         2", "nrows         2", "xllcorner     2000", "yllcorner     2000", "cellsize      2000",
-                      "NODATA_value  -9999", " -9999 7", " 8 5"}, FileLines(folder, "LayersCN.asc"))
+        Assert.Equal({"ncols         4", "nrows         4", "xllcorner     2000", "yllcorner     2000", "cellsize      2000", "NODATA_value  -9999",
+                      " -9999 -9999 -9999 3.5", " -9999 -9999 -9999 -9999", " -9999 7 -9999 -9999", " 8 5 -9999 -9999"}, FileLines(folder, "LayersCN.asc"))
     End Sub
 
     <Fact>
