@@ -461,7 +461,7 @@ Public Class DesignGage
                         .WriteLine("Subbasin: " & pNameID)
                         If IsDBNull(value) Then value = ""
                         .WriteLine("   Gage: " & gagename)
-                        .WriteLine("   Total Storm Precipitation: " & value)
+                        .WriteLine("   Total Storm Precipitation: " & Convert.ToString(value, Globalization.CultureInfo.InvariantCulture))
                         .WriteLine("End:")
                         .WriteLine("")
                     End With

@@ -488,9 +488,8 @@ Public Class WeightedGage
                             End If
                         End If
                         metStreamW.WriteLine("   Gage: " & gageValue)
-                        ' The weight goes through the default Double-to-string conversion. The
-                        ' decimal separator in the file therefore follows the current culture.
-                        metStreamW.WriteLine("   Volume Weight: " & weight)
+                        ' The weight is written with a decimal point whatever the culture.
+                        metStreamW.WriteLine("   Volume Weight: " & weight.ToString(Globalization.CultureInfo.InvariantCulture))
                         metStreamW.WriteLine("   Temporal Distribution Weight: ")
                         intersectFeat = setRelation.Next
                     End While

@@ -126,7 +126,7 @@ Public Class MetModelJobTests
                               combo.SelectedItem = "10-Year 24-Hour"
                               Dialogs.Click("OK")(f)
                           End Sub)
-            Run(host, "QuareVik.DesignGage")
+            RunWithCommaCulture(host, "QuareVik.DesignGage")
         End Using
         Assert.Contains("100-Year 24-Hour", gages)
         Dim met = FileLines(folder, "Layers.met")
@@ -180,7 +180,7 @@ Public Class MetModelJobTests
         Dim folder = NewFolder()
         AddGageLayers(host, folder, 66.667)
         Using New Dialogs(Dialogs.Click("OK"))
-            Run(host, "QuareVik.WeightedGage")
+            RunWithCommaCulture(host, "QuareVik.WeightedGage")
         End Using
         Dim met = FileLines(folder, "Layers.met")
         Assert.Contains("   Precipitation Method: Weighted Gages", met)
