@@ -251,8 +251,8 @@ Public Class DesignGage
     ''' <summary>
     ''' Writes the met file for the focus map and copies the template storm-data and gage files
     ''' beside it. Returns OPERATION_CANCELLED_ERROR when the user declines the overwrite or the
-    ''' gage choice, or when a subbasin has a null name; on an exception it stops editing and
-    ''' rethrows.
+    ''' gage choice, or when a subbasin has a null name; on an exception it stops an edit session
+    ''' opened during the run, leaving the user's own session open, and rethrows.
     ''' </summary>
     Public Function DesignGageWk(ByVal apLayers As ApFramework9.ApLayers, ByVal title As String) As Long
         Dim value As Object
@@ -286,8 +286,11 @@ Public Class DesignGage
         Dim nullFlag As Boolean
         Dim bGageFileExists As Boolean
         Dim gFileTo As String
+        Dim bUserEditing As Boolean
 
         Try
+            ' An edit session open before the run is the user's, and is left as it is.
+            bUserEditing = apConfig.Editor.EditState = ESRI.ArcGIS.Editor.esriEditState.esriStateEditing
             Dim strRasterPath As String
             Dim strBasinRasterPath As String
             Dim strBasinName As String
@@ -502,8 +505,8 @@ Public Class DesignGage
 
             'cancel active edit operations and handle error
             With apConfig
-                ' An active edit session is stopped without saving its edits.
-                If .Editor.EditState = ESRI.ArcGIS.Editor.esriEditState.esriStateEditing Then
+                ' An edit session opened during the run is stopped without saving its edits.
+                If .Editor.EditState = ESRI.ArcGIS.Editor.esriEditState.esriStateEditing AndAlso Not bUserEditing Then
                     .Editor.StopOperation("")
                     .Editor.StopEditing(False)
                 End If

@@ -248,9 +248,12 @@ Public Class SubbasinTimeSeries
         Dim unitString As String
         Dim strBldr As System.Text.StringBuilder
         Dim skipZeroAreaSb As Boolean
+        Dim bUserEditing As Boolean
 
 
         Try
+            ' An edit session open before the run is the user's, and is left as it is.
+            bUserEditing = ApConfig.Editor.EditState = ESRI.ArcGIS.Editor.esriEditState.esriStateEditing
             rasterLocation = ApConfig.apProgMgr.GetRasterLocation(ApConfig.configNodeName(""), m_map.Name)
             ' Ensures a trailing backslash, so "D:\data" becomes "D:\data\" and the met file path
             ' becomes "D:\data\" & mapName & ".met".
@@ -436,8 +439,8 @@ Public Class SubbasinTimeSeries
             ' completion message.
             SubbasinTimeSeriesWk = 20000
         Catch ex As Exception
-            ' Any edit session still open is stopped without saving edits.
-            If ApConfig.Editor.EditState = ESRI.ArcGIS.Editor.esriEditState.esriStateEditing Then
+            ' An edit session opened during the run is stopped without saving edits.
+            If ApConfig.Editor.EditState = ESRI.ArcGIS.Editor.esriEditState.esriStateEditing AndAlso Not bUserEditing Then
                 ApConfig.Editor.StopOperation("")
                 ApConfig.Editor.StopEditing(False)
             End If

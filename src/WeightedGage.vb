@@ -242,7 +242,10 @@ Public Class WeightedGage
         ' For the step progressor
         Dim pStepProg As ESRI.ArcGIS.esriSystem.IStepProgressor
         Dim pStatusBar As ESRI.ArcGIS.esriSystem.IStatusBar
+        Dim bUserEditing As Boolean
         Try
+            ' An edit session open before the run is the user's, and is left as it is.
+            bUserEditing = ApConfig.Editor.EditState = esriEditState.esriStateEditing
             ' Define gage polygon features
             gagePolyLayer = apLayers.GetApLayerByTagName("GagePoly")
             gagePolyTheme = gagePolyLayer.pLayer
@@ -522,8 +525,8 @@ Public Class WeightedGage
                 Exit Function
             End With
         Catch ex As Exception
-            ' Check if editing is on
-            If ApConfig.Editor.EditState = esriEditState.esriStateEditing Then
+            ' Check if editing is on, in a session opened during the run
+            If ApConfig.Editor.EditState = esriEditState.esriStateEditing AndAlso Not bUserEditing Then
                 ApConfig.Editor.StopOperation("")
                 ApConfig.Editor.StopEditing(False)
             End If

@@ -65,6 +65,29 @@ Public Class MetModelJobTests
     End Sub
 
     <Fact>
+    Public Sub AFailedMetModelRunLeavesTheUsersEditSessionOpen()
+        For Each job In {"SubbasinTimeSeries", "DesignGage", "WeightedGage"}
+            Dim host As New Host
+            Dim folder = NewFolder()
+            ' No BasinHeader table: reading the unit system fails once the met file is open.
+            Dim subbasins = AddLayer(host, folder, "Subbasin", "HydroID:Integer,Name:String,RainDesign:Double", {Square(0, 0), 1, "W10", 4.5})
+            AddLayer(host, folder, "GagePoly", "HydroID:Integer,Name:String", {Square(0, 0), 101, "G1"})
+            AddLayer(host, folder, "IntersectPoly", "KeyFrom:Integer,KeyTo:Integer,PctTo:Double", {Square(0, 0), 101, 1, 100.0})
+            Dim editor = QuareVik.ApConfig.Editor
+            editor.StartEditing(Workspace.Open(folder))
+            Dim feature = subbasins.FeatureClass.Search(Nothing, False).NextFeature()
+            feature.Value(subbasins.FeatureClass.FindField("Name")) = "W11"
+            feature.Store()
+            Using dialogs As New Dialogs(Dialogs.Click("OK"), Dialogs.Click("OK"))
+                Run(host, "QuareVik." & job)
+                Assert.Contains("BasinHeader999", dialogs.Messages.Last())
+            End Using
+            Assert.Equal(ESRI.ArcGIS.Editor.esriEditState.esriStateEditing, editor.EditState)
+            Assert.Equal({"W11"}, Values(subbasins, "Name"))
+        Next
+    End Sub
+
+    <Fact>
     Public Sub HMSProjectSetupWritesTheProjectAndCopiesTheModelFiles()
         Dim host As New Host
         Dim folder = NewFolder()
