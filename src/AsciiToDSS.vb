@@ -158,6 +158,7 @@ Public NotInheritable Class AsciiToDSS
                 ' The DSS file is written only when the converter has finished with exit code 0.
                 asc2dssGridProcess.WaitForExit()
                 bSuccess = bSuccess AndAlso asc2dssGridProcess.ExitCode = 0
+                asc2dssGridProcess.Dispose()
 
                 If bSuccess = True Then
                     MsgBox("DSS file " & HMSASCIIToDSSForms.AsciiToDSSForm.txtDSS.Text & " is successfully created!", MsgBoxStyle.OkOnly, m_caption)

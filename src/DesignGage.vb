@@ -522,6 +522,11 @@ Public Class DesignGage
                 pStepProgressor.Hide()
             End If
 
+            If Not pFeatCursor Is Nothing Then
+                Call ReleaseComObject(pFeatCursor)
+                pFeatCursor = Nothing
+            End If
+
             If Not (BasinString Is Nothing) Then
                 ' The writer is flushed and closed before the stream so that buffered lines reach
                 ' the file.

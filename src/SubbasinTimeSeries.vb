@@ -453,6 +453,10 @@ Public Class SubbasinTimeSeries
             ' exists yet, so each release is null-checked. Each writer is flushed and closed
             ' before its stream.
             If Not stPro Is Nothing Then stPro.Hide()
+            If Not fsRef_FeatCur Is Nothing Then
+                ReleaseComObject(fsRef_FeatCur)
+                fsRef_FeatCur = Nothing
+            End If
             If Not csvWriter Is Nothing Then
                 csvWriter.Flush()
                 csvWriter.Close()

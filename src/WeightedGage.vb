@@ -411,6 +411,7 @@ Public Class WeightedGage
                 metStreamW.WriteLine("")
 
                 ' recreate the query cursor
+                ReleaseComObject(subbasinsCursor)
                 subbasinsCursor = fcSubbasin.Search(Nothing, False)
                 subbasinsFeat = subbasinsCursor.NextFeature
                 ' Join intersect object class to subbasin class 
