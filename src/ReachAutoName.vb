@@ -217,7 +217,7 @@ Imports ApFramework9
     End Sub
     ''' <summary>
     ''' Worker that writes "R" &amp; HydroID*10 into NAME for every feature. It returns 0 on
-    ''' success; on any error it discards all edits and rethrows.
+    ''' success; on any error it discards the edits of its own session and rethrows.
     ''' </summary>
     Function RiverAutoNameWk(ByVal apLayers As ApLayers, ByVal title As String) As Long
         Dim apLayer As ApLayer, hydrographyFC As IFeatureClass
@@ -231,6 +231,7 @@ Imports ApFramework9
         Dim nameField As ApField
         Dim dataset As IDataset
         Dim tmpval As Object
+        Dim editStarted As Boolean
         Try
 
             'we'll need the hydrography thms and river name field
@@ -281,6 +282,7 @@ Imports ApFramework9
                 ' Stores made outside this edit session would not be covered by the save or
                 ' discard below.
                 ApConfig.Editor.StartEditing(editWorkspace)
+                editStarted = True
                 ApConfig.Editor.StartOperation()
 
                 PolyId = 0
@@ -337,8 +339,9 @@ Imports ApFramework9
 
 
         Catch ex As Exception
-            'in case of bad error the operation has to be aborted.
-            If (ApConfig.Editor.EditState = esriEditState.esriStateEditing) Then
+            'in case of bad error the operation has to be aborted; a session the user had open
+            'before this one could start is left as it is.
+            If editStarted AndAlso (ApConfig.Editor.EditState = esriEditState.esriStateEditing) Then
                 ApConfig.Editor.StopOperation("")
                 ApConfig.Editor.StopEditing(False)
             End If

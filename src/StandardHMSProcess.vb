@@ -214,6 +214,7 @@ Imports ESRI.APWR.ApHydro
         Dim routeFld As IField
         Dim msg As String
         Dim mapSelectionWasEmpty As Boolean = False 'whether the selection set was empty
+        Dim editStarted As Boolean = False 'whether this function started the edit session
 
         Try
 
@@ -293,6 +294,7 @@ Imports ESRI.APWR.ApHydro
 
             'editing the subbasin layer
             ApConfig.Editor.StartEditing(pWorkspaceEdit)
+            editStarted = True
             ApConfig.Editor.StartOperation()
 
             subbasinFeati = 0
@@ -414,7 +416,8 @@ Imports ESRI.APWR.ApHydro
             Exit Function
 
         Catch ex As Exception
-            If ApConfig.Editor.EditState = esriEditState.esriStateEditing Then
+            ' A session the user had open before this one could start is left as it is.
+            If editStarted AndAlso ApConfig.Editor.EditState = esriEditState.esriStateEditing Then
                 ApConfig.Editor.StopOperation("")
                 ApConfig.Editor.StopEditing(False)
             End If

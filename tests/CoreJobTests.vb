@@ -43,6 +43,35 @@ Public Class CoreJobTests
         Assert.Equal({"R70"}, Values(rivers, "Name"))
     End Sub
 
+    ''' <summary>
+    ''' The user's own edit session, opened through ArcMap's editor on the layer's workspace, with an
+    ''' unsaved edit: the field of the first feature set to the value.
+    ''' </summary>
+    Friend Shared Sub EditAsTheUser(ByVal layer As IFeatureLayer, ByVal field As String, ByVal value As Object)
+        QuareVik.ApConfig.Editor.StartEditing(CType(layer.FeatureClass, IDataset).Workspace)
+        Dim feature = layer.FeatureClass.GetFeature(1)
+        feature.Value(layer.FeatureClass.FindField(field)) = value
+        feature.Store()
+    End Sub
+
+    <Fact>
+    Public Sub AnEditSessionTheUserHasOpenStaysOpenWithItsEdits()
+        Dim host As New Host
+        Dim folder = NewFolder()
+        AddShapefile(host, folder, "Subbasin", "HydroID,LossMet,TransMet,BaseMet", {Square(0, 0), 1, "1", "1", "1"})
+        Dim rivers = AddLayer(host, folder, "River", "HydroID:Integer,Name:String", {"LINESTRING(0 0, 5 5)", 7, "old"})
+        EditAsTheUser(rivers, "Name", "mine")
+        Using dialogs As New Dialogs(Dialogs.Click("OK"), Dialogs.Click("OK"), Dialogs.Click("OK"), Dialogs.Click("OK"), Dialogs.Click("OK"))
+            Run(host, "QuareVik.ReachAutoName")
+            Assert.StartsWith("RiverAutoNameWp: The editor is already editing", dialogs.Messages.Last())
+            Assert.Equal({"mine"}, Values(rivers, "Name"))
+            Run(host, "QuareVik.StandardHMSProcess")
+            Assert.StartsWith("SelectHMSProcessWp: The editor is already editing", dialogs.Messages.Last())
+        End Using
+        Assert.Equal({"mine"}, Values(rivers, "Name"))
+        Assert.True(Workspace.Open(folder).IsBeingEdited())
+    End Sub
+
     <Fact>
     Public Sub ANullHydroIDStopsTheNamingAndLeavesTheLayerAsItWas()
         Dim host As New Host
