@@ -250,8 +250,6 @@ Imports ApFramework9
                 nameField = apLayer.Fields.GetApFieldByTagName("NAME")
 
 
-                'get all the records from this hydrography theme
-                fCursor = hydrographyFC.Search(Nothing, False)
                 nFeats = hydrographyFC.FeatureCount(Nothing)
 
                 'init progress partial bar to track the calculation process
@@ -272,18 +270,20 @@ Imports ApFramework9
                 m_mousecursor.SetCursor(2)
                 m_app.StatusBar.Message(0) = "Computing river autoname."
 
-                'following loop calculates the names and updates the feature
-                feat = fCursor.NextFeature
-
                 'need to start using the editor object
                 dataset = hydrographyFC
                 editWorkspace = dataset.Workspace
                 Call m_utilsGen.Try2RegisterAsVersioned(dataset, True)
-                ' Stores made outside this edit session would not be covered by the save or
-                ' discard below.
+                ' The features are fetched inside this edit session, so their stores are covered
+                ' by the save or discard below.
                 ApConfig.Editor.StartEditing(editWorkspace)
                 editStarted = True
                 ApConfig.Editor.StartOperation()
+
+                'get all the records from this hydrography theme
+                fCursor = hydrographyFC.Search(Nothing, False)
+                'following loop calculates the names and updates the feature
+                feat = fCursor.NextFeature
 
                 PolyId = 0
                 ' Continue turns false once the user presses Esc, and the cancel is then raised as
