@@ -427,6 +427,13 @@ Imports ESRI.APWR.ApHydro
             If Not (pStepPro Is Nothing) Then
                 pStepPro.Hide()
             End If
+            ' The cursors still set here were left by a cancel or a failure.
+            If Not pSubbasinFeatureCursor Is Nothing Then
+                ReleaseComObject(pSubbasinFeatureCursor)
+            End If
+            If Not pRiverFeatureCursor Is Nothing Then
+                ReleaseComObject(pRiverFeatureCursor)
+            End If
             m_activeview.Refresh()
         End Try
     End Function
