@@ -263,6 +263,7 @@ Public Class CNBasinStatistics
 
         Dim rasterAnalysisEnv As IRasterAnalysisEnvironment
         Dim extractOp As ESRI.ArcGIS.SpatialAnalyst.IExtractionOp
+        Dim editStarted As Boolean
 
         Try
             subbasinLayer = apLayers.GetApLayerByTagName("Subbasin")
@@ -324,6 +325,7 @@ Public Class CNBasinStatistics
             ' The CNStat rows are written inside an edit session on that table's workspace, and
             ' the loop saves it in batches.
             ApConfig.Editor.StartEditing(endwork_space)
+            editStarted = True
             ApConfig.Editor.StartOperation()
 
             i = 0
@@ -492,7 +494,8 @@ Public Class CNBasinStatistics
         Catch ex As Exception
             ' Stop only a session that is still open; StopEditing(False) discards rows not yet
             ' saved. The exception is rethrown, so callers see it rather than the return code.
-            If ApConfig.Editor.EditState = ESRI.ArcGIS.Editor.esriEditState.esriStateEditing Then
+            ' A session the user had open before this one could start is left as it is.
+            If editStarted AndAlso ApConfig.Editor.EditState = ESRI.ArcGIS.Editor.esriEditState.esriStateEditing Then
                 ApConfig.Editor.StopOperation("")
                 ApConfig.Editor.StopEditing(False)
             End If

@@ -210,6 +210,7 @@ Public Class GenerateCNLayer : Inherits ESRI.ArcGIS.Utility.BaseClasses.BaseComm
         Dim pCatchmentCur As IFeatureCursor
         Dim rowCount As Long
         Dim rowIndex As Long
+        Dim editStarted As Boolean
         Try
             Dim vPctA As Double
             Dim vPctB As Double
@@ -317,6 +318,7 @@ Public Class GenerateCNLayer : Inherits ESRI.ArcGIS.Utility.BaseClasses.BaseComm
             ' This runs before the edit session starts on the feature class workspace.
             m_utilsGen.Try2RegisterAsVersioned(pDataset, True)
             ApConfig.Editor.StartEditing(pWS)
+            editStarted = True
             ApConfig.Editor.StartOperation()
             Dim cnt As Long = 0
             Dim pCancelTracker As ITrackCancel
@@ -388,8 +390,9 @@ Public Class GenerateCNLayer : Inherits ESRI.ArcGIS.Utility.BaseClasses.BaseComm
             ReleaseComObject(pCatchmentCur)
         Catch ex As Exception
             ' On failure or cancel this discards only the edits since the last batch save. Earlier
-            ' batches were already saved with StopEditing(True).
-            If ApConfig.Editor.EditState = esriEditState.esriStateEditing Then
+            ' batches were already saved with StopEditing(True). A session the user had open
+            ' before this one could start is left as it is.
+            If editStarted AndAlso ApConfig.Editor.EditState = esriEditState.esriStateEditing Then
                 ApConfig.Editor.StopOperation("")
                 ApConfig.Editor.StopEditing(False)
             End If

@@ -270,6 +270,7 @@ Public Class GenerateLUSTGrid
         Dim pRLayerGroup As ApLayer
         Dim pRLayerSpatialN As ApLayer
         Dim pRasWS As IWorkspace
+        Dim editStarted As Boolean
 
 
         Try
@@ -353,6 +354,7 @@ Public Class GenerateLUSTGrid
             m_utilsGen.Try2RegisterAsVersioned(pDataset, True)
 
             ApConfig.Editor.StartEditing(pWS)
+            editStarted = True
             ApConfig.Editor.StartOperation()
 
             ctr = 0
@@ -470,8 +472,9 @@ Public Class GenerateLUSTGrid
         Catch ex As Exception
 
             ' Leaves the editor without saving, so only edits since the last batch save are lost.
-            ' Already saved batches are not undone.
-            If ApConfig.Editor.EditState() = esriEditState.esriStateEditing Then
+            ' Already saved batches are not undone. A session the user had open before this one
+            ' could start is left as it is.
+            If editStarted AndAlso ApConfig.Editor.EditState() = esriEditState.esriStateEditing Then
                 ApConfig.Editor.StopOperation("")
                 ApConfig.Editor.StopEditing(False)
             End If

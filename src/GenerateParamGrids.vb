@@ -343,6 +343,7 @@ Public Class GenerateParamGrids
         Dim value4 As Double
         Dim totalValue As Double
         Dim ra As IRaster
+        Dim editStarted As Boolean
 
         Try
 
@@ -454,6 +455,7 @@ Public Class GenerateParamGrids
             ' All CN writes happen inside an edit session, so the catch block can discard the
             ' unsaved part.
             ApConfig.Editor.StartEditing(workspace)
+            editStarted = True
             ApConfig.Editor.StartOperation()
 
             iCnt = 0
@@ -577,8 +579,8 @@ Public Class GenerateParamGrids
 
         Catch ex As Exception
             ' Only the edits since the last save are discarded. Batches saved earlier stay in the
-            ' data.
-            If ApConfig.Editor.EditState = ESRI.ArcGIS.Editor.esriEditState.esriStateEditing Then
+            ' data. A session the user had open before this one could start is left as it is.
+            If editStarted AndAlso ApConfig.Editor.EditState = ESRI.ArcGIS.Editor.esriEditState.esriStateEditing Then
                 ApConfig.Editor.StopOperation("")
                 ApConfig.Editor.StopEditing(False)
             End If

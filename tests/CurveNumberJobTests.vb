@@ -132,6 +132,31 @@ Public Class CurveNumberJobTests
     End Sub
 
     <Fact>
+    Public Sub AnEditSessionTheUserHasOpenStaysOpenWithItsEdits()
+        Dim host As New Host
+        Dim folder = NewFolder()
+        AddGrid(host, folder, "HydroDEM", 10, {"5 4 3"})
+        Dim soil = AddLayer(host, folder, "SoilLUPoly", "LandUse:Integer,PctA:Double,PctB:Double,PctC:Double,PctD:Double,SoilCode:String,CN:Double",
+                            {Square(0, 0), 11, 50.0, 50.0, 0.0, 0.0, "AB", 65.0})
+        AddTable(host, folder, "CNLookup", "Value:Integer,A:Double,B:Double,C:Double,D:Double", Lookup)
+        AddLayer(host, folder, "Subbasin", "HydroID:Integer", {Square(0, 0), 7})
+        CoreJobTests.EditAsTheUser(soil, "SoilCode", "mine")
+        Dim chooseDEM As Action(Of Form) = Sub(f)
+                                               Dim grids = Dialogs.Find(Of ComboBox)(f, Function(c) c.Name = "SoilLUCNGrid")
+                                               grids.SelectedIndex = grids.FindStringExact("HydroDEM")
+                                               Dialogs.Click("OK")(f)
+                                           End Sub
+        Using dialogs As New Dialogs(Enumerable.Repeat(Dialogs.Click("OK"), 6).Concat({chooseDEM}).ToArray())
+            For Each job In {"GenerateCNLayer", "GenerateParamGrids", "GenerateLUSTGrid", "CNBasinStatistics"}
+                Run(host, "QuareVik." & job)
+                Assert.Contains("The editor is already editing", dialogs.Messages.Last())
+                Assert.Equal({"mine"}, Values(soil, "SoilCode"))
+            Next
+        End Using
+        Assert.True(Workspace.Open(folder).IsBeingEdited())
+    End Sub
+
+    <Fact>
     Public Sub CNBasinStatisticsChecksTheGridsTableItsLUSoilFieldAndTheSubbasinID()
         Dim host As New Host
         Dim folder = NewFolder()
