@@ -358,11 +358,13 @@ Public Class GenerateCNLayer : Inherits ESRI.ArcGIS.Utility.BaseClasses.BaseComm
                         ' The curve number is the soil-group percentages weighted by the lookup
                         ' values and divided by their sum, so percentages need not total 100. With
                         ' 50, 30, 20, 0 and A=61, B=75, C=83, D=87 it gives (3050+2250+1660+0)/100
-                        ' = 69.6. If all four are zero, the Double division yields NaN instead of
-                        ' raising an error.
-                        cnValue = ((fValA * vPctA) + (fValB * vPctB) + (fValC * vPctC) + (fValD * vPctD)) / sum
-                        pCatchmentFeat.Value(cnIndex) = cnValue
-                        pCatchmentFeat.Store()
+                        ' = 69.6. A polygon whose four percentages are all zero has no weighted
+                        ' value and keeps its existing CN value.
+                        If sum <> 0 Then
+                            cnValue = ((fValA * vPctA) + (fValB * vPctB) + (fValC * vPctC) + (fValD * vPctD)) / sum
+                            pCatchmentFeat.Value(cnIndex) = cnValue
+                            pCatchmentFeat.Store()
+                        End If
                     End If
                 End If
 

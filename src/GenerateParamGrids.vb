@@ -501,13 +501,15 @@ Public Class GenerateParamGrids
                         totalValue = value1 + value2 + value3 + value4
                         ' Weighted mean of the lookup values by soil-group share. The shares need
                         ' not add up to 100 because the sum is divided out. For example, PctA 50,
-                        ' PctB 50, A 60, B 70 gives (50*60 + 50*70)/100 = 65. When all four shares
-                        ' are 0 this is 0/0, which in Double math gives NaN rather than an error.
-                        paramValue = ((value1 * paraA + value2 * paraB + value3 * paraC + value4 * paraD) / totalValue)
+                        ' PctB 50, A 60, B 70 gives (50*60 + 50*70)/100 = 65. A feature whose four
+                        ' shares are all 0 has no weighted value and keeps its current CN value.
+                        If totalValue <> 0 Then
+                            paramValue = ((value1 * paraA + value2 * paraB + value3 * paraC + value4 * paraD) / totalValue)
 
-                        'set the CN field with its CN value
-                        pFeat.Value(paramField) = paramValue
-                        pFeat.Store()
+                            'set the CN field with its CN value
+                            pFeat.Value(paramField) = paramValue
+                            pFeat.Store()
+                        End If
 
                     End If
 
