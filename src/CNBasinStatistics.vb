@@ -296,6 +296,7 @@ Public Class CNBasinStatistics
                     esriSelectionType.esriSelectionTypeIDSet, _
                     esriSelectionOption.esriSelectionOptionNormal, _
                     scratchworkspace)
+                ssCount = selectionSet.Count
             End If
 
             ' A non-recycling cursor, so each fetched feature stays valid after the next fetch.
@@ -304,8 +305,8 @@ Public Class CNBasinStatistics
             statusbar = m_app.StatusBar
             pStepProgressor = statusbar.ProgressBar
             pStepProgressor.Show()
-            ' ssCount is the user's selection count. When every feature is processed because
-            ' nothing was selected, it stays 0, and the bar is shown but not stepped.
+            ' ssCount is the number of subbasins processed: the user's selection, or every
+            ' subbasin when nothing was selected.
             If ssCount > 1 Then
                 pStepProgressor.MaxRange = ssCount
                 pStepProgressor.MinRange = 0

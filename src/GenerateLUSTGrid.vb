@@ -323,6 +323,7 @@ Public Class GenerateLUSTGrid
                 sWSF = New ScratchWorkspaceFactory
                 pWS = sWSF.DefaultScratchWorkspace()
                 selectedIDs = pClass.Select(Nothing, esriSelectionType.esriSelectionTypeIDSet, esriSelectionOption.esriSelectionOptionNormal, pWS)
+                totalNumFeat = selectedIDs.Count
             End If
 
             ' A non-recycling cursor gives each fetched feature its own object while its value is
