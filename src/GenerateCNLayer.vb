@@ -208,6 +208,7 @@ Public Class GenerateCNLayer : Inherits ESRI.ArcGIS.Utility.BaseClasses.BaseComm
     Public Function GenerateCNWk(ByVal apLayers As ApLayers, ByVal title As String) As Long
         Dim pStepProgressor As IStepProgressor
         Dim pCatchmentCur As IFeatureCursor
+        Dim pCursor As ICursor
         Dim rowCount As Long
         Dim rowIndex As Long
         Dim editStarted As Boolean
@@ -262,7 +263,7 @@ Public Class GenerateCNLayer : Inherits ESRI.ArcGIS.Utility.BaseClasses.BaseComm
             Dim ht As Hashtable = New Hashtable
             ' The whole lookup table is loaded into memory once, keyed by land-use value, so each
             ' polygon needs no further table query.
-            Dim pCursor As ICursor = pLUVTable.Search(Nothing, False)
+            pCursor = pLUVTable.Search(Nothing, False)
             Dim pRow As IRow = pCursor.NextRow
             Do Until pRow Is Nothing
                 Dim ht2 As Hashtable = New Hashtable
@@ -286,6 +287,7 @@ Public Class GenerateCNLayer : Inherits ESRI.ArcGIS.Utility.BaseClasses.BaseComm
             ' The cursors are released explicitly so their COM references do not wait for garbage
             ' collection.
             ReleaseComObject(pCursor)
+            pCursor = Nothing
             ' Only the currently selected polygons are updated. A non-zero result stops the run
             ' before any edit session is opened.
             Dim returnres As Long = m_hmsFunctions.GetSelectionFeatureLayer(pSLUVLayer, pCatchmentCur, rowCount, Nothing, False)
@@ -390,6 +392,7 @@ Public Class GenerateCNLayer : Inherits ESRI.ArcGIS.Utility.BaseClasses.BaseComm
             ApConfig.Editor.StopEditing(True)
             GenerateCNWk = 0
             ReleaseComObject(pCatchmentCur)
+            pCatchmentCur = Nothing
         Catch ex As Exception
             ' On failure or cancel this discards only the edits since the last batch save. Earlier
             ' batches were already saved with StopEditing(True). A session the user had open
@@ -405,6 +408,9 @@ Public Class GenerateCNLayer : Inherits ESRI.ArcGIS.Utility.BaseClasses.BaseComm
             ' The progressor is hidden and the view refreshed whether the run succeeded, failed or
             ' was cancelled.
             If Not pStepProgressor Is Nothing Then pStepProgressor.Hide()
+            ' A cursor still set here was left by a duplicate lookup value, a cancel or a failure.
+            If Not pCursor Is Nothing Then ReleaseComObject(pCursor)
+            If Not pCatchmentCur Is Nothing Then ReleaseComObject(pCatchmentCur)
             m_activeview.Refresh()
         End Try
     End Function

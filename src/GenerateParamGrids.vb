@@ -413,6 +413,7 @@ Public Class GenerateParamGrids
 
             ' Releasing the cursor at once frees the table before the edit session starts.
             ReleaseComObject(pTabCur)
+            pTabCur = Nothing
 
             lResults = Me.m_hmsFunctions.GetSelectionFeatureLayer(pFeatureLayer, _
                                                                   pFeatCur, _
@@ -542,6 +543,7 @@ Public Class GenerateParamGrids
 
             ' The feature cursor is released before the class is queried again.
             ReleaseComObject(pFeatCur)
+            pFeatCur = Nothing
 
             ' A null filter selects every feature in the class, not only the processed selection.
             ' The grid therefore also carries the existing CN values of features that were not
@@ -593,6 +595,13 @@ Public Class GenerateParamGrids
         Finally
             If Not pStepProgressor Is Nothing Then
                 pStepProgressor.Hide()
+            End If
+            ' A cursor still set here was left by a duplicate lookup value, a cancel or a failure.
+            If Not pTabCur Is Nothing Then
+                ReleaseComObject(pTabCur)
+            End If
+            If Not pFeatCur Is Nothing Then
+                ReleaseComObject(pFeatCur)
             End If
 
             ' The refresh runs on success and on failure alike, so the view reflects whatever
