@@ -369,11 +369,16 @@ Public Class ComputeHMSParams
                     Do Until pRow Is Nothing
 
                         ' Cancellation is checked once per row. Values stored before the cancel
-                        ' stay written, and the join is left on the layer.
+                        ' stay written: the edit session is saved and closed, and the join is
+                        ' removed, as after the last row.
                         If Not trackCancel.Continue() Then
 
                             errorMsg = "Operation cancelled by the user!"
                             SubbasinParamsWk = errorMsg
+                            ReleaseComObject(pcursor)
+                            pcursor = Nothing
+                            gp.CleanupEditSession(False)
+                            ESRI.APWR.ApHydro.GDBHelper.RemoveAllJoinsLayer(fLayer, errorMsg)
                             Exit Function
 
                         End If
@@ -424,8 +429,7 @@ Public Class ComputeHMSParams
             ' were a result.
             SubbasinParamsWk = ex.ToString
         Finally
-            ' This covers the cancel, failure and exception exits, where the loop's own release
-            ' never runs.
+            ' This covers the exception exits, where the loop's own release never runs.
             If Not pcursor Is Nothing Then
                 ReleaseComObject(pcursor)
                 pcursor = Nothing
