@@ -308,18 +308,19 @@ Public Class IntersectPolygons
             Dim GPUtil As ESRI.ArcGIS.Geoprocessing.GeoProcessor
             GPUtil = New ESRI.ArcGIS.Geoprocessing.GeoProcessor
 
-            ' An exception from the tool is swallowed. pGPProcess then stays Nothing, the generic
-            ' error at 277 is returned, and the second command execution at 270 is skipped.
+            ' When the tool throws, pGPProcess stays Nothing: the command line window is closed
+            ' again and the generic error is returned with the tool's message.
             Try
                 pGPProcess = GPUtil.Execute("IntersectAreas_archydro", pVariableArray, Nothing)
                 pCmdItem.Execute()
 
 
             Catch ex As Exception
-
+                strmsg = ex.Message
             End Try
             If pGPProcess Is Nothing Then
-                Return "Error occured while intersecting polygons!"
+                pCmdItem.Execute()
+                Return "Error occured while intersecting polygons! " & strmsg
             Else
                 ' Results whose maximum severity is below error, such as warnings only, count as
                 ' success and their messages are not collected.
