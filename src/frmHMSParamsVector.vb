@@ -66,7 +66,8 @@ Public Class frmHMSParamsVector
                 lyr = m_map.Layer(i)
                 If TypeOf lyr Is IFeatureLayer Then
                     flyr = lyr
-                    If flyr.FeatureClass.ShapeType = esriGeometryType.esriGeometryPolygon Then
+                    ' A layer whose data source is broken has no feature class and is not listed.
+                    If flyr.FeatureClass IsNot Nothing AndAlso flyr.FeatureClass.ShapeType = esriGeometryType.esriGeometryPolygon Then
                         FC = flyr.FeatureClass
                         cbo.Items.Add(FC.AliasName)
                     End If
