@@ -288,8 +288,17 @@ Public Class GenerateCNLayer : Inherits ESRI.ArcGIS.Utility.BaseClasses.BaseComm
             ' collection.
             ReleaseComObject(pCursor)
             pCursor = Nothing
-            ' Only the currently selected polygons are updated. A non-zero result stops the run
-            ' before any edit session is opened.
+
+            Dim pDataset As IDataset = pSLUVFC
+            Dim pWS As IWorkspace = pDataset.Workspace
+            ' This runs before the edit session starts on the feature class workspace.
+            m_utilsGen.Try2RegisterAsVersioned(pDataset, True)
+            ApConfig.Editor.StartEditing(pWS)
+            editStarted = True
+            ApConfig.Editor.StartOperation()
+            ' Only the currently selected polygons are updated. Their cursor is opened inside the
+            ' edit session, so the stores belong to it. A non-zero result stops the run before any
+            ' feature is edited.
             Dim returnres As Long = m_hmsFunctions.GetSelectionFeatureLayer(pSLUVLayer, pCatchmentCur, rowCount, Nothing, False)
             If returnres <> 0 Then
                 msg = "Could not get the selection set for " & lookupApLayer.Name & ",Operation cancelled!"
@@ -315,13 +324,6 @@ Public Class GenerateCNLayer : Inherits ESRI.ArcGIS.Utility.BaseClasses.BaseComm
 
             Dim pCatchmentFeat As IFeature = pCatchmentCur.NextFeature
 
-            Dim pDataset As IDataset = pSLUVFC
-            Dim pWS As IWorkspace = pDataset.Workspace
-            ' This runs before the edit session starts on the feature class workspace.
-            m_utilsGen.Try2RegisterAsVersioned(pDataset, True)
-            ApConfig.Editor.StartEditing(pWS)
-            editStarted = True
-            ApConfig.Editor.StartOperation()
             Dim cnt As Long = 0
             Dim pCancelTracker As ITrackCancel
             pCancelTracker = New CancelTracker

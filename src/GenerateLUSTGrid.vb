@@ -326,10 +326,6 @@ Public Class GenerateLUSTGrid
                 totalNumFeat = selectedIDs.Count
             End If
 
-            ' A non-recycling cursor gives each fetched feature its own object while its value is
-            ' set and stored.
-            selectedIDs.Search(Nothing, False, pCursor)
-
             winStatusBar = m_app.StatusBar
             pProgBar = winStatusBar.ProgressBar
 
@@ -346,7 +342,6 @@ Public Class GenerateLUSTGrid
             m_mousecursor.SetCursor(2)
             m_app.StatusBar.Message(0) = "Computing landuse soil type field.."
 
-            pFeature = pCursor.NextFeature
             pDataset = pClass
 
             pWS = pDataset.Workspace
@@ -357,6 +352,11 @@ Public Class GenerateLUSTGrid
             ApConfig.Editor.StartEditing(pWS)
             editStarted = True
             ApConfig.Editor.StartOperation()
+
+            ' A non-recycling cursor gives each fetched feature its own object while its value is
+            ' set and stored. It is opened inside the edit session, so the stores belong to it.
+            selectedIDs.Search(Nothing, False, pCursor)
+            pFeature = pCursor.NextFeature
 
             ctr = 0
             Dim pT As ITrackCancel

@@ -415,6 +415,16 @@ Public Class GenerateParamGrids
             ReleaseComObject(pTabCur)
             pTabCur = Nothing
 
+            pDataset = paramPolyTable
+            workspace = pDataset.Workspace
+            Me.m_utilsGen.Try2RegisterAsVersioned(pDataset, True)
+
+            ' All CN writes happen inside an edit session, so the catch block can discard the
+            ' unsaved part. The feature cursor is opened inside it, so the stores belong to it.
+            ApConfig.Editor.StartEditing(workspace)
+            editStarted = True
+            ApConfig.Editor.StartOperation()
+
             lResults = Me.m_hmsFunctions.GetSelectionFeatureLayer(pFeatureLayer, _
                                                                   pFeatCur, _
                                                                   pFeatCount, _
@@ -448,16 +458,6 @@ Public Class GenerateParamGrids
             m_app.StatusBar.Message(0) = "Computing Curve Number.."
 
             pFeat = pFeatCur.NextFeature()
-
-            pDataset = paramPolyTable
-            workspace = pDataset.Workspace
-            Me.m_utilsGen.Try2RegisterAsVersioned(pDataset, True)
-
-            ' All CN writes happen inside an edit session, so the catch block can discard the
-            ' unsaved part.
-            ApConfig.Editor.StartEditing(workspace)
-            editStarted = True
-            ApConfig.Editor.StartOperation()
 
             iCnt = 0
             trkCan = New CancelTracker
