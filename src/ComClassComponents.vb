@@ -51,8 +51,8 @@ Public Class ToolBar
           Microsoft.Win32.Registry.CurrentUser.OpenSubKey( _
           sub_key, True), Microsoft.Win32.RegistryKey)
         If Not regToolbar Is Nothing Then
-            ' The subkey named after this class ID must exist here, or DeleteSubKey throws.
-            regToolbar.DeleteSubKey(ToolbarName)
+            ' The subkey named after this class ID is deleted; an absent one is no error.
+            regToolbar.DeleteSubKey(ToolbarName, False)
             regToolbar.Close()
         End If
 
@@ -152,7 +152,7 @@ Public Class ToolbarProject
           Microsoft.Win32.Registry.CurrentUser.OpenSubKey( _
           sub_key, True), Microsoft.Win32.RegistryKey)
         If Not regToolbar Is Nothing Then
-            regToolbar.DeleteSubKey(ToolbarName)
+            regToolbar.DeleteSubKey(ToolbarName, False)
             regToolbar.Close()
         End If
 

@@ -51,9 +51,8 @@ Public Class MenuUtility
         strSubKey = "Software\ESRI\ArcCatalog\Settings\PremierToolbars\"
         key = Registry.CurrentUser.OpenSubKey(strSubKey, True)
         If Not key Is Nothing Then
-            ' DeleteSubKey raises an exception when the subkey is absent, so this expects Reg to
-            ' have run for the same user.
-            key.DeleteSubKey(strParse)
+            ' An absent subkey, when Reg did not run for the same user, is no error.
+            key.DeleteSubKey(strParse, False)
             key.Close()
         End If
 
@@ -144,7 +143,7 @@ Public Class MenuUtilityMain
         strSubKey = "Software\ESRI\ArcCatalog\Settings\PremierToolbars\"
         key = Registry.CurrentUser.OpenSubKey(strSubKey, True)
         If Not key Is Nothing Then
-            key.DeleteSubKey(strParse)
+            key.DeleteSubKey(strParse, False)
             key.Close()
         End If
 

@@ -32,8 +32,8 @@ Public Class HMSProjectSetupMenu
         Dim menuKey As String = regKey.Substring(regKey.LastIndexOf("\") + 1)
         Dim key As RegistryKey = Registry.CurrentUser.OpenSubKey(regRoot, True)
         If Not key Is Nothing Then
-            ' Expects the subkey that Reg created; DeleteSubKey throws if it is missing.
-            key.DeleteSubKey(menuKey)
+            ' Deletes the subkey that Reg created; an absent one is no error.
+            key.DeleteSubKey(menuKey, False)
             key.Close()
         End If
     End Sub

@@ -53,8 +53,7 @@ Public Class MenuBasinCharacteristics
     End Sub
 
     ''' <summary>
-    ''' DeleteSubKey throws when the subkey is absent. By that point the category entry has already
-    ''' been removed.
+    ''' Removes the category entry, then the PremierToolbars subkey; an absent subkey is no error.
     ''' </summary>
     <ComUnregisterFunction()> _
     Public Shared Sub Unreg(ByVal regKey As String)
@@ -74,7 +73,7 @@ Public Class MenuBasinCharacteristics
 
         regKeyTB = Registry.CurrentUser.OpenSubKey(toolbarKey, True)
         If Not (regKeyTB Is Nothing) Then
-            regKeyTB.DeleteSubKey(ToolbarName)
+            regKeyTB.DeleteSubKey(ToolbarName, False)
 
             regKeyTB.Close()
 

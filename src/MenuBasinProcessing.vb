@@ -51,8 +51,8 @@ Public Class MenuBasinProcessing
     End Sub
 
     ''' <summary>
-    ''' Throws from DeleteSubKey if registration never created the subkey, after the category entry
-    ''' is already gone.
+    ''' Removes the category entry, then the PremierToolbars subkey; an absent subkey, when
+    ''' registration never created it, is no error.
     ''' </summary>
     <ComUnregisterFunction()> _
     Public Shared Sub Unreg(ByVal regKey As String)
@@ -71,7 +71,7 @@ Public Class MenuBasinProcessing
 
         regKeyTB = Registry.CurrentUser.OpenSubKey(toolbarKey, True)
         If Not regKeyTB Is Nothing Then
-            regKeyTB.DeleteSubKey(ToolbarName)
+            regKeyTB.DeleteSubKey(ToolbarName, False)
 
             regKeyTB.Close()
 

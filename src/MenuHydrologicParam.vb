@@ -43,8 +43,8 @@ Public Class MenuHydrologicParam
         key = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(subKeyName, True)
         ' When the key is missing, only the category registration is removed.
         If (Not key Is Nothing) Then
-            ' Throws if the subkey is absent.
-            key.DeleteSubKey(id)
+            ' An absent subkey is no error.
+            key.DeleteSubKey(id, False)
             key.Close()
         End If
 

@@ -19,4 +19,12 @@ Public Class MenuTests
         Assert.Equal("HMS Project Setup", host.BuildItems(main)(0).Caption)
     End Sub
 
+    <Fact>
+    Public Sub UnregisteringWhenTheToolbarSubkeyWasNeverCreatedSucceeds()
+        ' The ArcCatalog toolbar key is there; the menus' own subkeys under it are not.
+        Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\ESRI\ArcCatalog\Settings\PremierToolbars").Close()
+        QuareVik.MenuUtility.Unreg("HKEY_CLASSES_ROOT\CLSID\{" & QuareVik.MenuUtility.ClassId & "}")
+        QuareVik.MenuBasinCharacteristics.Unreg("HKEY_CLASSES_ROOT\CLSID\{799AF38A-E577-4039-874B-360BAA6900FF}")
+    End Sub
+
 End Class
