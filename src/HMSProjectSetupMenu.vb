@@ -51,13 +51,13 @@ Public Class HMSProjectSetupMenu
                 ' Group = True starts a new group with a separator before the item;
                 ' GenerateProject stays in the StartNewProject group.
                 itemDef.Group = True
-            Case 2
+            Case 1
                 itemDef.ID = "QuareVik.StartNewProject"
                 itemDef.Group = True
-            Case 3
+            Case 2
                 itemDef.ID = "QuareVik.GenerateProject"
                 itemDef.Group = False
-            Case 4
+            Case 3
                 itemDef.ID = "QuareVik.RemoveProject"
                 itemDef.Group = True
         End Select
@@ -67,7 +67,7 @@ Public Class HMSProjectSetupMenu
     Public ReadOnly Property ItemCount() As Integer Implements ESRI.ArcGIS.SystemUI.IMenuDef.ItemCount
         Get
             ' The framework asks GetItemInfo for positions 0 through ItemCount - 1.
-            ItemCount = 5
+            ItemCount = 4
         End Get
     End Property
 

@@ -88,7 +88,7 @@ Public Class MenuHydrologicParam
 
     Public ReadOnly Property ItemCount() As Integer Implements ESRI.ArcGIS.SystemUI.IMenuDef.ItemCount
         Get
-            ItemCount = 13
+            ItemCount = 12
         End Get
     End Property
 

@@ -19,6 +19,23 @@ Public Class MenuTests
         Assert.Equal("HMS Project Setup", host.BuildItems(main)(0).Caption)
     End Sub
 
+    Private Class ItemDef
+        Implements ESRI.ArcGIS.SystemUI.IItemDef
+        Public Property ID() As String Implements ESRI.ArcGIS.SystemUI.IItemDef.ID
+        Public Property Group() As Boolean Implements ESRI.ArcGIS.SystemUI.IItemDef.Group
+    End Class
+
+    <Fact>
+    Public Sub EveryPositionTheHostAsksForGetsAnItem()
+        For Each def As ESRI.ArcGIS.SystemUI.IMenuDef In {New QuareVik.HMSProjectSetupMenu, New QuareVik.MenuHydrologicParam}
+            For pos = 0 To def.ItemCount - 1
+                Dim item As New ItemDef
+                def.GetItemInfo(pos, item)
+                Assert.False(String.IsNullOrEmpty(item.ID), def.Caption & " position " & pos)
+            Next
+        Next
+    End Sub
+
     <Fact>
     Public Sub UnregisteringWhenTheToolbarSubkeyWasNeverCreatedSucceeds()
         ' The ArcCatalog toolbar key is there; the menus' own subkeys under it are not.
