@@ -5,7 +5,7 @@ Imports Microsoft.Win32
 
 
 ''' <summary>
-''' Nine-slot Utility menu; a position that sets no ID leaves itemDef as the host supplied it.
+''' Four-item Utility menu.
 ''' </summary>
 Public Class MenuUtility
     Implements ESRI.ArcGIS.SystemUI.IMenuDef
@@ -67,23 +67,17 @@ Public Class MenuUtility
 
     Public Sub GetItemInfo(ByVal pos As Integer, ByVal itemDef As ESRI.ArcGIS.SystemUI.IItemDef) Implements ESRI.ArcGIS.SystemUI.IMenuDef.GetItemInfo
         Select Case pos
-            Case 0
-
-            Case 1 ' Generate Parameters Grid
+            Case 0 ' Generate Parameters Grid
                 itemDef.ID = "QuareVik.GenerateParamGrids"
                 ' Group = True makes the item start a new group on the menu.
                 itemDef.Group = True
-            Case 4
+            Case 1
                 itemDef.ID = "QuareVik.FeaturesToRaster"
                 itemDef.Group = True
-            Case 5
+            Case 2
                 itemDef.ID = "QuareVik.GageThiessenPolygon"
                 itemDef.Group = False
-            Case 6
-
-            Case 7
-
-            Case 8
+            Case 3
                 itemDef.ID = "QuareVik.AddLatLong"
                 itemDef.Group = True
         End Select
@@ -92,8 +86,8 @@ Public Class MenuUtility
     Public ReadOnly Property ItemCount() As Integer Implements ESRI.ArcGIS.SystemUI.IMenuDef.ItemCount
         Get
             ' The host asks GetItemInfo for positions 0 through ItemCount - 1, so this must cover
-            ' the highest case, 8.
-            ItemCount = 9
+            ' the highest case, 3.
+            ItemCount = 4
         End Get
     End Property
 

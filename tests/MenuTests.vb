@@ -27,7 +27,7 @@ Public Class MenuTests
 
     <Fact>
     Public Sub EveryPositionTheHostAsksForGetsAnItem()
-        For Each def As ESRI.ArcGIS.SystemUI.IMenuDef In {New QuareVik.HMSProjectSetupMenu, New QuareVik.MenuHydrologicParam}
+        For Each def As ESRI.ArcGIS.SystemUI.IMenuDef In {New QuareVik.HMSProjectSetupMenu, New QuareVik.MenuHydrologicParam, New QuareVik.MenuUtility}
             For pos = 0 To def.ItemCount - 1
                 Dim item As New ItemDef
                 def.GetItemInfo(pos, item)
