@@ -70,24 +70,24 @@ Public Class ToolBar
             Case 0
                 itemDef.ID = "QuareVik.HMSProjectSetupMenu"
                 itemDef.Group = False
-            Case 2
+            Case 1
                 itemDef.ID = "QuareVik.AddProjectPoints"
                 itemDef.Group = False
-            Case 3
+            Case 2
                 itemDef.ID = "QuareVik.IdentifyContributingArea"
                 itemDef.Group = False
-            Case 4
+            Case 3
                 itemDef.ID = "QuareVik.help"
                 itemDef.Group = False
         End Select
     End Sub
 
     ''' <summary>
-    ''' The framework asks for positions 0 to 4.
+    ''' The framework asks for positions 0 to 3.
     ''' </summary>
     ReadOnly Property Itemcount() As Integer Implements ESRI.ArcGIS.SystemUI.IToolBarDef.ItemCount
         Get
-            Itemcount = 5
+            Itemcount = 4
         End Get
     End Property
 

@@ -94,7 +94,7 @@ Public Class MenuBasinProcessing
     End Property
 
     ''' <summary>
-    ''' Group = True starts a new group at positions 1 and 5.
+    ''' Group = True starts a new group at positions 1 and 4.
     ''' </summary>
     Public Sub GetItemInfo(ByVal pos As Integer, ByVal itemDef As ESRI.ArcGIS.SystemUI.IItemDef) Implements ESRI.ArcGIS.SystemUI.IMenuDef.GetItemInfo
         'Add commands
@@ -111,24 +111,24 @@ Public Class MenuBasinProcessing
             Case 2
                 itemDef.ID = "QuareVik.RiverMerge"
                 itemDef.Group = False
-            Case 4
+            Case 3
                 itemDef.ID = "QuareVik.BasinSplit"
                 itemDef.Group = False
-            Case 5
+            Case 4
                 itemDef.ID = "QuareVik.ImportBatchPoints"
                 itemDef.Group = True
-            Case 6
+            Case 5
                 itemDef.ID = "QuareVik.BatchPointsDelineate"
                 itemDef.Group = False
         End Select
     End Sub
 
     ''' <summary>
-    ''' The menu asks GetItemInfo for positions 0 through 6.
+    ''' The menu asks GetItemInfo for positions 0 through 5.
     ''' </summary>
     Public ReadOnly Property ItemCount() As Integer Implements ESRI.ArcGIS.SystemUI.IMenuDef.ItemCount
         Get
-            Return 7
+            Return 6
         End Get
     End Property
 
