@@ -31,7 +31,7 @@ Public Class ToolBar
           sub_key, True), Microsoft.Win32.RegistryKey)
         ' When the ArcCatalog settings key does not exist, no subkey is created.
         If Not regToolbar Is Nothing Then
-            regToolbar.CreateSubKey(ToolbarName)
+            regToolbar.CreateSubKey(ToolbarName).Close()
             regToolbar.Close()
         End If
 
@@ -133,7 +133,7 @@ Public Class ToolbarProject
           Microsoft.Win32.Registry.CurrentUser.OpenSubKey( _
           sub_key, True), Microsoft.Win32.RegistryKey)
         If Not regToolbar Is Nothing Then
-            regToolbar.CreateSubKey(ToolbarName)
+            regToolbar.CreateSubKey(ToolbarName).Close()
             regToolbar.Close()
         End If
 

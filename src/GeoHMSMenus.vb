@@ -36,7 +36,7 @@ Public Class MenuUtility
         ' nothing is written.
         key = Registry.CurrentUser.OpenSubKey(strSubKey, True)
         If Not key Is Nothing Then
-            key.CreateSubKey(strParse)
+            key.CreateSubKey(strParse).Close()
             key.Close()
         End If
     End Sub
@@ -122,7 +122,7 @@ Public Class MenuUtilityMain
         strSubKey = "Software\ESRI\ArcCatalog\Settings\PremierToolbars\"
         key = Registry.CurrentUser.OpenSubKey(strSubKey, True)
         If Not key Is Nothing Then
-            key.CreateSubKey(strParse)
+            key.CreateSubKey(strParse).Close()
             key.Close()
         End If
     End Sub

@@ -19,7 +19,7 @@ Public Class HMSProjectSetupMenu
         ' nothing is written.
         Dim key As RegistryKey = Registry.CurrentUser.OpenSubKey(regRoot, True)
         If Not key Is Nothing Then
-            key.CreateSubKey(menuKey)
+            key.CreateSubKey(menuKey).Close()
             key.Close()
         End If
     End Sub

@@ -45,7 +45,7 @@ Public Class MenuBasinCharacteristics
 
         If Not regKeyTB Is Nothing Then
             'Add the subKey not exist.
-            regKeyTB.CreateSubKey(ToolbarName)
+            regKeyTB.CreateSubKey(ToolbarName).Close()
 
             regKeyTB.Close() 'release the parent key
         End If

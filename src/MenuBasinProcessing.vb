@@ -43,7 +43,7 @@ Public Class MenuBasinProcessing
         If Not regKeyTB Is Nothing Then
 
             'Add the subKey not exist.
-            regKeyTB.CreateSubKey(ToolbarName)
+            regKeyTB.CreateSubKey(ToolbarName).Close()
 
             regKeyTB.Close() 'release the parent key
         End If

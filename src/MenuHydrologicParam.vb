@@ -23,7 +23,7 @@ Public Class MenuHydrologicParam
         subKeyName = "Software\ESRI\ArcCatalog\Settings\PremierToolbars\"
         key = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(subKeyName, True)
         If (Not key Is Nothing) Then
-            key.CreateSubKey(id)
+            key.CreateSubKey(id).Close()
             key.Close()
         End If
 
