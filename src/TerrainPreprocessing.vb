@@ -135,7 +135,7 @@ Public Class TerrainPreprocessing
             m_app = ApplicationRef
             m_helpFile = apConfig.helpFileName
             m_hmsConfig = New HMSConfig(Nothing, True, "hms")
-            m_helpTopic = apProgMgr.GetFunctionParam(apConfig.configNodeName(""), "ComputeSubbasinParameters", apProgMgr.GetResString(ApFramework9.ApKeyConstants.apKeyHelpTopic), "")
+            m_helpTopic = apProgMgr.GetFunctionParam(apConfig.configNodeName(""), "TerrainPrepro", apProgMgr.GetResString(ApFramework9.ApKeyConstants.apKeyHelpTopic), "")
             ' Uses the caption as the help topic when the config entry is empty.
             m_helpTopic = IIf(m_helpTopic = "", Caption, m_helpTopic)
         Catch ex As Exception
