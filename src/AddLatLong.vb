@@ -70,6 +70,7 @@ Public Class AddLatLong
             m_helpTopic = IIf(m_helpTopic = "", m_caption, m_helpTopic)
 
         Catch ex As Exception
+            ApConfigBasic.ShowMsg("ApCommand creation failure: " & ex.Message, MsgBoxStyle.Exclamation, "Warning", False, -1)
         End Try
     End Sub
 
@@ -330,11 +331,12 @@ Public Class AddLatLong
             ' The full exception text is returned, and the caller shows any non-empty result.
             AddLatLongWk = ex.ToString()
         Finally
-            ' The progressor is hidden and the view refreshed whether the run succeeded, failed or
-            ' was cancelled.
+            ' The progressor is hidden, the cursor released and the view refreshed whether the run
+            ' succeeded, failed or was cancelled.
             If Not stepProg Is Nothing Then
                 stepProg.Hide()
             End If
+            If Not (pCursor Is Nothing) Then ReleaseComObject(pCursor)
             Call m_activeview.Refresh()
         End Try
     End Function
