@@ -42,8 +42,8 @@ Partial Public Class ModClarkMethod
                 m_sr = pNewSR
             End If
             ' Runs after either outcome, so the text box shows the name of whichever spatial
-            ' reference is now held.
-            txtProjection.Text = m_sr.Name
+            ' reference is now held, if any.
+            If Not m_sr Is Nothing Then txtProjection.Text = m_sr.Name
 
             pSRDlg = Nothing
             pNewSR = Nothing
@@ -51,7 +51,7 @@ Partial Public Class ModClarkMethod
             Exit Sub
 
         Catch ex As Exception
-
+            MsgBox(ex.Message, MsgBoxStyle.Information, Me.Text)
         Finally
             If Not pSRDlg Is Nothing Then
                 ' A live dialog reaches this point only when an exception skipped the clean-up
