@@ -103,14 +103,18 @@ Partial Public Class RiverProfileWin
     End Property
 
     ''' <summary>
-    ''' Each handler is attached only when the tracked object has changed. Repeated calls therefore
-    ''' never sink the same event twice on one document, map or layout.
+    ''' Each handler is attached only when the tracked object has changed, and removed from the
+    ''' object it replaces. Repeated calls therefore never sink the same event twice on one
+    ''' document, map or layout.
     ''' </summary>
     Private Sub OnNewOpenDoc()
         'This procedure is called when the user either starts a new map or opens
         'an existing map.
         If Not m_mxDocument Is m_app.Document Then
             'Keep track of the active document
+            RemoveHandler m_mxDocument.NewDocument, AddressOf DNewDocE
+            RemoveHandler m_mxDocument.OpenDocument, AddressOf DOpenDocE
+            RemoveHandler m_mxDocument.MapsChanged, AddressOf DMapsChangedE
             m_mxDocument = m_app.Document
 
             'Sink the new events
@@ -121,6 +125,7 @@ Partial Public Class RiverProfileWin
         End If
         If Not m_map Is m_mxDoc.FocusMap Then
             'Keep track of the active map
+            RemoveHandler m_map.SelectionChanged, AddressOf DSelChangedE
             m_map = m_mxDoc.FocusMap
 
             'Starting to listen for selection changed events on the new map
@@ -129,6 +134,7 @@ Partial Public Class RiverProfileWin
 
         'Keep a reference to the PageLayout so that we can link the map edit events
         If Not m_pageLayout Is m_mxDoc.PageLayout Then
+            RemoveHandler m_pageLayout.FocusMapChanged, AddressOf DFocusMapChangedE
             m_pageLayout = m_mxDoc.PageLayout
 
             'Setup focus map changed event
@@ -147,6 +153,7 @@ Partial Public Class RiverProfileWin
     Private Sub OnMapsChanged()
         If Not m_map Is m_mxDoc.FocusMap Then
             'Keep track of this map
+            RemoveHandler m_map.SelectionChanged, AddressOf DSelChangedE
             m_map = m_mxDoc.FocusMap
 
             'Start listening for selection changed events
