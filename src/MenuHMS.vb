@@ -26,7 +26,7 @@ Public Class MenuHMS
         ' If this settings key does not exist for the current user, nothing is written and
         ' registration still succeeds.
         If (Not key Is Nothing) Then
-            key.CreateSubKey(id)
+            key.CreateSubKey(id).Close()
             key.Close()
         End If
 
@@ -45,9 +45,8 @@ Public Class MenuHMS
         subKeyName = "Software\ESRI\ArcCatalog\Settings\PremierToolbars\"
         key = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(subKeyName, True)
         If (Not key Is Nothing) Then
-            ' DeleteSubKey throws when the subkey is absent, so unregistering without a matching
-            ' registration fails here.
-            key.DeleteSubKey(id)
+            ' An absent subkey, when Reg did not run for the same user, is no error.
+            key.DeleteSubKey(id, False)
             key.Close()
         End If
 

@@ -24,7 +24,7 @@ Public Class MenuHMSLegend
         key = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(subKeyName, True)
         ' Skipped when the current user has no such settings key.
         If (Not key Is Nothing) Then
-            key.CreateSubKey(id)
+            key.CreateSubKey(id).Close()
             key.Close()
         End If
 
@@ -43,8 +43,8 @@ Public Class MenuHMSLegend
         subKeyName = "Software\ESRI\ArcCatalog\Settings\PremierToolbars\"
         key = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(subKeyName, True)
         If (Not key Is Nothing) Then
-            ' Throws if this subkey was never created.
-            key.DeleteSubKey(id)
+            ' An absent subkey, when Reg did not run for the same user, is no error.
+            key.DeleteSubKey(id, False)
             key.Close()
         End If
 

@@ -42,6 +42,8 @@ Public Class MenuTests
         Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\ESRI\ArcCatalog\Settings\PremierToolbars").Close()
         QuareVik.MenuUtility.Unreg("HKEY_CLASSES_ROOT\CLSID\{" & QuareVik.MenuUtility.ClassId & "}")
         QuareVik.MenuBasinCharacteristics.Unreg("HKEY_CLASSES_ROOT\CLSID\{799AF38A-E577-4039-874B-360BAA6900FF}")
+        QuareVik.MenuHMS.Unreg("HKEY_CLASSES_ROOT\CLSID\{A48AEE81-94D7-4786-9BE2-085C4670B1B4}")
+        QuareVik.MenuHMSLegend.Unreg("HKEY_CLASSES_ROOT\CLSID\{A48AEE81-94D7-4786-9BE2-085C4670B1B5}")
     End Sub
 
 End Class
