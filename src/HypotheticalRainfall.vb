@@ -178,6 +178,7 @@ Public Class HypotheticalRainfall
         Dim needReselect As Boolean
         Dim count As Long
         Dim pSelSet As ISelectionSet
+        Dim editStarted As Boolean
         Try
             'apLayers
             Dim layer As ApFramework9.ApLayer
@@ -249,6 +250,7 @@ Public Class HypotheticalRainfall
 
                 'begin edit operation
                 ApConfig.Editor.StartEditing((pWorkspace))
+                editStarted = True
                 ApConfig.Editor.StartOperation()
 
                 'get the index of the rain field
@@ -317,8 +319,9 @@ Public Class HypotheticalRainfall
 
             Catch ex As Exception
                 ' StopEditing(False) discards every feature stored in this session, so a failure
-                ' partway through the loop leaves all subbasins unchanged.
-                If ApConfig.Editor.EditState = esriEditState.esriStateEditing Then
+                ' partway through the loop leaves all subbasins unchanged. An edit session that was
+                ' already open when the command started is not this run's and stays open.
+                If editStarted AndAlso ApConfig.Editor.EditState = esriEditState.esriStateEditing Then
                     ApConfig.Editor.StopOperation("")
                     ApConfig.Editor.StopEditing(False)
                 End If

@@ -72,6 +72,26 @@ Public Class RasterJobTests
     End Sub
 
     <Fact>
+    Public Sub AnEditSessionTheUserHasOpenStaysOpenWithItsEdits()
+        Dim host As New Host
+        Dim folder = NewFolder()
+        Dim layer = AddLayer(host, folder, "Subbasin", "Name:String", {Square(0, 0, 20), "A"})
+        AddGrid(host, folder, "RainfallDesign", 10, Cells)
+        ' The user renames the subbasin in an edit session of their own and has not saved it.
+        ApConfig.Editor.StartEditing(CType(layer.FeatureClass, IDataset).Workspace)
+        Dim feature = layer.FeatureClass.GetFeature(1)
+        feature.Value(layer.FeatureClass.FindField("Name")) = "B"
+        feature.Store()
+        For Each job In {"HypotheticalRainfall"}
+            Using New Dialogs(Dialogs.Click("OK"))
+                Run(host, "QuareVik." & job)
+            End Using
+            Assert.True(ApConfig.Editor.EditState = ESRI.ArcGIS.Editor.esriEditState.esriStateEditing AndAlso CStr(Values(layer, "Name")(0)) = "B", job)
+        Next
+        ApConfig.Editor.StopEditing(False)
+    End Sub
+
+    <Fact>
     Public Sub RiverSlopeWritesTheEndElevationsAndTheDropOverTheLength()
         Dim host As New Host
         Dim folder = NewFolder()
