@@ -232,6 +232,7 @@ Public Class BasinSlope : Inherits BaseCommand
         Dim haveSelection As Boolean
         Dim selectionCount As Long
         Dim selectionSet As ISelectionSet = Nothing
+        Dim editStarted As Boolean
 
         Try
             Dim apLayer As ApFramework9.ApLayer
@@ -289,6 +290,7 @@ Public Class BasinSlope : Inherits BaseCommand
             ' edit operation.
             m_utilsGen.Try2RegisterAsVersioned(theDataset, True)
             ApConfig.Editor.StartEditing(pworkspace)
+            editStarted = True
             ApConfig.Editor.StartOperation()
 
             Dim iBasinSlope As Integer
@@ -356,9 +358,9 @@ Public Class BasinSlope : Inherits BaseCommand
             End If
 
         Catch ex As Exception
-            ' The rollback happens only if the edit session is open, since a failure before
-            ' StartEditing leaves nothing to roll back.
-            If ApConfig.Editor.EditState = esriEditState.esriStateEditing Then
+            ' The rollback happens only if this run opened the edit session, since a failure before
+            ' StartEditing leaves nothing to roll back and a session the user had open stays open.
+            If editStarted AndAlso ApConfig.Editor.EditState = esriEditState.esriStateEditing Then
                 ApConfig.Editor.StopOperation("")
                 ApConfig.Editor.StopEditing(False)
             End If

@@ -264,6 +264,7 @@ Public Class CentroidElevationUpdate
     Dim hs As IRasterIdentifyObj
     Dim dataset As IDataset
     Dim workspace As IWorkspace
+    Dim editStarted As Boolean
 
     Try
       '*****  get the layer and field
@@ -305,6 +306,7 @@ Public Class CentroidElevationUpdate
       ' so the whole update is a single undo step.
       m_utilsGen.Try2RegisterAsVersioned(dataset, True)
       ApConfig.Editor.StartEditing(workspace)
+      editStarted = True
       ApConfig.Editor.StartOperation()
 
       Do While Not pFeature Is Nothing
@@ -340,8 +342,8 @@ Public Class CentroidElevationUpdate
       Exit Function
     Catch ex As Exception
       ' StopEditing(False) discards every store made so far, so a failure partway through leaves
-      ' the centroid layer unchanged.
-      If ApConfig.Editor.EditState = esriEditState.esriStateEditing Then
+      ' the centroid layer unchanged. A session the user had open before the run stays open.
+      If editStarted AndAlso ApConfig.Editor.EditState = esriEditState.esriStateEditing Then
         ApConfig.Editor.StopOperation("")
         ApConfig.Editor.StopEditing(False)
       End If

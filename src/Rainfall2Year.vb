@@ -192,6 +192,7 @@ Public Class Rainfall2Year
         Dim pProgressor As IStepProgressor
         Dim cursor As ICursor
         Dim featureCursor As IFeatureCursor
+        Dim editStarted As Boolean
         Try
             'get layers
             Dim pApLayer As ApLayer
@@ -266,6 +267,7 @@ Public Class Rainfall2Year
 
             'start edit operation
             editor.StartEditing(pWorkspace)
+            editStarted = True
             ' All attribute writes fall in one edit operation, so they are saved or discarded
             ' together.
             editor.StartOperation()
@@ -350,9 +352,9 @@ Public Class Rainfall2Year
 
             Exit Function
         Catch ex As Exception
-            ' Edits are stopped only if a session is open, since failure can occur before editing
-            ' starts.
-            If editor.EditState = ESRI.ArcGIS.Editor.esriEditState.esriStateEditing Then
+            ' Edits are stopped only if this run opened the session, since failure can occur before
+            ' editing starts, and a session the user had open stays open.
+            If editStarted AndAlso editor.EditState = ESRI.ArcGIS.Editor.esriEditState.esriStateEditing Then
                 editor.StopOperation("")
                 editor.StopEditing(False)
             End If

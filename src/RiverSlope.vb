@@ -184,6 +184,7 @@ Public Class RiverSlope
     End Sub
 
     Private Function RiverSlopeWk(ByVal apLayers As ApLayers, ByVal title As String) As Long
+        Dim editStarted As Boolean
         Try
             Dim pField As ApField
             Dim pApRiverLayer As ApLayer
@@ -246,6 +247,7 @@ Public Class RiverSlope
             ' single operation wraps every feature, so the whole run is one undoable step.
             m_utilsGen.Try2RegisterAsVersioned(pDataset, True)
             ApConfig.Editor.StartEditing(pSpaceWksp)
+            editStarted = True
             ApConfig.Editor.StartOperation()
             Do Until pFeature Is Nothing
                 ' ShapeCopy gives a copy, so the end points are read without holding the stored
@@ -295,9 +297,9 @@ Public Class RiverSlope
             pFeatureCursor = Nothing
             Return 0
         Catch ex As Exception
-            ' On any failure the open session is stopped without saving, so no feature keeps
-            ' partial values.
-            If ApConfig.Editor.EditState = esriEditState.esriStateEditing Then
+            ' On any failure the session this run started is stopped without saving, so no feature
+            ' keeps partial values. A session the user had open stays open.
+            If editStarted AndAlso ApConfig.Editor.EditState = esriEditState.esriStateEditing Then
                 ApConfig.Editor.StopOperation("")
                 ApConfig.Editor.StopEditing(False)
             End If

@@ -213,6 +213,7 @@ Public Class SubbasinCN
         Dim lRecNum As Long
         Dim bNewSelSet As Boolean
         Dim pSelectionSet As ISelectionSet
+        Dim editStarted As Boolean
 
 
         Try
@@ -272,6 +273,7 @@ Public Class SubbasinCN
 
             'start the editing session
             ApConfig.editor.StartEditing(pWSpace)
+            editStarted = True
             ApConfig.editor.StartOperation()
 
             ' The field index is read inside the edit session and before the loop, so every
@@ -357,9 +359,10 @@ Public Class SubbasinCN
 
         Catch ex As Exception
 
-            ' On failure the open operation is closed and the session is stopped without saving,
-            ' so no subbasin keeps a partial result.
-            If ApConfig.editor.EditState = esriEditState.esriStateEditing Then
+            ' On failure the open operation is closed and the session this run started is stopped
+            ' without saving, so no subbasin keeps a partial result. A session the user had open
+            ' stays open.
+            If editStarted AndAlso ApConfig.editor.EditState = esriEditState.esriStateEditing Then
                 ApConfig.editor.StopOperation("")
                 ApConfig.editor.StopEditing(False)
             End If

@@ -76,13 +76,17 @@ Public Class RasterJobTests
         Dim host As New Host
         Dim folder = NewFolder()
         Dim layer = AddLayer(host, folder, "Subbasin", "Name:String", {Square(0, 0, 20), "A"})
-        AddGrid(host, folder, "RainfallDesign", 10, Cells)
+        AddLayer(host, folder, "River", "", {"LINESTRING(5 5, 25 5)"})
+        AddLayer(host, folder, "Centroid", "", {"POINT(5 15)"})
+        For Each grid In {"RainfallDesign", "Rainfall2Yr", "Slope", "CNGrid", "RawDEM"}
+            AddGrid(host, folder, grid, 10, Cells)
+        Next
         ' The user renames the subbasin in an edit session of their own and has not saved it.
         ApConfig.Editor.StartEditing(CType(layer.FeatureClass, IDataset).Workspace)
         Dim feature = layer.FeatureClass.GetFeature(1)
         feature.Value(layer.FeatureClass.FindField("Name")) = "B"
         feature.Store()
-        For Each job In {"HypotheticalRainfall"}
+        For Each job In {"HypotheticalRainfall", "Rainfall2Year", "BasinSlope", "SubbasinCN", "RiverSlope", "CentroidElevationUpdate"}
             Using New Dialogs(Dialogs.Click("OK"))
                 Run(host, "QuareVik." & job)
             End Using
