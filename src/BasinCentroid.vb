@@ -291,6 +291,7 @@ Public Class BasinCentroid
         Dim dist_from_start As Double
         Dim dist_from_point As Double
         Dim exportToShape As Boolean
+        Dim editStarted As Boolean
         Try
             Dim apLayer As ApLayer
             Dim pFeatLayer As IFeatureLayer
@@ -358,6 +359,7 @@ Public Class BasinCentroid
             ' created. Both passes fall inside one operation.
             m_utilsGen.Try2RegisterAsVersioned(pDataset, True)
             ApConfig.Editor.StartEditing(pWorkspace)
+            editStarted = True
             ApConfig.Editor.StartOperation()
 
             Dim aFeatureCount As Long = 0
@@ -717,9 +719,9 @@ Public Class BasinCentroid
 
             msgReturn = "Basin centroid computation is completed!"
         Catch ex As Exception
-            ' Edits are discarded only if the session is still open, so an error raised before
-            ' StartEditing does not try to stop editing.
-            If ApConfig.Editor.EditState = ESRI.ArcGIS.Editor.esriEditState.esriStateEditing Then
+            ' Edits are discarded only if this run opened the session and it is still open, so an
+            ' error raised before StartEditing does not stop a session the user had open.
+            If editStarted AndAlso ApConfig.Editor.EditState = ESRI.ArcGIS.Editor.esriEditState.esriStateEditing Then
                 ApConfig.Editor.StopOperation("")
                 ApConfig.Editor.StopEditing(False)
             End If

@@ -280,6 +280,7 @@ Public Class CentroidalFlowPath
         Dim pTestFeature As IFeature
         Dim pTestCursor As IFeatureCursor
         Dim tmpCurve As ICurve
+        Dim editStarted As Boolean
 
         Try
             ' Get Main Input Theme
@@ -333,6 +334,7 @@ Public Class CentroidalFlowPath
             ' All subbasins share one edit operation. On failure, StopEditing(False) discards
             ' every feature already created or deleted in this run.
             ApConfig.Editor.StartEditing(pWorkspace)
+            editStarted = True
             ApConfig.Editor.StartOperation()
             Do While Not pSubbasinFeature Is Nothing
                 'get drainage id
@@ -444,8 +446,9 @@ Public Class CentroidalFlowPath
             Exit Function
 
         Catch ex As Exception
-            ' Rolls back the whole edit session so no partial set of paths is saved.
-            If ApConfig.Editor.EditState = esriEditState.esriStateEditing Then
+            ' Rolls back the whole edit session this run opened so no partial set of paths is saved.
+            ' A session the user had open stays open.
+            If editStarted AndAlso ApConfig.Editor.EditState = esriEditState.esriStateEditing Then
                 ApConfig.Editor.StopOperation("")
                 ApConfig.Editor.StopEditing(False)
             End If

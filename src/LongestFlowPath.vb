@@ -302,6 +302,7 @@ Public Class LongestFlowPath
         Dim flOutValue As Double
         Dim featCount As Integer
         Dim LocalError As ApplicationException
+        Dim editStarted As Boolean
 
         Try
             'Raw DEM layer
@@ -502,6 +503,7 @@ Public Class LongestFlowPath
             m_utilsGen.Try2RegisterAsVersioned(tmpoDS, True)
 
             ApConfig.Editor.StartEditing(featWs)
+            editStarted = True
             ApConfig.Editor.StartOperation()
             m_mousecursor.SetCursor(2)
             ' All new path features are created inside one edit operation. DRAINID and the other
@@ -678,9 +680,9 @@ Public Class LongestFlowPath
             Exit Function
 
         Catch ex As Exception
-            ' On any error, an open edit session is closed without saving, so partial deletes and
-            ' new paths are discarded.
-            If ApConfig.Editor.EditState = esriEditState.esriStateEditing Then
+            ' On any error, the edit session this run opened is closed without saving, so partial
+            ' deletes and new paths are discarded. A session the user had open stays open.
+            If editStarted AndAlso ApConfig.Editor.EditState = esriEditState.esriStateEditing Then
                 ApConfig.Editor.StopOperation("")
                 ApConfig.Editor.StopEditing(False)
             End If

@@ -151,6 +151,28 @@ Public Class FlowPathJobTests
     End Sub
 
     <Fact>
+    Public Sub AnEditSessionTheUserHasOpenStaysOpenWithItsEdits()
+        Dim host As New Host
+        Dim folder = NewFolder()
+        AddGrid(host, folder, "FlowDirGrid", 10, {"4 4 4 4", "4 4 4 4", "4 4 4 4", "4 4 4 4"})
+        AddGrid(host, folder, "RawDEM", 10, {"40 40 40 40", "30 30 30 30", "20 20 20 20", "10 10 10 10"})
+        CentroidalInput(host, folder, True, True)
+        Dim subbasins = MapLayer(host, "Subbasin")
+        ' The user gives the second subbasin a HydroID in an edit session of their own and has not saved it.
+        ApConfig.Editor.StartEditing(CType(subbasins.FeatureClass, IDataset).Workspace)
+        Dim feature = subbasins.FeatureClass.GetFeature(2)
+        feature.Value(subbasins.FeatureClass.FindField("HydroID")) = 2
+        feature.Store()
+        For Each job In {"LongestFlowPath", "BasinCentroid", "CentroidalFlowPath"}
+            Using New Dialogs(If(job = "BasinCentroid", Method("optCG"), Dialogs.Click("OK")), Dialogs.Click("OK"))
+                Run(host, "QuareVik." & job)
+            End Using
+            Assert.True(ApConfig.Editor.EditState = ESRI.ArcGIS.Editor.esriEditState.esriStateEditing AndAlso Equals(Values(subbasins, "HydroID")(1), 2), job)
+        Next
+        ApConfig.Editor.StopEditing(False)
+    End Sub
+
+    <Fact>
     Public Sub ARerunReplacesOnlyThePathsOfTheSubbasinsItProcesses()
         Dim host As New Host
         Dim folder = NewFolder()
