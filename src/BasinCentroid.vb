@@ -467,6 +467,8 @@ Public Class BasinCentroid
                         ReleaseComObject(cur)
                         cur = Nothing
                     End If
+                    ' A subbasin with no river reach gets a centroid without a point.
+                    If Not pFeature4 Is Nothing Then
                     Dim HydroID4 As Object = pFeature4.Value(pFeatureHydroId4.index)
                     ' Looks for a reach whose NEXTDOWNID equals this reach's HydroID. When none is
                     ' found, pFeature5 stays Nothing and the end value alone sets the threshold.
@@ -578,6 +580,7 @@ Public Class BasinCentroid
                             ReleaseComObject(cursor3)
                             cursor3 = Nothing
                         End If
+                    End If
                     End If
                     Dim pFeature3 As IFeature
                     pFeature3 = pFeatClass.CreateFeature()

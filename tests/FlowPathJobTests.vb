@@ -93,7 +93,8 @@ Public Class FlowPathJobTests
         ' The reach runs down the middle column; one cell short of its end the accumulation is 7,
         ' at its start 3: the cells above (3 + 7) / 2 = 5 hold 7, 7 and 9.
         AddGrid(host, folder, "FlowAccGrid", 10, {"0 3 0", "0 4 0", "1 5 0", "0 7 7", "0 9 0"})
-        AddLayer(host, folder, "Subbasin", "HydroID:Integer", {"POLYGON((0 0, 0 50, 30 50, 30 0, 0 0))", 1})
+        ' The second subbasin has no reach: its centroid gets no point.
+        AddLayer(host, folder, "Subbasin", "HydroID:Integer", {"POLYGON((0 0, 0 50, 30 50, 30 0, 0 0))", 1}, {Square(100, 0, 10), 2})
         AddLayer(host, folder, "River", "HydroID:Integer,DrainID:Integer,NextDownID:Integer",
                  {"LINESTRING(15 45, 15 5)", 11, 1, Nothing}, {"LINESTRING(15 60, 15 45)", 12, 5, 11})
         Using dialogs As New Dialogs(Method("optArea"), Dialogs.Click("OK"))
@@ -101,8 +102,8 @@ Public Class FlowPathJobTests
             Assert.Equal("Basin Centroid: Basin centroid computation is completed!", dialogs.Messages.Last())
         End Using
         Dim centroids = MapLayer(host, "Centroid999")
-        Assert.Equal({"POINT (15 15)"}, Shapes(centroids))
-        Assert.Equal({1.0}, Values(centroids, "DrainID").Cast(Of Double))
+        Assert.Equal({"POINT (15 15)", Nothing}, Shapes(centroids))
+        Assert.Equal({1.0, 2.0}, Values(centroids, "DrainID").Cast(Of Double))
     End Sub
 
     ''' <summary>A subbasin (HydroID 1) with its flow path down x = 5 from y 35 to 5 and its centroid at (8, 20).</summary>
