@@ -730,6 +730,12 @@ Public Class BasinCentroid
             End If
             msgReturn = ex.ToString
         Finally
+            ' Esc or a raster helper error leaves the function with this run's edit session still
+            ' open; its deletions and new centroids are discarded here.
+            If editStarted AndAlso ApConfig.Editor.EditState = ESRI.ArcGIS.Editor.esriEditState.esriStateEditing Then
+                ApConfig.Editor.StopOperation("")
+                ApConfig.Editor.StopEditing(False)
+            End If
             If Not pstepProgressor Is Nothing Then pstepProgressor.Hide()
             m_activeview.Refresh()
             If Not cursor Is Nothing Then
