@@ -369,6 +369,14 @@ Public Class BasinSlope : Inherits BaseCommand
         Finally
             If Not pStepProgressor Is Nothing Then pStepProgressor.Hide()
             m_activeview.Refresh()
+            If Not pFeatureCursor Is Nothing Then
+                ReleaseComObject(pFeatureCursor)
+                pFeatureCursor = Nothing
+            End If
+            If Not updateRowValue Is Nothing Then
+                ReleaseComObject(updateRowValue)
+                updateRowValue = Nothing
+            End If
         End Try
 
     End Function

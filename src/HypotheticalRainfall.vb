@@ -339,6 +339,14 @@ Public Class HypotheticalRainfall
             End If
             'refresh activeview
             m_activeview.Refresh()
+            If Not pSubbasinCursor Is Nothing Then
+                ReleaseComObject(pSubbasinCursor)
+                pSubbasinCursor = Nothing
+            End If
+            If Not pZoneCursor Is Nothing Then
+                ReleaseComObject(pZoneCursor)
+                pZoneCursor = Nothing
+            End If
         End Try
 
     End Function

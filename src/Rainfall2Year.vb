@@ -364,6 +364,14 @@ Public Class Rainfall2Year
             If pProgressor Is Nothing = False Then pProgressor.Hide()
             ' Runs on success and failure, so the map redraws either way.
             m_activeview.Refresh()
+            If featureCursor Is Nothing = False Then
+                ReleaseComObject(featureCursor)
+                featureCursor = Nothing
+            End If
+            If cursor Is Nothing = False Then
+                ReleaseComObject(cursor)
+                cursor = Nothing
+            End If
         End Try
     End Function
 End Class

@@ -372,6 +372,19 @@ Public Class SubbasinCN
         Finally
             If Not apStepProg Is Nothing Then apStepProg.Hide()
             m_activeview.Refresh()
+            If Not DAFeatureCursor Is Nothing Then
+                ReleaseComObject(DAFeatureCursor)
+                DAFeatureCursor = Nothing
+            End If
+            If Not pCursor Is Nothing Then
+                ReleaseComObject(pCursor)
+                pCursor = Nothing
+            End If
+            ' A failure before the statistics table was deleted above leaves it behind; it goes here.
+            If Not pCurveNumberStatTable Is Nothing Then
+                pSDE = CType(pCurveNumberStatTable, IDataset)
+                If pSDE.CanDelete Then pSDE.Delete()
+            End If
 
         End Try
 
