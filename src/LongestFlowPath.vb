@@ -500,7 +500,7 @@ Public Class LongestFlowPath
             pCostPathColl = pDistanceOp.CostPathAsPolyline(pPointsColl, srsFlowdirGrid, srsFlowdirGrid)
 
             ' register the featureclass as versioned
-            m_utilsGen.Try2RegisterAsVersioned(tmpoDS, True)
+            m_utilsGen.Try2RegisterAsVersioned(longestFPFeatureClass, True)
 
             ApConfig.Editor.StartEditing(featWs)
             editStarted = True
