@@ -43,17 +43,6 @@ Public Class CoreJobTests
         Assert.Equal({"R70"}, Values(rivers, "Name"))
     End Sub
 
-    ''' <summary>
-    ''' The user's own edit session, opened through ArcMap's editor on the layer's workspace, with an
-    ''' unsaved edit: the field of the first feature set to the value.
-    ''' </summary>
-    Friend Shared Sub EditAsTheUser(ByVal layer As IFeatureLayer, ByVal field As String, ByVal value As Object)
-        QuareVik.ApConfig.Editor.StartEditing(CType(layer.FeatureClass, IDataset).Workspace)
-        Dim feature = layer.FeatureClass.GetFeature(1)
-        feature.Value(layer.FeatureClass.FindField(field)) = value
-        feature.Store()
-    End Sub
-
     <Fact>
     Public Sub AnEditSessionTheUserHasOpenStaysOpenWithItsEdits()
         Dim host As New Host

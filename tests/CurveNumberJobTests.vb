@@ -140,7 +140,7 @@ Public Class CurveNumberJobTests
                             {Square(0, 0), 11, 50.0, 50.0, 0.0, 0.0, "AB", 65.0})
         AddTable(host, folder, "CNLookup", "Value:Integer,A:Double,B:Double,C:Double,D:Double", Lookup)
         AddLayer(host, folder, "Subbasin", "HydroID:Integer", {Square(0, 0), 7})
-        CoreJobTests.EditAsTheUser(soil, "SoilCode", "mine")
+        EditAsTheUser(soil, "SoilCode", "mine")
         Dim chooseDEM As Action(Of Form) = Sub(f)
                                                Dim grids = Dialogs.Find(Of ComboBox)(f, Function(c) c.Name = "SoilLUCNGrid")
                                                grids.SelectedIndex = grids.FindStringExact("HydroDEM")

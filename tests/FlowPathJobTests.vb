@@ -160,10 +160,7 @@ Public Class FlowPathJobTests
         CentroidalInput(host, folder, True, True)
         Dim subbasins = MapLayer(host, "Subbasin")
         ' The user gives the second subbasin a HydroID in an edit session of their own and has not saved it.
-        ApConfig.Editor.StartEditing(CType(subbasins.FeatureClass, IDataset).Workspace)
-        Dim feature = subbasins.FeatureClass.GetFeature(2)
-        feature.Value(subbasins.FeatureClass.FindField("HydroID")) = 2
-        feature.Store()
+        EditAsTheUser(subbasins, "HydroID", 2, 2)
         For Each job In {"LongestFlowPath", "BasinCentroid", "CentroidalFlowPath"}
             Using New Dialogs(If(job = "BasinCentroid", Method("optCG"), Dialogs.Click("OK")), Dialogs.Click("OK"))
                 Run(host, "QuareVik." & job)

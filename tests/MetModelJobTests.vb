@@ -73,16 +73,12 @@ Public Class MetModelJobTests
             Dim subbasins = AddLayer(host, folder, "Subbasin", "HydroID:Integer,Name:String,RainDesign:Double", {Square(0, 0), 1, "W10", 4.5})
             AddLayer(host, folder, "GagePoly", "HydroID:Integer,Name:String", {Square(0, 0), 101, "G1"})
             AddLayer(host, folder, "IntersectPoly", "KeyFrom:Integer,KeyTo:Integer,PctTo:Double", {Square(0, 0), 101, 1, 100.0})
-            Dim editor = QuareVik.ApConfig.Editor
-            editor.StartEditing(Workspace.Open(folder))
-            Dim feature = subbasins.FeatureClass.Search(Nothing, False).NextFeature()
-            feature.Value(subbasins.FeatureClass.FindField("Name")) = "W11"
-            feature.Store()
+            EditAsTheUser(subbasins, "Name", "W11")
             Using dialogs As New Dialogs(Dialogs.Click("OK"), Dialogs.Click("OK"))
                 Run(host, "QuareVik." & job)
                 Assert.Contains("BasinHeader999", dialogs.Messages.Last())
             End Using
-            Assert.Equal(ESRI.ArcGIS.Editor.esriEditState.esriStateEditing, editor.EditState)
+            Assert.Equal(ESRI.ArcGIS.Editor.esriEditState.esriStateEditing, QuareVik.ApConfig.Editor.EditState)
             Assert.Equal({"W11"}, Values(subbasins, "Name"))
         Next
     End Sub

@@ -82,10 +82,7 @@ Public Class RasterJobTests
             AddGrid(host, folder, grid, 10, Cells)
         Next
         ' The user renames the subbasin in an edit session of their own and has not saved it.
-        ApConfig.Editor.StartEditing(CType(layer.FeatureClass, IDataset).Workspace)
-        Dim feature = layer.FeatureClass.GetFeature(1)
-        feature.Value(layer.FeatureClass.FindField("Name")) = "B"
-        feature.Store()
+        EditAsTheUser(layer, "Name", "B")
         For Each job In {"HypotheticalRainfall", "Rainfall2Year", "BasinSlope", "SubbasinCN", "RiverSlope", "CentroidElevationUpdate"}
             Using New Dialogs(Dialogs.Click("OK"))
                 Run(host, "QuareVik." & job)

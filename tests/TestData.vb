@@ -90,6 +90,17 @@ Public Module TestData
         host.AddData(path)
     End Sub
 
+    ''' <summary>
+    ''' The user's own edit session, opened through ArcMap's editor on the layer's workspace, with an
+    ''' unsaved edit: the field of feature oid set to the value.
+    ''' </summary>
+    Public Sub EditAsTheUser(ByVal layer As IFeatureLayer, ByVal field As String, ByVal value As Object, Optional ByVal oid As Integer = 1)
+        QuareVik.ApConfig.Editor.StartEditing(CType(layer.FeatureClass, IDataset).Workspace)
+        Dim feature = layer.FeatureClass.GetFeature(oid)
+        feature.Value(layer.FeatureClass.FindField(field)) = value
+        feature.Store()
+    End Sub
+
     ''' <summary>The values of a field, in OID order.</summary>
     Public Function Values(ByVal layer As IFeatureLayer, ByVal field As String) As Object()
         Dim fc = layer.FeatureClass
