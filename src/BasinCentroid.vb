@@ -74,20 +74,20 @@ Public Class BasinCentroid
 
             bok = m_utilsGen.IsDocumentSaved(m_app, "", m_caption, False)
             ' An unsaved document aborts quietly through the 20000 marker.
-            If Not bok Then Throw New ApplicationException(CStr(20000))
+            If Not bok Then Throw New ApplicationException(CStr(ApConstant.User_Quit_Error_Number))
 
             HMSCentroidMethodForms.CentroidMethodForm = New CentroidMethod
             HMSCentroidMethodForms.CentroidMethodForm.ShowDialog()
 
-            If HMSCentroidMethodForms.CentroidMethodForm Is Nothing Then Throw New ApplicationException(CStr(20000))
+            If HMSCentroidMethodForms.CentroidMethodForm Is Nothing Then Throw New ApplicationException(CStr(ApConstant.User_Quit_Error_Number))
             ' The run continues only if the dialog reports bok.
-            If Not HMSCentroidMethodForms.CentroidMethodForm.bok Then Throw New ApplicationException(CStr(20000))
+            If Not HMSCentroidMethodForms.CentroidMethodForm.bok Then Throw New ApplicationException(CStr(ApConstant.User_Quit_Error_Number))
 
             BasinCentroidWp(0)
         Catch ex As Exception
             ' StrComp returns nonzero when the texts differ. The "20000" message is the
             ' silent-abort marker, so it never reaches the user.
-            If StrComp(ex.Message, CStr(20000), vbTextCompare) Then _
+            If StrComp(ex.Message, CStr(ApConstant.User_Quit_Error_Number), vbTextCompare) Then _
                 MsgBox(ex.Message, MsgBoxStyle.Information, m_caption)
         Finally
 
@@ -100,8 +100,8 @@ Public Class BasinCentroid
     ''' of 0 shows its result message.
     ''' </summary>
     Private Sub BasinCentroidWp(ByVal silent As Integer)
-        Dim apLayer As ApLayers
-        Dim dApLayers As dCollection
+        Dim apLayers As ApLayers
+        Dim dcLayers As dCollection
         Dim myErr As ApError
         Dim msgReturn As String
         Try
@@ -128,95 +128,95 @@ Public Class BasinCentroid
                 m_hmsConfig.ProjectID = CLng(pActiveProjectID)
             End If
 
-            Dim aApLayerNames As String
-            Dim aApLayerLevels As String
-            Dim aApLayerTypes As String
-            Dim aApLayerTypeNames As String
-            Dim aApLayerOptioneToGenerate As String
-            Dim aApLayerVisible As String
-            Dim aApLayerExportName As String
-            Dim aLayersTagName As String
-            Dim aLayersListName As String
-            Dim LayersListName As String
+            Dim layerTags As String
+            Dim inputFlags As String
+            Dim creationTypes As String
+            Dim layerTypes As String
+            Dim geometryTypes As String
+            Dim featureTypes As String
+            Dim layerFilter As String
+            Dim defaultNames As String
+            Dim layerCaptions As String
+            Dim layerNames As String
             ' In each block, the comma lists are read by position, so every list must keep the
-            ' same count and order as aApLayerNames. Centroid is last in every block.
+            ' same count and order as layerTags. Centroid is last in every block.
             If HMSCentroidMethodForms.CentroidMethodForm.optFP.Checked Then
-                aApLayerNames = "Subbasin,LongestFlowpath,Centroid"
-                aApLayerLevels = "1,1,0"
-                aApLayerTypes = "0,0,2"
-                aApLayerTypeNames = "0,0,0"
-                aApLayerOptioneToGenerate = "4,3,1"
-                aApLayerVisible = "1,1,1"
-                aApLayerExportName = ""
+                layerTags = "Subbasin,LongestFlowpath,Centroid"
+                inputFlags = "1,1,0"
+                creationTypes = "0,0,2"
+                layerTypes = "0,0,0"
+                geometryTypes = "4,3,1"
+                featureTypes = "1,1,1"
+                layerFilter = ""
 
                 ' ProjectID is appended to the whole string, so it joins the last name. For
                 ' example, project 999 gives "Subbasin,LongestFlowpath,Centroid999".
-                aLayersTagName = "Subbasin,LongestFlowpath,Centroid" & m_hmsConfig.ProjectID
-                aLayersListName = "Subbasin,LongestFlowpath,Centroid"
-                LayersListName = aApLayerNames
+                defaultNames = "Subbasin,LongestFlowpath,Centroid" & m_hmsConfig.ProjectID
+                layerCaptions = "Subbasin,LongestFlowpath,Centroid"
+                layerNames = layerTags
             End If
             If HMSCentroidMethodForms.CentroidMethodForm.optCG.Checked Then
-                aApLayerNames = "Subbasin,Centroid"
-                aApLayerLevels = "1,0"
-                aApLayerTypes = "0,2"
-                aApLayerTypeNames = "0,0"
-                aApLayerOptioneToGenerate = "4,1"
-                aApLayerVisible = "1,1"
-                aApLayerExportName = ""
+                layerTags = "Subbasin,Centroid"
+                inputFlags = "1,0"
+                creationTypes = "0,2"
+                layerTypes = "0,0"
+                geometryTypes = "4,1"
+                featureTypes = "1,1"
+                layerFilter = ""
 
-                aLayersTagName = "Subbasin,Centroid" & m_hmsConfig.ProjectID
-                aLayersListName = "Subbasin,Centroid"
-                LayersListName = aApLayerNames
+                defaultNames = "Subbasin,Centroid" & m_hmsConfig.ProjectID
+                layerCaptions = "Subbasin,Centroid"
+                layerNames = layerTags
             End If
 
             If HMSCentroidMethodForms.CentroidMethodForm.optArea.Checked Then
-                aApLayerNames = "FlowAccGrid,Subbasin,River,Centroid"
-                aApLayerLevels = "1,1,1,0"
-                aApLayerTypes = "0,0,0,2"
-                aApLayerTypeNames = "1,0,0,0"
-                aApLayerOptioneToGenerate = "7,4,3,1"
-                aApLayerVisible = "1,1,1,1"
-                aApLayerExportName = ""
+                layerTags = "FlowAccGrid,Subbasin,River,Centroid"
+                inputFlags = "1,1,1,0"
+                creationTypes = "0,0,0,2"
+                layerTypes = "1,0,0,0"
+                geometryTypes = "7,4,3,1"
+                featureTypes = "1,1,1,1"
+                layerFilter = ""
 
-                aLayersTagName = "FlowAccGrid,Subbasin,River,Centroid" & m_hmsConfig.ProjectID
-                aLayersListName = "FlowAccGrid,Subbasin,River,Centroid"
-                LayersListName = aApLayerNames
+                defaultNames = "FlowAccGrid,Subbasin,River,Centroid" & m_hmsConfig.ProjectID
+                layerCaptions = "FlowAccGrid,Subbasin,River,Centroid"
+                layerNames = layerTags
             End If
 
             'For equivalent source properties
-            Dim aApLayers(10 - 1) As Object
+            Dim layerSpec(9) As Object
             ' Slots are filled by position, one comma list per slot.
-            aApLayers(0) = aApLayerNames
-            aApLayers(1) = aApLayerLevels
-            aApLayers(2) = aApLayerTypes
-            aApLayers(3) = aApLayerTypeNames
-            aApLayers(4) = aApLayerOptioneToGenerate
-            aApLayers(5) = aApLayerVisible
-            aApLayers(6) = aApLayerExportName
-            aApLayers(7) = aLayersTagName
-            aApLayers(8) = aLayersListName
-            aApLayers(9) = LayersListName
+            layerSpec(0) = layerTags
+            layerSpec(1) = inputFlags
+            layerSpec(2) = creationTypes
+            layerSpec(3) = layerTypes
+            layerSpec(4) = geometryTypes
+            layerSpec(5) = featureTypes
+            layerSpec(6) = layerFilter
+            layerSpec(7) = defaultNames
+            layerSpec(8) = layerCaptions
+            layerSpec(9) = layerNames
 
-            Dim propApLayer As String
-            propApLayer = "Basin Centroid Computation"
+            Dim title As String
+            title = "Basin Centroid Computation"
             Dim mapName As String
             mapName = ApConfig.apProgMgr.GetElementName(ApConfig.apProgMgr.pMxDoc.FocusMap)
-            Dim versBit As String
-            versBit = 1
-            Dim aWpTemps(6 - 1) As Object
-            aWpTemps(0) = propApLayer
+            Dim dialogMode As String
+            dialogMode = 1
+            Dim dialogSpec(5) As Object
+            dialogSpec(0) = title
             ' Spaces in the help topic become underscores. For example, "Basin Centroid" gives
             ' "Basin_Centroid".
-            aWpTemps(1) = ApConfigBasic.getAppPath & ApConfig.helpFileName & "::/BrinoDor4.2.htm#" & Replace(Trim(m_helpTopic), " ", "_")
-            aWpTemps(2) = ""
-            aWpTemps(3) = versBit
-            aWpTemps(4) = mapName
-            aWpTemps(5) = ApConfig.configNodeName
+            dialogSpec(1) = ApConfigBasic.getAppPath & ApConfig.helpFileName & "::/BrinoDor4.2.htm#" & Replace(Trim(m_helpTopic), " ", "_")
+            dialogSpec(2) = ""
+            dialogSpec(3) = dialogMode
+            dialogSpec(4) = mapName
+            dialogSpec(5) = ApConfig.configNodeName
 
             ' Each string starts with a layer tag and a field tag. These tags must match the
             ' GetApFieldByTagName lookups in BasinCentroidWk.
-            Dim subColl As New Collection
-            With subColl
+            Dim fieldSpecs As New Collection
+            With fieldSpecs
                 .Add("Subbasin,HYDROID, 1, 3, 12, 2, 1, HydroID, HydroID, HydroID")
                 .Add("Centroid,DRAINID, 0, 3, 12, 2, 1, DrainID, DrainID, DrainID")
                 If HMSCentroidMethodForms.CentroidMethodForm.optFP.Checked Then
@@ -230,22 +230,22 @@ Public Class BasinCentroid
                 End If
             End With
 
-            dApLayers = m_hmsFunctions.GetApLayersByWrapper(ApConfig.apProgMgr, aApLayers, aWpTemps, subColl)
-            If dApLayers Is Nothing Then
+            dcLayers = m_hmsFunctions.GetApLayersByWrapper(ApConfig.apProgMgr, layerSpec, dialogSpec, fieldSpecs)
+            If dcLayers Is Nothing Then
                 msgReturn = "Problem with input themes.  " & _
                     "Operation cancelled!"
                 Throw New ApplicationException(msgReturn)
             End If
 
             ' Key "0" holds the resolved layers and key "1" holds the error.
-            apLayer = dApLayers.GetValue(CStr(0))
-            If apLayer Is Nothing Then
-                myErr = dApLayers.GetValue(CStr(1))
+            apLayers = dcLayers.GetValue(CStr(0))
+            If apLayers Is Nothing Then
+                myErr = dcLayers.GetValue(CStr(1))
                 If Not (myErr Is Nothing) Then
                     msgReturn = "Problem with input themes.  " & _
                             "Operation cancelled!"
                     ' Error 20000 marks a user cancel, so the method exits without a message.
-                    If myErr.Number <> 20000 Then
+                    If myErr.Number <> ApConstant.User_Quit_Error_Number Then
                         msgReturn = myErr.toString & " " & msgReturn
                         Throw New ApplicationException(msgReturn)
                     Else
@@ -253,14 +253,14 @@ Public Class BasinCentroid
                     End If
                 End If
             Else
-                If apLayer.Count = 0 Then
+                If apLayers.Count = 0 Then
                     msgReturn = "Problem with input layers," & _
                             "Operation cancelled!"
                     Throw New ApplicationException(msgReturn)
                 End If
 
                 Dim msgReturn2 As String
-                Dim Status = BasinCentroidWk(apLayer, propApLayer, msgReturn2)
+                Dim Status = BasinCentroidWk(apLayers, title, msgReturn2)
                 ' The result message is shown only when silent is 0 and there is text to show.
                 If msgReturn2 <> "" AndAlso silent = 0 Then _
                     MsgBox(msgReturn2, MsgBoxStyle.Information, m_caption)
@@ -286,11 +286,11 @@ Public Class BasinCentroid
         Dim rasEnv As IRasterAnalysisEnvironment = Nothing
         Dim cur As IFeatureCursor = Nothing
         Dim pPointDefault As IPoint = Nothing
-        Dim maxDistnace As Integer
+        Dim flowAccThreshold As Integer
         Dim bLeft As Boolean
         Dim dist_from_start As Double
         Dim dist_from_point As Double
-        Dim exportToShape As Boolean
+        Dim asRatio As Boolean
         Dim editStarted As Boolean
         Try
             Dim apLayer As ApLayer
@@ -424,7 +424,7 @@ Public Class BasinCentroid
                 ' A nonempty msgReturn after either raster helper ends the run with code 20003.
                 rasEnv = RasterHelper.SetNewDefaultEnvironment(geoDataSet, msgReturn)
                 If msgReturn <> "" Then
-                    BasinCentroidWk = 20003
+                    BasinCentroidWk = ApConstant.Forced_BY_EXCEPTION_Error_Number
                     Exit Function
                 End If
 
@@ -434,7 +434,7 @@ Public Class BasinCentroid
                 If msgReturn = "" Then
                     'then do nothing
                 Else
-                    BasinCentroidWk = 20003
+                    BasinCentroidWk = ApConstant.Forced_BY_EXCEPTION_Error_Number
                     Exit Function
                 End If
 
@@ -484,24 +484,24 @@ Public Class BasinCentroid
 
                     Dim riverCurve As ICurve = pFeature4.ShapeCopy
                     Dim subCurve As ICurve
-                    Dim distance_from_end As Long
-                    Dim distance_from_start As Long
+                    Dim flowAccAtEnd As Long
+                    Dim flowAccAtStart As Long
                     ' Stops one cell size short of the line's end, so ToPoint samples the raster
                     ' one cell back from the last vertex. FromPoint is still the line's first
                     ' vertex.
                     riverCurve.GetSubcurve(0, riverCurve.Length - pdistCellSize, _
                                                 False, subCurve)
-                    distance_from_end = RasterHelper.GetCellValue(subCurve.ToPoint, pRasterLayer, msgReturn)
+                    flowAccAtEnd = RasterHelper.GetCellValue(subCurve.ToPoint, pRasterLayer, msgReturn)
 
                     If pFeature5 Is Nothing Then
                         ' With no upstream reach, the threshold is half the end value. For
                         ' example, an end accumulation of 4000 gives 2000. Otherwise it is the
                         ' mean of the two samples: a start of 1200 and an end of 4000 give 2600.
                         ' CInt rounds halves to even, so 2.5 becomes 2.
-                        maxDistnace = CInt(distance_from_end / 2)
+                        flowAccThreshold = CInt(flowAccAtEnd / 2)
                     Else
-                        distance_from_start = RasterHelper.GetCellValue(subCurve.FromPoint, pRasterLayer, msgReturn)
-                        maxDistnace = CInt((distance_from_start + distance_from_end) / 2)
+                        flowAccAtStart = RasterHelper.GetCellValue(subCurve.FromPoint, pRasterLayer, msgReturn)
+                        flowAccThreshold = CInt((flowAccAtStart + flowAccAtEnd) / 2)
                     End If
 
                     Dim pQueryFilter As IQueryFilter = New QueryFilter
@@ -525,14 +525,14 @@ Public Class BasinCentroid
                     Dim geoDataSet1 As IGeoDataset
                     ' A constant integer raster holding the threshold, compared cell by cell with
                     ' flow accumulation below.
-                    geoDataSet1 = pMyRasterMakerOp.MakeConstant(maxDistnace, True)
+                    geoDataSet1 = pMyRasterMakerOp.MakeConstant(flowAccThreshold, True)
                     ' Intermediate rasters are added to the map only in debug mode. They do not
                     ' affect the result.
                     If ApConfig.apProgMgr.iProgDebug > 0 Then
                         m_utilsGen.AddRasterLayer(m_app, geoDataSet1, "geoConst", True, True)
                     End If
                     Dim geoDataSet3 As IGeoDataset
-                    ' Cells whose flow accumulation is at or below maxDistnace become 1 and the
+                    ' Cells whose flow accumulation is at or below flowAccThreshold become 1 and the
                     ' rest become 0.
                     geoDataSet3 = mathOp.LessThanEqual(geoDataSet, geoDataSet1)
                     If ApConfig.apProgMgr.iProgDebug > 0 Then
@@ -681,7 +681,7 @@ Public Class BasinCentroid
                         Dim p As ESRI.ArcGIS.Geometry.ICurve = pFeature2.ShapeCopy
                         Dim newPoint As IPoint = New Point
                         p.QueryPointAndDistance(esriSegmentExtension.esriNoExtension, pPointDefault, _
-                                                exportToShape, newPoint, dist_from_start, _
+                                                asRatio, newPoint, dist_from_start, _
                                                  dist_from_point, bLeft)
                         pPointDefault = newPoint
                         ReleaseComObject(p)
