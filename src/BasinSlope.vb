@@ -80,7 +80,7 @@ Public Class BasinSlope : Inherits BaseCommand
 
         Catch ex As Exception
             ' A message of exactly "20000" is the cancel signal and is not shown to the user.
-            If StrComp(ex.Message, 20000, vbTextCompare) <> 0 Then
+            If StrComp(ex.Message, ApConstant.User_Quit_Error_Number, vbTextCompare) <> 0 Then
                 MsgBox(ex.Message, MsgBoxStyle.Information, m_caption)
             End If
         Finally
@@ -103,34 +103,34 @@ Public Class BasinSlope : Inherits BaseCommand
             End If
 
             'set the inputs for the wrapper
-            Dim selThemes As String
-            Dim selFieldsIn As String
-            Dim selFieldsInToUse As String
-            Dim selFieldsOptional As String
-            Dim selFieldsOptionalToUse As String
-            Dim checkFieldConstrains As String
-            Dim helpText As String
-            Dim selFieldsOut As String
-            Dim primaryOutput As String
-            Dim secondaryOutput As String
+            Dim layerTags As String
+            Dim inputFlags As String
+            Dim creationTypes As String
+            Dim layerTypes As String
+            Dim geometryTypes As String
+            Dim featureTypes As String
+            Dim layerFilter As String
+            Dim defaultNames As String
+            Dim layerCaptions As String
+            Dim layerNames As String
 
             ' Each list below is comma separated with one entry per theme, in the same order as
-            ' selThemes. Every list must keep exactly two entries, Subbasin then Slope.
-            selThemes = "Subbasin,Slope"
-            selFieldsIn = "1,1"
-            selFieldsInToUse = "0,0"
-            selFieldsOptional = "0,1"
-            selFieldsOptionalToUse = "4,7"
-            checkFieldConstrains = "1,1"
-            helpText = ""
-            selFieldsOut = "Subbasin,Slope"
-            primaryOutput = "Subbasin,Slope Grid"
-            secondaryOutput = "Subbasin,Slope"
+            ' layerTags. Every list must keep exactly two entries, Subbasin then Slope.
+            layerTags = "Subbasin,Slope"
+            inputFlags = "1,1"
+            creationTypes = "0,0"
+            layerTypes = "0,1"
+            geometryTypes = "4,7"
+            featureTypes = "1,1"
+            layerFilter = ""
+            defaultNames = "Subbasin,Slope"
+            layerCaptions = "Subbasin,Slope Grid"
+            layerNames = "Subbasin,Slope"
 
-            Dim selLayers() As Object = {selThemes, selFieldsIn, selFieldsInToUse, _
-                                                   selFieldsOptional, selFieldsOptionalToUse, _
-                                                   checkFieldConstrains, helpText, selFieldsOut, _
-                                                    primaryOutput, secondaryOutput}
+            Dim layerSpec() As Object = {layerTags, inputFlags, creationTypes, _
+                                                   layerTypes, geometryTypes, _
+                                                   featureTypes, layerFilter, defaultNames, _
+                                                    layerCaptions, layerNames}
 
 
             Dim optionalInputs() As Object
@@ -138,29 +138,29 @@ Public Class BasinSlope : Inherits BaseCommand
 
             'set the shared fields (optional parameters)
             Dim title As String
-            Dim configParamName As String
-            Dim readFile As String
-            Dim reportFile As String
-            Dim readFromDefaultLoc As String
+            Dim mapName As String
+            Dim helpFile As String
+            Dim helpTopic As String
+            Dim configNode As String
             Dim reportToDefaultLoc As String
-            Dim paramNumber As String
+            Dim dialogMode As String
 
             title = "Basin Slope"
-            configParamName = ApConfig.apProgMgr.GetElementName(ApConfig.apProgMgr.pMxDoc.FocusMap)
+            mapName = ApConfig.apProgMgr.GetElementName(ApConfig.apProgMgr.pMxDoc.FocusMap)
             ' Spaces in the topic become underscores for the anchor, so "Basin Slope" gives
             ' "#Basin_Slope".
-            readFile = ApConfigBasic.getAppPath & ApConfig.helpFileName & "::/BrinoDor4.2.htm#" & Replace(Trim(m_helpTopic), " ", "_")
-            reportFile = ""
-            paramNumber = 1
-            readFromDefaultLoc = ApConfig.configNodeName
+            helpFile = ApConfigBasic.getAppPath & ApConfig.helpFileName & "::/BrinoDor4.2.htm#" & Replace(Trim(m_helpTopic), " ", "_")
+            helpTopic = ""
+            dialogMode = 1
+            configNode = ApConfig.configNodeName
 
-            Dim sharedParams() As Object = {title, readFile, reportFile, _
-                            paramNumber, configParamName, readFromDefaultLoc}
+            Dim dialogSpec() As Object = {title, helpFile, helpTopic, _
+                            dialogMode, mapName, configNode}
 
 
-            Dim functionParams As Collection
-            functionParams = New Collection
-            With functionParams
+            Dim fieldSpecs As Collection
+            fieldSpecs = New Collection
+            With fieldSpecs
                 ' The BASINSLOPE tag here must match the field tag BasinSlopeWk looks up on the
                 ' Subbasin layer.
                 .Add("Subbasin,BASINSLOPE, 0, 3, 14, 2, 1, BasinSlope, BasinSlope, BasinSlope")
@@ -170,7 +170,7 @@ Public Class BasinSlope : Inherits BaseCommand
 
 
             'initialize and check the selection of inputs to the wrapper
-            dcLayers = m_hmsFunctions.GetApLayersByWrapper(ApConfig.apProgMgr, selLayers, sharedParams, functionParams)
+            dcLayers = m_hmsFunctions.GetApLayersByWrapper(ApConfig.apProgMgr, layerSpec, dialogSpec, fieldSpecs)
             If dcLayers Is Nothing Then
                 sError = "Problem with input themes.  Operation cancelled!"
                 Dim appException = New System.ApplicationException(sError)
@@ -185,7 +185,7 @@ Public Class BasinSlope : Inherits BaseCommand
                         sError = "Problem with input themes.  Operation cancelled!"
                         ' Error 20000 means the user cancelled, so the method exits without a
                         ' message.
-                        If pError.Number <> 20000 Then
+                        If pError.Number <> ApConstant.User_Quit_Error_Number Then
                             sError = pError.toString & " " & sError
                             Dim appException = New System.ApplicationException(sError)
                             Throw appException
@@ -203,7 +203,7 @@ Public Class BasinSlope : Inherits BaseCommand
                     result = BasinSlopeWk(apLayers, title)
                     ' 20000 is treated as cancelled and shows nothing. 0 reports success, and any
                     ' other value reports an error.
-                    If result <> 20000 Then
+                    If result <> ApConstant.User_Quit_Error_Number Then
                         If result = 0 Then
                             If silent = 0 Then
                                 MsgBox("Slope computation is completed!", MsgBoxStyle.Information, title)
@@ -227,9 +227,9 @@ Public Class BasinSlope : Inherits BaseCommand
     ''' </summary>
     Public Function BasinSlopeWk(ByVal apLayers As ApFramework9.ApLayers, ByVal title As String) As Long
         Dim pStepProgressor As IStepProgressor = Nothing
-        Dim updateRowValue As ICursor = Nothing
+        Dim pResultCursor As ICursor = Nothing
         Dim pFeatureCursor As IFeatureCursor = Nothing
-        Dim haveSelection As Boolean
+        Dim selectionWasEmpty As Boolean
         Dim selectionCount As Long
         Dim selectionSet As ISelectionSet = Nothing
         Dim editStarted As Boolean
@@ -266,7 +266,7 @@ Public Class BasinSlope : Inherits BaseCommand
 
             'get the selection
             Dim getSelectionResult As Long
-            getSelectionResult = m_hmsFunctions.GetSelectionFeatureLayer(pFeatureTheme, pFeatureCursor, selectionCount, selectionSet, haveSelection)
+            getSelectionResult = m_hmsFunctions.GetSelectionFeatureLayer(pFeatureTheme, pFeatureCursor, selectionCount, selectionSet, selectionWasEmpty)
             If getSelectionResult <> 0 Then
                 Dim sError As String
                 sError = "Could not get the selection set for " & apLayer.Name & ",Operation cancelled!"
@@ -310,21 +310,21 @@ Public Class BasinSlope : Inherits BaseCommand
                     ' The zone VALUE equals the feature OID, which is why it is matched directly
                     ' to pFeature.OID.
                     pQueryFilter2.WhereClause = "VALUE = " & pFeature.OID & ""
-                    updateRowValue = pResultTable.Search(pQueryFilter2, False)
-                    Dim updateRowValueRow As IRow
-                    updateRowValueRow = updateRowValue.NextRow
+                    pResultCursor = pResultTable.Search(pQueryFilter2, False)
+                    Dim pResultRow As IRow
+                    pResultRow = pResultCursor.NextRow
                     ' A subbasin with no zonal row, for example one covering no grid cells, keeps
                     ' its old slope value.
-                    If Not updateRowValueRow Is Nothing Then
+                    If Not pResultRow Is Nothing Then
                         ' MEAN is the average slope grid value within the zone.
-                        pFeature.Value(iBasinSlope) = updateRowValueRow.Value(pResultTable.FindField("MEAN"))
+                        pFeature.Value(iBasinSlope) = pResultRow.Value(pResultTable.FindField("MEAN"))
 
                         pFeature.Store()
                     End If
                     ' Each search cursor is released inside the loop so per-feature cursors do not
                     ' pile up on large selections.
-                    ReleaseComObject(updateRowValue)
-                    updateRowValue = Nothing
+                    ReleaseComObject(pResultCursor)
+                    pResultCursor = Nothing
                     pFeature = pFeatureCursor.NextFeature
                 Loop
 
@@ -346,15 +346,15 @@ Public Class BasinSlope : Inherits BaseCommand
             ' True saves the edits. The catch block passes False instead, which discards them.
             ApConfig.Editor.StopEditing(True)
             BasinSlopeWk = 0
-            ' This runs only when haveSelection is false.
-            If Not haveSelection Then m_hmsFunctions.ReAssignSelectionSet(m_map, pFeatureTheme, selectionSet)
+            ' This runs only when selectionWasEmpty is false.
+            If Not selectionWasEmpty Then m_hmsFunctions.ReAssignSelectionSet(m_map, pFeatureTheme, selectionSet)
             If Not pFeatureCursor Is Nothing Then
                 ReleaseComObject(pFeatureCursor)
                 pFeatureCursor = Nothing
             End If
-            If Not updateRowValue Is Nothing Then
-                ReleaseComObject(updateRowValue)
-                updateRowValue = Nothing
+            If Not pResultCursor Is Nothing Then
+                ReleaseComObject(pResultCursor)
+                pResultCursor = Nothing
             End If
 
         Catch ex As Exception
@@ -364,7 +364,7 @@ Public Class BasinSlope : Inherits BaseCommand
                 ApConfig.Editor.StopOperation("")
                 ApConfig.Editor.StopEditing(False)
             End If
-            BasinSlopeWk = 20003
+            BasinSlopeWk = ApConstant.Forced_BY_EXCEPTION_Error_Number
             Throw ex
         Finally
             If Not pStepProgressor Is Nothing Then pStepProgressor.Hide()
@@ -373,9 +373,9 @@ Public Class BasinSlope : Inherits BaseCommand
                 ReleaseComObject(pFeatureCursor)
                 pFeatureCursor = Nothing
             End If
-            If Not updateRowValue Is Nothing Then
-                ReleaseComObject(updateRowValue)
-                updateRowValue = Nothing
+            If Not pResultCursor Is Nothing Then
+                ReleaseComObject(pResultCursor)
+                pResultCursor = Nothing
             End If
         End Try
 
