@@ -87,7 +87,7 @@ Public Class CentroidElevationUpdate
     Catch ex As Exception
       ' StrComp returns 0 only on a match, so every message except the text "20000" is shown. An
       ' exception carrying "20000" ends the command quietly.
-      If StrComp(ex.Message, CStr(20000), CompareMethod.Text) Then
+      If StrComp(ex.Message, CStr(ApConstant.User_Quit_Error_Number), CompareMethod.Text) Then
         ApConfigBasic.ShowMsg(ex.Message, vbOKOnly + vbInformation, m_caption, False, -1)
       End If
     Finally
@@ -101,24 +101,24 @@ Public Class CentroidElevationUpdate
     Dim apLayers As ApFramework9.ApLayers
     Dim dcLayers As ApFramework9.dCollection
     Dim eError As ApplicationException
-    Dim LayerInfo As String
-    Dim sRows As String
-    Dim startPos As String
-    Dim iCols As String
-    Dim dCellSize As String
-    Dim Param As String
-    Dim sDefaultValues As String
-    Dim sLayersIDs As String
-    Dim sLayersNames As String
-    Dim sFunctionBranches As String
-    Dim sTitle As String
-    Dim thArgs1() As Object
-    Dim thArgs2() As Object
+    Dim layerTags As String
+    Dim inputFlags As String
+    Dim creationTypes As String
+    Dim layerTypes As String
+    Dim geometryTypes As String
+    Dim featureTypes As String
+    Dim layerFilter As String
+    Dim defaultNames As String
+    Dim layerCaptions As String
+    Dim layerNames As String
+    Dim sMsg As String
+    Dim layerSpec() As Object
+    Dim dialogSpec() As Object
     Dim lResult As Long
-    Dim strElementName As String
-    Dim sMapName As String
+    Dim title As String
+    Dim mapName As String
     Dim pUID As UID
-    Dim lHelpIndex As String
+    Dim dialogMode As String
 
     Try
       '*******************************
@@ -139,51 +139,51 @@ Public Class CentroidElevationUpdate
       '**********************************
 
       '*** updated the layer names 2/26/2008
-      LayerInfo = "RawDEM,Centroid"
-      sRows = "1,1"
-      startPos = "0,0"
-      iCols = "1,0"
-      dCellSize = "7,1"
-      Param = "1,1"
+      layerTags = "RawDEM,Centroid"
+      inputFlags = "1,1"
+      creationTypes = "0,0"
+      layerTypes = "1,0"
+      geometryTypes = "7,1"
+      featureTypes = "1,1"
 
-      sDefaultValues = ""  'June 26, 2008
+      layerFilter = ""  'June 26, 2008
 
-      sLayersIDs = "RawDEM,Centroid"
+      defaultNames = "RawDEM,Centroid"
 
-      sLayersNames = "RawDEM,Centroid"
-      sFunctionBranches = "RawDEM,Centroid"
+      layerCaptions = "RawDEM,Centroid"
+      layerNames = "RawDEM,Centroid"
 
       ' Each string is a comma list with one entry per layer, in the order RawDEM then Centroid.
       ' All lists must keep that count and order.
-      thArgs1 = New Object() {LayerInfo, sRows, startPos, iCols, dCellSize, _
-                              Param, sDefaultValues, _
-                              sLayersIDs, sLayersNames, sFunctionBranches}
+      layerSpec = New Object() {layerTags, inputFlags, creationTypes, layerTypes, geometryTypes, _
+                              featureTypes, layerFilter, _
+                              defaultNames, layerCaptions, layerNames}
 
-      strElementName = "Centroid Elevation Computation"
-      sMapName = ApConfig.apProgMgr.GetElementName(ApConfig.apProgMgr.pMxDoc.FocusMap)
-      lHelpIndex = 1
+      title = "Centroid Elevation Computation"
+      mapName = ApConfig.apProgMgr.GetElementName(ApConfig.apProgMgr.pMxDoc.FocusMap)
+      dialogMode = 1
       ' Spaces in the topic become underscores, so "Centroid Elevation" gives
       ' "#Centroid_Elevation".
-      thArgs2 = New Object() {strElementName, ApConfigBasic.getAppPath & ApConfig.helpFileName & _
+      dialogSpec = New Object() {title, ApConfigBasic.getAppPath & ApConfig.helpFileName & _
                               "::/BrinoDor4.2.htm#" & _
                               Replace(Trim(m_helpTopic), " ", "_"), _
-                              "", lHelpIndex, sMapName, _
+                              "", dialogMode, mapName, _
                               ApConfig.configNodeName()}
       '***********************************************************
 
       '*** unique integer IDS for some layers
-      Dim uiiIDs As New Collection
+      Dim fieldSpecs As New Collection
 
       '** layerID, Orientation flag1,comparison methodflag 2, fields1 2, field2 2, Field1 type, Field2 Type,field3,field3 name,field3 type
-      With uiiIDs
+      With fieldSpecs
         .Add("Centroid,ELEVATION, 0, 3, 12, 2, 1, Elevation, Elevation, Elevation")  '**2=tagname, 3=tagname
       End With
 
-      dcLayers = m_hmsFunctions.GetApLayersByWrapper(ApConfig.apProgMgr, thArgs1, thArgs2, uiiIDs)
+      dcLayers = m_hmsFunctions.GetApLayersByWrapper(ApConfig.apProgMgr, layerSpec, dialogSpec, fieldSpecs)
 
       If dcLayers Is Nothing Then
-        sTitle = "Problem with input themes.  Operation cancelled!"
-        eError = New ApplicationException(sTitle)
+        sMsg = "Problem with input themes.  Operation cancelled!"
+        eError = New ApplicationException(sMsg)
         Throw eError
       End If
 
@@ -196,12 +196,12 @@ Public Class CentroidElevationUpdate
         apErr = dcLayers.GetValue(1)
         ' If both outputs are empty, the command returns with no message.
         If (apErr IsNot Nothing) Then
-          sTitle = "Problem with input themes.  Operation cancelled!"
+          sMsg = "Problem with input themes.  Operation cancelled!"
 
           ' Error 20000 ends quietly. Any other error is shown with its text.
-          If apErr.Number <> 20000 Then
-            sTitle = apErr.toString & " " & sTitle
-            eError = New ApplicationException(sTitle)
+          If apErr.Number <> ApConstant.User_Quit_Error_Number Then
+            sMsg = apErr.toString & " " & sMsg
+            eError = New ApplicationException(sMsg)
             Throw eError
           Else
             Return
@@ -209,25 +209,25 @@ Public Class CentroidElevationUpdate
         End If
       Else
         If apLayers.Count = 0 Then
-          sTitle = "Problem with input layers,Operation cancelled!"
-          eError = New ApplicationException(sTitle)
+          sMsg = "Problem with input layers,Operation cancelled!"
+          eError = New ApplicationException(sMsg)
           Throw eError
         End If
 
         '*** Process the layer
-        lResult = CentroidElevationWk(apLayers, strElementName)
+        lResult = CentroidElevationWk(apLayers, title)
 
         ' 20000 is treated as a quiet stop. Any other nonzero result is reported as an error.
-        If lResult = 20000 Then
+        If lResult = ApConstant.User_Quit_Error_Number Then
           '*** do nothing
         Else
           ' silent hides only the summary message. Errors raised in the worker still show their
           ' own message.
           If silent = 0 Then
             If lResult = 0 Then
-              ApConfigBasic.ShowMsg("Centroid elevation computation is completed!", vbOKOnly + vbInformation, strElementName, False, -1)
+              ApConfigBasic.ShowMsg("Centroid elevation computation is completed!", vbOKOnly + vbInformation, title, False, -1)
             Else
-              ApConfigBasic.ShowMsg("Error occurred while centroid elevation computation!", vbOKOnly + vbInformation, strElementName, False, -1)
+              ApConfigBasic.ShowMsg("Error occurred while centroid elevation computation!", vbOKOnly + vbInformation, title, False, -1)
             End If
           End If
         End If
@@ -257,11 +257,11 @@ Public Class CentroidElevationUpdate
     Dim apField As ApFramework9.ApField
     Dim pRasterLayer As IRasterLayer
     Dim pGeoDataset As IGeoDataset
-    Dim dz As Double
-    Dim csz As Double
-    Dim cz As Double
+    Dim dMapUnit As Double
+    Dim dDemUnit As Double
+    Dim dElevFactor As Double
     Dim dElev As Double
-    Dim hs As IRasterIdentifyObj
+    Dim pRasterIdentifyObj As IRasterIdentifyObj
     Dim dataset As IDataset
     Dim workspace As IWorkspace
     Dim editStarted As Boolean
@@ -284,7 +284,7 @@ Public Class CentroidElevationUpdate
       apField = apMask.Fields.GetApFieldByTagName("ELEVATION")
       pIdentify = pRasterLayer
 
-      sErr = m_hmsFunctions.ReturnMetersPerUnit(pGeoDataset, m_map, dz, csz, True)
+      sErr = m_hmsFunctions.ReturnMetersPerUnit(pGeoDataset, m_map, dMapUnit, dDemUnit, True)
 
       If sErr <> "" Then
         eError = New ApplicationException(sErr)
@@ -292,7 +292,7 @@ Public Class CentroidElevationUpdate
       End If
 
       '*** Get the ratio in meter
-      cz = csz / dz
+      dElevFactor = dDemUnit / dMapUnit
 
       '*** for each centroid, find the raster cell value and store it
       pFeatureCursor = pFeatureClass.Search(Nothing, False)
@@ -314,15 +314,15 @@ Public Class CentroidElevationUpdate
 
         If pIdentifyObjects IsNot Nothing Then
           ' Only the first identify result is read. Any further elements are ignored.
-          hs = pIdentifyObjects.Element(0)
+          pRasterIdentifyObj = pIdentifyObjects.Element(0)
 
           ' When identify returns nothing or NoData, the centroid keeps its elevation.
-          If hs.MapTip <> "NoData" Then
+          If pRasterIdentifyObj.MapTip <> "NoData" Then
             ' CDbl parses the map tip with the current culture's number format.
-            dElev = CDbl(hs.MapTip)
-            ' This scales the cell value by cz = csz / dz. For example, csz 0.3048 and dz 1 give
-            ' cz 0.3048, so a cell value of 100 becomes 30.48.
-            dElev = dElev * cz
+            dElev = CDbl(pRasterIdentifyObj.MapTip)
+            ' This scales the cell value by dElevFactor = dDemUnit / dMapUnit. For example, a
+            ' dDemUnit of 0.3048 and a dMapUnit of 1 give 0.3048, so a cell value of 100 becomes 30.48.
+            dElev = dElev * dElevFactor
             pFeature.Value(apField.index) = dElev  'get the elevation value
             pFeature.Store()
           End If
@@ -348,11 +348,11 @@ Public Class CentroidElevationUpdate
         ApConfig.Editor.StopEditing(False)
       End If
 
-      If StrComp(ex.Message, CStr(20000), CompareMethod.Text) Then
+      If StrComp(ex.Message, CStr(ApConstant.User_Quit_Error_Number), CompareMethod.Text) Then
         ApConfigBasic.ShowMsg(ex.Message, vbOKOnly + vbInformation, title, False, -1)
       End If
       ' Any failure returns 20003, which the caller reports as an error.
-      CentroidElevationWk = 20003
+      CentroidElevationWk = ApConstant.Forced_BY_EXCEPTION_Error_Number
       Exit Function
     Finally
       ' The success path already released the cursor and set it to Nothing. This runs only when an
