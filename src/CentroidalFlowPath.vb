@@ -76,7 +76,7 @@ Public Class CentroidalFlowPath
         Catch ex As Exception
             ' An exception whose message is exactly 20000 is dropped without a message box; every
             ' other message is shown.
-            If StrComp(ex.Message, 20000, CompareMethod.Text) <> 0 Then _
+            If StrComp(ex.Message, ApConstant.User_Quit_Error_Number, CompareMethod.Text) <> 0 Then _
                 MsgBox(ex.Message, MsgBoxStyle.Information, m_caption)
         Finally
         End Try
@@ -93,24 +93,24 @@ Public Class CentroidalFlowPath
     '**************************************************************
     Private Sub CentroidalLongestFlowpathWp(ByVal silent As Integer)
         Try
-            Dim functionPname As String
-            Dim strLayers As String
-            Dim strFields As String
-            Dim strTagNames As String
-            Dim strLayersDefault As String
-            Dim strTagNamesDefault As String
-            Dim strFieldsDefault As String
-            Dim strMsgTitle As String
-            Dim strPromptStr As String
-            Dim strProjectDefault As String
-            Dim strInputs As String
-            Dim apObjects As ApFramework9.dCollection
+            Dim title As String
+            Dim layerTags As String
+            Dim inputFlags As String
+            Dim creationTypes As String
+            Dim layerTypes As String
+            Dim featureTypes As String
+            Dim geometryTypes As String
+            Dim defaultNames As String
+            Dim layerCaptions As String
+            Dim layerFilter As String
+            Dim layerNames As String
+            Dim dcLayers As ApFramework9.dCollection
             Dim apLayers As ApFramework9.ApLayers
             Dim strErrMsg As String
-            Dim vFieldNames As Object()
-            Dim vFunctionParams As Object()
-            Dim fieldsINI As Collection
-            Dim strRetval As String
+            Dim layerSpec As Object()
+            Dim dialogSpec As Object()
+            Dim fieldSpecs As Collection
+            Dim dialogMode As String
             Dim retval As Long
             Dim uidUnique As ESRI.ArcGIS.esriSystem.UID
             Dim UniqueID As ApUniqueIDMgrExt.UniqueIDMgr
@@ -138,39 +138,39 @@ Public Class CentroidalFlowPath
                 m_hmsConfig.ProjectID = CLng(actProjectID)
             End If
 
-            ' The lists from here to strInputs are parallel, with four comma-separated entries
+            ' The lists from here to layerNames are parallel, with four comma-separated entries
             ' each in the same layer order. Reordering one list without the others mismatches the
             ' layers.
-            strLayers = "Subbasin,Centroid,LongestFlowpath,CentroidalLongestFlowpath"
-            strFields = "1,1,1,0" 'not use existing field
-            strTagNames = "0,0,0,2"
-            strLayersDefault = "0,0,0,0"
-            strFieldsDefault = "4,1,3,3"
-            strTagNamesDefault = "1,1,1,1"
-            strProjectDefault = ""
+            layerTags = "Subbasin,Centroid,LongestFlowpath,CentroidalLongestFlowpath"
+            inputFlags = "1,1,1,0" 'not use existing field
+            creationTypes = "0,0,0,2"
+            layerTypes = "0,0,0,0"
+            geometryTypes = "4,1,3,3"
+            featureTypes = "1,1,1,1"
+            layerFilter = ""
             ' The project ID is appended with no separator, e.g. project 999 gives
             ' "...CentroidalLongestFlowpath999".
-            strMsgTitle = "Subbasin,Centroid,LongestFlowpath,CentroidalLongestFlowpath" & m_hmsConfig.ProjectID
-            strPromptStr = "Subbasin,Centroid,LongestFlowpath,CentroidalLongestFlowpath"
-            strInputs = "Subbasin,Centroid,LongestFlowpath,CentroidalLongestFlowpath"
+            defaultNames = "Subbasin,Centroid,LongestFlowpath,CentroidalLongestFlowpath" & m_hmsConfig.ProjectID
+            layerCaptions = "Subbasin,Centroid,LongestFlowpath,CentroidalLongestFlowpath"
+            layerNames = "Subbasin,Centroid,LongestFlowpath,CentroidalLongestFlowpath"
 
-            vFieldNames = {strLayers, strFields, strTagNames, strLayersDefault, strFieldsDefault, strTagNamesDefault, _
-                strProjectDefault, strMsgTitle, strPromptStr, strInputs}
+            layerSpec = {layerTags, inputFlags, creationTypes, layerTypes, geometryTypes, featureTypes, _
+                layerFilter, defaultNames, layerCaptions, layerNames}
 
-            functionPname = "Centroidal Longest Flow Path Computation"
+            title = "Centroidal Longest Flow Path Computation"
 
-            Dim strActiveViewName As String = ApConfig.apProgMgr.GetElementName(ApConfig.apProgMgr.pMxDoc.FocusMap)
-            strRetval = 1
+            Dim mapName As String = ApConfig.apProgMgr.GetElementName(ApConfig.apProgMgr.pMxDoc.FocusMap)
+            dialogMode = 1
 
-            vFunctionParams = New Object() {functionPname, _
+            dialogSpec = New Object() {title, _
                 ApConfigBasic.getAppPath() & ApConfig.helpFileName & "::/BrinoDor4.2.htm#" & Replace(Trim(m_helpTopic), " ", "_"), _
-                "", strRetval, strActiveViewName, ApConfig.configNodeName}
+                "", dialogMode, mapName, ApConfig.configNodeName}
 
-            fieldsINI = New Collection
-            With fieldsINI
+            fieldSpecs = New Collection
+            With fieldSpecs
                 ' Each entry starts with a layer tag and a field tag used later by
                 ' GetApFieldByTagName. The third value is 1 for the three input layers and 0 for
-                ' the output layer, as in strFields.
+                ' the output layer, as in inputFlags.
                 .Add("Subbasin,HYDROID, 1, 3, 12, 2, 1, HydroID, HydroID, HydroID")
                 .Add("Centroid,DRAINID, 1, 3, 12, 2, 1, DrainID, DrainID, DrainID")
                 .Add("LongestFlowpath,DRAINID, 1, 3, 12, 2, 1, DrainID, DrainID, DrainID")
@@ -178,23 +178,23 @@ Public Class CentroidalFlowPath
                 .Add("CentroidalLongestFlowpath,CENTROIDALFL, 0, 3, 12, 2, 1, CentroidalFL, CentroidalFL, CentroidalFL")
             End With
 
-            apObjects = m_hmsFunctions.GetApLayersByWrapper(ApConfig.apProgMgr, vFieldNames, vFunctionParams, fieldsINI)
-            If apObjects Is Nothing Then
+            dcLayers = m_hmsFunctions.GetApLayersByWrapper(ApConfig.apProgMgr, layerSpec, dialogSpec, fieldSpecs)
+            If dcLayers Is Nothing Then
                 strErrMsg = "Problem with input themes.  Operation cancelled!"
                 Throw New System.ApplicationException(strErrMsg)
             End If
 
             ' Index 0 holds the resolved layers; when it is Nothing, index 1 holds the error.
-            apLayers = apObjects.GetValue(0)
+            apLayers = dcLayers.GetValue(0)
 
             If apLayers Is Nothing Then
                 Dim apError As ApFramework9.ApError
-                apError = apObjects.GetValue(1)
+                apError = dcLayers.GetValue(1)
                 If Not apError Is Nothing Then
                     strErrMsg = "Problem with input themes.  Operation cancelled!"
                     ' Error number 20000 ends the command silently; any other number is raised
                     ' with its text.
-                    If apError.Number <> 20000 Then
+                    If apError.Number <> ApConstant.User_Quit_Error_Number Then
                         strErrMsg = apError.toString & " " & strErrMsg
                         Throw New System.ApplicationException(strErrMsg)
                     Else
@@ -206,15 +206,15 @@ Public Class CentroidalFlowPath
                     strErrMsg = "Problem with input layers,Operation cancelled!"
                     Throw New System.ApplicationException(strErrMsg)
                 End If
-                retval = CentroidalLongestFlowpathWk(apLayers, functionPname)
+                retval = CentroidalLongestFlowpathWk(apLayers, title)
 
                 ' A result of 20000 and a nonzero silent flag both suppress the final message.
-                If retval <> 20000 AndAlso silent = 0 Then
+                If retval <> ApConstant.User_Quit_Error_Number AndAlso silent = 0 Then
                     If retval = 0 Then
-                        MsgBox("Centroidal Longest flow path computation is completed!", MsgBoxStyle.Information, functionPname)
+                        MsgBox("Centroidal Longest flow path computation is completed!", MsgBoxStyle.Information, title)
                     Else
                         MsgBox("Error occurred while centroidal longest flow path computation!", _
-                            MsgBoxStyle.Information, functionPname)
+                            MsgBoxStyle.Information, title)
                     End If
                 End If
             End If
@@ -259,7 +259,7 @@ Public Class CentroidalFlowPath
         Dim pFeatureSelection As IFeatureSelection
         Dim selectionSet As ISelectionSet
         Dim selectionCount As Long
-        Dim analystFlags As Boolean
+        Dim selectionWasEmpty As Boolean
         Dim pCentroidalFlowpathFLD As ApFramework9.ApField
         Dim pDrainageIDFLD As ApFramework9.ApField
         Dim pRegionIDFLD As ApFramework9.ApField
@@ -267,14 +267,14 @@ Public Class CentroidalFlowPath
         Dim queryFilter As IQueryFilter
         Dim strMessage As String
         Dim total As Long
-        Dim pOrgAColl As ICurve
+        Dim pFlowPathCurve As ICurve
         Dim pTmpPoint As IPoint
         Dim pNewPath As ICurve
         Dim dist As Double
-        Dim leftRight As Double
+        Dim distFromCurve As Double
+        Dim asRatio As Boolean
         Dim bRightSide As Boolean
-        Dim bOnLine As Boolean
-        Dim Flag As Object
+        Dim hydroID As Object
         Dim pRelOp As IRelationalOperator
         Dim tailCurve As ICurve
         Dim pTestFeature As IFeature
@@ -317,12 +317,12 @@ Public Class CentroidalFlowPath
             pFeatureSelection = CType(pIFeatureLayer, IFeatureSelection)
             selectionSet = pFeatureSelection.SelectionSet
             selectionCount = selectionSet.Count
-            ' With no selection, every subbasin is processed. analystFlags then stops the
+            ' With no selection, every subbasin is processed. selectionWasEmpty then stops the
             ' selection from being reassigned at the end.
             If selectionCount = 0 Then
                 selectionSet = pFeatureClass.Select(Nothing, esriSelectionType.esriSelectionTypeIDSet, _
                     esriSelectionOption.esriSelectionOptionNormal, pWorkspace)
-                analystFlags = True
+                selectionWasEmpty = True
             End If
 
             selectionSet.Search(Nothing, False, pFeatCursor)
@@ -338,13 +338,13 @@ Public Class CentroidalFlowPath
             ApConfig.Editor.StartOperation()
             Do While Not pSubbasinFeature Is Nothing
                 'get drainage id
-                Flag = pSubbasinFeature.Value(pDrainageIDFLD.index)
-                If Not IsDBNull(Flag) Then
+                hydroID = pSubbasinFeature.Value(pDrainageIDFLD.index)
+                If Not IsDBNull(hydroID) Then
                     queryFilter = New QueryFilter
                     ' The ID is written unquoted through Val, so DrainID must be numeric, e.g.
                     ' HydroID 12 gives "DrainID = 12". Only the first matching path is used.
                     queryFilter.WhereClause = pFlowpathIDFLD.Name & _
-                        " = " & Val(Flag) & ""
+                        " = " & Val(hydroID) & ""
                     pLongestFlowPathCursor = pLongestFlowpathFeatureClass.Search(queryFilter, False)
                     pLongestFlowpathFeature = pLongestFlowPathCursor.NextFeature
                     If pLongestFlowpathFeature Is Nothing Then
@@ -358,7 +358,7 @@ Public Class CentroidalFlowPath
 
                     queryFilter = New QueryFilter
                     queryFilter.WhereClause = pRegionIDFLD.Name & _
-                        " = " & Val(Flag) & ""
+                        " = " & Val(hydroID) & ""
                     pPointCursor = pRegionFeatureClass.Search(queryFilter, False)
                     pPointFeature = pPointCursor.NextFeature
                     If pPointFeature Is Nothing Then
@@ -396,23 +396,21 @@ Public Class CentroidalFlowPath
                 End If
 
                 ' A subbasin without HydroID gets no centroidal path.
-                If Not IsDBNull(Flag) Then
-                pOrgAColl = CType(pLongestFlowpathFeature.ShapeCopy, ESRI.ArcGIS.Geometry.ICurve)
+                If Not IsDBNull(hydroID) Then
+                pFlowPathCurve = CType(pLongestFlowpathFeature.ShapeCopy, ESRI.ArcGIS.Geometry.ICurve)
                 pTmpPoint = New ESRI.ArcGIS.Geometry.Point
-                ' The third argument is the as-ratio flag and gets bRightSide, which is never
-                ' assigned and so is False. dist is therefore the distance along the curve in map
-                ' units, matching the False passed to GetSubcurve. The other outputs land in
-                ' leftRight and bOnLine despite their names.
-                pOrgAColl.QueryPointAndDistance(ESRI.ArcGIS.Geometry.esriSegmentExtension.esriNoExtension, _
-                    CType(pPointFeature.ShapeCopy, ESRI.ArcGIS.Geometry.IPoint), bRightSide, pTmpPoint, _
-                    dist, leftRight, bOnLine)
+                ' asRatio is never assigned and so is False. dist is therefore the distance along the
+                ' curve in map units, matching the False passed to GetSubcurve.
+                pFlowPathCurve.QueryPointAndDistance(ESRI.ArcGIS.Geometry.esriSegmentExtension.esriNoExtension, _
+                    CType(pPointFeature.ShapeCopy, ESRI.ArcGIS.Geometry.IPoint), asRatio, pTmpPoint, _
+                    dist, distFromCurve, bRightSide)
                 ' Keeps the part from the projected centroid to the end of the path, e.g. a 5000 m
                 ' path with the centroid projecting at 3200 m gives a 1800 m feature.
-                pOrgAColl.GetSubcurve(dist, pOrgAColl.Length, False, pNewPath)
+                pFlowPathCurve.GetSubcurve(dist, pFlowPathCurve.Length, False, pNewPath)
 
                 pNewFeature = pCentroidalFeatureClass.CreateFeature
                 pNewFeature.Shape = pNewPath
-                pNewFeature.Value(pCentroidalFlowpathFLD.index) = Val(Flag)
+                pNewFeature.Value(pCentroidalFlowpathFLD.index) = Val(hydroID)
                 ' The stored length is in the units of the flow path's coordinate system.
                 pNewFeature.Value(pCentroidalFLField.index) = pNewPath.Length
                 pNewFeature.Store()
@@ -438,7 +436,7 @@ Public Class CentroidalFlowPath
 
             ' Restores the user's original selection, which may have been changed while
             ' processing.
-            If Not analystFlags Then
+            If Not selectionWasEmpty Then
                 'reassign selection set
                 m_hmsFunctions.ReAssignSelectionSet(m_map, pIFeatureLayer, selectionSet)
             End If
@@ -452,7 +450,7 @@ Public Class CentroidalFlowPath
                 ApConfig.Editor.StopOperation("")
                 ApConfig.Editor.StopEditing(False)
             End If
-            CentroidalLongestFlowpathWk = 20003
+            CentroidalLongestFlowpathWk = ApConstant.Forced_BY_EXCEPTION_Error_Number
             Throw ex
         Finally
             If Not pFeatCursor Is Nothing Then
