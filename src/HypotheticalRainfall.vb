@@ -73,7 +73,7 @@ Public Class HypotheticalRainfall
         Catch ex As Exception
             ' An exception whose message is exactly 20000 (text comparison) is swallowed; every
             ' other message is shown to the user.
-            If StrComp(ex.Message, CStr(20000), CompareMethod.Text) <> 0 Then
+            If StrComp(ex.Message, CStr(ApConstant.User_Quit_Error_Number), CompareMethod.Text) <> 0 Then
                 MsgBox(ex.Message, vbInformation, m_caption)
             End If
 
@@ -86,7 +86,7 @@ Public Class HypotheticalRainfall
     ''' shown by the catch below.
     ''' </summary>
     Private Sub RainfallDesignWp(ByVal silent As Integer)
-        Dim apLayer As ApFramework9.ApLayers = Nothing
+        Dim apLayers As ApFramework9.ApLayers = Nothing
         Try
             'check if apFramework is loaded
             If ApConfig.apProgMgr Is Nothing Then
@@ -94,50 +94,50 @@ Public Class HypotheticalRainfall
                 Exit Sub
             End If
             'declare variables
-            Dim reqLayerTagsStr As String = "Subbasin,RainfallDesign"
-            Dim minReqNumericLayerDatasetsStr As String = "1,1"
-            Dim minReqFeatureLayerFeaturesStr As String = "0,0"
-            Dim layerSelectionsStr As String = "0,1"
-            Dim layerVisibilityStr As String = "4,7"
-            Dim feedbackLayerTagsStr As String = "1,1"
-            Dim filterStringListStr As String = ""
-            Dim layerReqFieldsTagsStr As String = "DrainageArea,RainfallDesign"
-            Dim reqFieldsCaptionsStr As String = "Drainage Area,Design Rainfall"
-            Dim reqFieldsDefaultValuesStr As String = "DrainageArea,RainfallDesign"
+            Dim layerTags As String = "Subbasin,RainfallDesign"
+            Dim inputFlags As String = "1,1"
+            Dim creationTypes As String = "0,0"
+            Dim layerTypes As String = "0,1"
+            Dim geometryTypes As String = "4,7"
+            Dim featureTypes As String = "1,1"
+            Dim layerFilter As String = ""
+            Dim defaultNames As String = "DrainageArea,RainfallDesign"
+            Dim layerCaptions As String = "Drainage Area,Design Rainfall"
+            Dim layerNames As String = "DrainageArea,RainfallDesign"
 
-            Dim userInputArray() As Object = {reqLayerTagsStr, minReqNumericLayerDatasetsStr, minReqFeatureLayerFeaturesStr, layerSelectionsStr, layerVisibilityStr, feedbackLayerTagsStr, filterStringListStr, layerReqFieldsTagsStr, reqFieldsCaptionsStr, reqFieldsDefaultValuesStr}
+            Dim layerSpec() As Object = {layerTags, inputFlags, creationTypes, layerTypes, geometryTypes, featureTypes, layerFilter, defaultNames, layerCaptions, layerNames}
 
-            Dim aTitle As String = "Design Rainfall"
-            Dim progressorName As String = ApConfig.apProgMgr.GetElementName(ApConfig.apProgMgr.pMxDoc.FocusMap)
-            Dim progressorPosition As String = 1
-            Dim infoArray() As Object = {aTitle, ApConfigBasic.getAppPath & ApConfig.helpFileName, m_helpTopic, progressorPosition, progressorName, ApConfig.configNodeName()}
+            Dim title As String = "Design Rainfall"
+            Dim mapName As String = ApConfig.apProgMgr.GetElementName(ApConfig.apProgMgr.pMxDoc.FocusMap)
+            Dim dialogMode As String = 1
+            Dim dialogSpec() As Object = {title, ApConfigBasic.getAppPath & ApConfig.helpFileName, m_helpTopic, dialogMode, mapName, ApConfig.configNodeName()}
 
             'check for and set the input themes, and the field names, validate existence, setup the input data layers collection according to the order specified and then return the requested layers
-            Dim apLayersInputRequest As New Collection
+            Dim fieldSpecs As New Collection
             'set the input layers request string
-            apLayersInputRequest.Add("Subbasin,RAINDESIGN, 0, 3, 14, 2, 1, RainDesign, RainDesign, RainDesign")
+            fieldSpecs.Add("Subbasin,RAINDESIGN, 0, 3, 14, 2, 1, RainDesign, RainDesign, RainDesign")
 
             ' Element 0 of the result holds the requested layers, and element 1 holds an ApError
             ' when the layers could not be returned.
-            Dim dApLayers As ApFramework9.dCollection = m_hmsFunctions.GetApLayersByWrapper(ApConfig.apProgMgr, userInputArray, infoArray, apLayersInputRequest)
+            Dim dcLayers As ApFramework9.dCollection = m_hmsFunctions.GetApLayersByWrapper(ApConfig.apProgMgr, layerSpec, dialogSpec, fieldSpecs)
 
-            If dApLayers Is Nothing Then
+            If dcLayers Is Nothing Then
                 Dim errString As String = "Problem with input themes.  Operation cancelled!"
                 Dim exc As New ApplicationException(errString)
                 Throw exc
             End If
 
             'get subbasin apLayer
-            apLayer = dApLayers.GetValue(0)
+            apLayers = dcLayers.GetValue(0)
 
-            If apLayer Is Nothing Then
-                Dim err As ApFramework9.ApError = dApLayers.GetValue(1)
+            If apLayers Is Nothing Then
+                Dim err As ApFramework9.ApError = dcLayers.GetValue(1)
                 ' An error numbered 20000 ends the command without a message, and any other number
                 ' is raised with its text prefixed. If no error object is returned, the command
                 ' also ends silently.
                 If Not err Is Nothing Then
                     Dim errString As String = "Problem with input themes.  Operation cancelled!"
-                    If err.Number <> 20000 Then
+                    If err.Number <> ApConstant.User_Quit_Error_Number Then
                         errString = err.toString() & " " & errString
                         Dim exc As New ApplicationException(errString)
                         Throw exc
@@ -146,21 +146,21 @@ Public Class HypotheticalRainfall
                 End If
             Else
                 ' A layer set that is returned but empty is treated as an input error.
-                If apLayer.Count = 0 Then
+                If apLayers.Count = 0 Then
                     Dim errString As String = "Problem with input layers,Operation cancelled!"
                     Dim exc As New ApplicationException(errString)
                     Throw exc
                 End If
 
                 'now go compute
-                Dim ret As Long = RainfallDesignWk(apLayer, aTitle)
+                Dim ret As Long = RainfallDesignWk(apLayers, title)
                 ' A return of 20000 shows no message. A return of 0 reports completion, and any
                 ' other value reports an error, in both cases only when silent is 0.
-                If ret <> 20000 Then
+                If ret <> ApConstant.User_Quit_Error_Number Then
                     If ret = 0 Then
-                        If silent = 0 Then MsgBox("Design rainfall computation is completed!", vbInformation, aTitle)
+                        If silent = 0 Then MsgBox("Design rainfall computation is completed!", vbInformation, title)
                     Else
-                        If silent = 0 Then MsgBox("Error occurred while design rainfall computation!", vbInformation, aTitle)
+                        If silent = 0 Then MsgBox("Error occurred while design rainfall computation!", vbInformation, title)
                     End If
                 End If
             End If
@@ -175,7 +175,7 @@ Public Class HypotheticalRainfall
         Dim pProg As IStepProgressor = Nothing
         Dim pZoneCursor As ICursor = Nothing
         Dim pSubbasinCursor As IFeatureCursor = Nothing
-        Dim needReselect As Boolean
+        Dim selectionWasEmpty As Boolean
         Dim count As Long
         Dim pSelSet As ISelectionSet
         Dim editStarted As Boolean
@@ -227,7 +227,7 @@ Public Class HypotheticalRainfall
                 'make selection set on demand
                 '===========================================================
                 'dont reselect the selection again
-                ret = m_hmsFunctions.GetSelectionFeatureLayer(pSubbasinFeatureLayer, pSubbasinCursor, count, pSelSet, needReselect)
+                ret = m_hmsFunctions.GetSelectionFeatureLayer(pSubbasinFeatureLayer, pSubbasinCursor, count, pSelSet, selectionWasEmpty)
                 ' A failed selection lookup aborts before any edit session is opened, so there is
                 ' nothing to roll back.
                 If ret <> 0 Then
@@ -304,7 +304,7 @@ Public Class HypotheticalRainfall
                 ApConfig.Editor.StopEditing(True)
                 RainfallDesignWk = 0
                 'reselection 
-                If needReselect = False Then
+                If selectionWasEmpty = False Then
                     Call m_hmsFunctions.ReAssignSelectionSet(m_map, pSubbasinFeatureLayer, pSelSet)
                 End If
 
@@ -328,7 +328,7 @@ Public Class HypotheticalRainfall
 
                 ' This code is set just before the rethrow, so callers receive the exception
                 ' rather than this return value.
-                RainfallDesignWk = 20003
+                RainfallDesignWk = ApConstant.Forced_BY_EXCEPTION_Error_Number
 
                 Throw ex
             End Try
