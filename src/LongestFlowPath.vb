@@ -75,7 +75,7 @@ Public Class LongestFlowPath
         Catch ex As Exception
             ' StrComp returns 0 only when the message equals "20000". That message means a quiet
             ' cancel, and every other message is shown.
-            If StrComp(ex.Message, 20000, CompareMethod.Text) Then
+            If StrComp(ex.Message, ApConstant.User_Quit_Error_Number, CompareMethod.Text) Then
                 MsgBox(ex.Message, MsgBoxStyle.Information, m_caption)
             End If
         Finally
@@ -86,17 +86,17 @@ Public Class LongestFlowPath
     ''' message text is "20000".
     ''' </summary>
     Private Sub LongestFlowpathWp(ByVal silent As Integer)
-        Dim appLayer As ApFramework9.ApLayers
-        Dim wrapperResult As dCollection
+        Dim apLayers As ApFramework9.ApLayers
+        Dim dcLayers As dCollection
         Dim layerError As ApError
         Dim localError As System.ApplicationException
-        Dim aryOutputs As Object()
-        Dim colFieldCollection As Collection
-        Dim prgSrc As String
+        Dim layerSpec As Object()
+        Dim fieldSpecs As Collection
+        Dim mapName As String
         Dim title As String
-        Dim svals As Object()
-        Dim helpIndex As String
-        Dim modelEnv As String
+        Dim dialogSpec As Object()
+        Dim dialogMode As String
+        Dim pActiveProjectID As String
         Try
 
             ' The command needs the framework and the UniqueIDMgr extension loaded and stops with
@@ -105,47 +105,47 @@ Public Class LongestFlowPath
                 MsgBox("ApFramework9 is not loaded, load the framework and try again!")
                 Exit Sub
             End If
-            Dim m_uidgdb As ESRI.ArcGIS.esriSystem.UID
-            Dim uidmgr As ApUniqueIDMgrExt.UniqueIDMgr
-            m_uidgdb = New ESRI.ArcGIS.esriSystem.UID
-            m_uidgdb.Value = "ApUniqueIDMgrExt.UniqueIDMgr"
-            uidmgr = ApConfig.Editor.FindExtension(m_uidgdb)
-            If uidmgr Is Nothing Then
+            Dim uidUniqueIDMgr As ESRI.ArcGIS.esriSystem.UID
+            Dim uniqueIDMgr As ApUniqueIDMgrExt.UniqueIDMgr
+            uidUniqueIDMgr = New ESRI.ArcGIS.esriSystem.UID
+            uidUniqueIDMgr.Value = "ApUniqueIDMgrExt.UniqueIDMgr"
+            uniqueIDMgr = ApConfig.Editor.FindExtension(uidUniqueIDMgr)
+            If uniqueIDMgr Is Nothing Then
                 MsgBox("UniqueIDMgrExt is not found, load the extension and try again!")
                 Exit Sub
             End If
-            modelEnv = ApConfig.apProgMgr.GetFunctionParam(ApConfig.configNodeName, "GenerateProject", "ActiveProjectID", m_map.Name)
+            pActiveProjectID = ApConfig.apProgMgr.GetFunctionParam(ApConfig.configNodeName, "GenerateProject", "ActiveProjectID", m_map.Name)
             ' A missing active project ID falls back to 999.
-            modelEnv = IIf(modelEnv = "", 999, modelEnv)
-            If IsNumeric(modelEnv) Then
-                m_hmsConfig.ProjectID = CLng(modelEnv)
+            pActiveProjectID = IIf(pActiveProjectID = "", 999, pActiveProjectID)
+            If IsNumeric(pActiveProjectID) Then
+                m_hmsConfig.ProjectID = CLng(pActiveProjectID)
             End If
 
             ' Wrapper calls
-            Dim TagIDAry As String = "RawDEM,FlowDirGrid,Subbasin,LongestFlowpath"
-            ' These comma lists run in parallel with TagIDAry, one position per tag, and must keep
+            Dim layerTags As String = "RawDEM,FlowDirGrid,Subbasin,LongestFlowpath"
+            ' These comma lists run in parallel with layerTags, one position per tag, and must keep
             ' four entries in the same order.
-            Dim cacheAry As String = "1,1,1,0"
-            Dim cacheModelAry As String = "0,0,0,2"
-            Dim queryAry As String = "1,1,0,0"
-            Dim pGxAry As String = "7,7,4,3"
-            Dim requiredAry As String = "1,1,1,1"
-            Dim masterAry As String = ""
+            Dim inputFlags As String = "1,1,1,0"
+            Dim creationTypes As String = "0,0,0,2"
+            Dim layerTypes As String = "1,1,0,0"
+            Dim geometryTypes As String = "7,7,4,3"
+            Dim featureTypes As String = "1,1,1,1"
+            Dim layerFilter As String = ""
             ' The project ID is appended to the last entry only.
-            Dim projectTagAry As String = "RawDEM,FlowDirGrid,Subbasin,LongestFlowpath" & m_hmsConfig.ProjectID
-            Dim targetAry As String = "RawDEM,FlowDirGrid,Subbasin,LongestFlowpath"
-            Dim sourceAry As String = "RawDEM,FlowDirGrid,Subbasin,LongestFlowpath"
-            aryOutputs = New Object() {TagIDAry, cacheAry, cacheModelAry, queryAry, pGxAry, requiredAry, masterAry, projectTagAry, targetAry, sourceAry}
+            Dim defaultNames As String = "RawDEM,FlowDirGrid,Subbasin,LongestFlowpath" & m_hmsConfig.ProjectID
+            Dim layerCaptions As String = "RawDEM,FlowDirGrid,Subbasin,LongestFlowpath"
+            Dim layerNames As String = "RawDEM,FlowDirGrid,Subbasin,LongestFlowpath"
+            layerSpec = New Object() {layerTags, inputFlags, creationTypes, layerTypes, geometryTypes, featureTypes, layerFilter, defaultNames, layerCaptions, layerNames}
             title = "Longest Flow Path Computation"
-            prgSrc = ApConfig.apProgMgr.GetElementName(ApConfig.apProgMgr.pMxDoc.FocusMap)
-            helpIndex = CStr(1)
+            mapName = ApConfig.apProgMgr.GetElementName(ApConfig.apProgMgr.pMxDoc.FocusMap)
+            dialogMode = CStr(1)
             ' Spaces in the help topic become underscores for the anchor, so "Longest Flow Path"
             ' becomes "Longest_Flow_Path".
-            svals = New Object() {title, ApConfigBasic.getAppPath & ApConfig.helpFileName & "::/GARNEMEX-GeoHMS4.2.htm#" & Replace(Trim(m_helpTopic), " ", "_"), "", helpIndex, prgSrc, ApConfig.configNodeName}
+            dialogSpec = New Object() {title, ApConfigBasic.getAppPath & ApConfig.helpFileName & "::/GARNEMEX-GeoHMS4.2.htm#" & Replace(Trim(m_helpTopic), " ", "_"), "", dialogMode, mapName, ApConfig.configNodeName}
 
             ' Set up field collection of layers to be cached
-            colFieldCollection = New Collection
-            With colFieldCollection
+            fieldSpecs = New Collection
+            With fieldSpecs
 
                 ' Cache Subbasin fields
                 .Add("Subbasin,HYDROID, 1, 3, 12, 2, 1, HydroID, HydroID, HydroID", Nothing, Nothing, Nothing)
@@ -158,8 +158,8 @@ Public Class LongestFlowPath
                 .Add("LongestFlowpath,LENGTHDOWN, 0, 3, 12, 2, 1, LengthDown, LengthDown, LengthDown", Nothing, Nothing, Nothing)
             End With
 
-            wrapperResult = m_hmsFunctions.GetApLayersByWrapper(ApConfig.apProgMgr, aryOutputs, svals, colFieldCollection)
-            If wrapperResult Is Nothing Then
+            dcLayers = m_hmsFunctions.GetApLayersByWrapper(ApConfig.apProgMgr, layerSpec, dialogSpec, fieldSpecs)
+            If dcLayers Is Nothing Then
                 Dim strMsg As String
 
                 strMsg = "Problem with input themes.  Operation cancelled!"
@@ -168,16 +168,16 @@ Public Class LongestFlowPath
             End If
             ' Element 0 holds the layers and element 1 holds the error when no layers are
             ' returned.
-            appLayer = wrapperResult.GetValue(0)
-            If appLayer Is Nothing Then
-                layerError = wrapperResult.GetValue(1)
+            apLayers = dcLayers.GetValue(0)
+            If apLayers Is Nothing Then
+                layerError = dcLayers.GetValue(1)
                 If Not layerError Is Nothing Then
                     Dim strMsg As String
 
                     strMsg = "Problem with input themes.  Operation cancelled!"
                     ' Error 20000 ends the command without a message. Any other error is rethrown
                     ' with its text.
-                    If (layerError.Number <> 20000) Then
+                    If (layerError.Number <> ApConstant.User_Quit_Error_Number) Then
                         strMsg = layerError.toString() & " " & strMsg
                         localError = New System.ApplicationException(strMsg)
                         Throw localError
@@ -186,7 +186,7 @@ Public Class LongestFlowPath
                     Exit Sub
                 End If
             Else
-                If appLayer.Count = 0 Then
+                If apLayers.Count = 0 Then
                     Dim strMsg As String
 
                     strMsg = "Problem with input layers,Operation cancelled!"
@@ -194,11 +194,11 @@ Public Class LongestFlowPath
                     Throw localError
                 End If
 
-                Dim lng As Long
-                lng = LongestFlowpathWk(appLayer, title)
+                Dim result As Long
+                result = LongestFlowpathWk(apLayers, title)
                 ' A result of 20000 shows nothing, and 0 reports completion.
-                If lng <> 20000 Then
-                    If lng = 0 Then
+                If result <> ApConstant.User_Quit_Error_Number Then
+                    If result = 0 Then
                         If silent = 0 Then MsgBox("Longest flow path computation is completed!", MsgBoxStyle.Information, title)
                     Else
                         If silent = 0 Then MsgBox("Error occurred while longest flow path computation!", MsgBoxStyle.Information, title)
@@ -208,7 +208,7 @@ Public Class LongestFlowPath
 
 
         Catch ex As Exception
-            If StrComp(ex.Message, 20000, CompareMethod.Text) Then
+            If StrComp(ex.Message, ApConstant.User_Quit_Error_Number, CompareMethod.Text) Then
                 MsgBox(ex.Message, MsgBoxStyle.Information, m_caption)
             End If
         End Try
@@ -242,9 +242,9 @@ Public Class LongestFlowPath
         Dim lengthDownField As ApField
         Dim pIdentify As IIdentify
         Dim strError As String
-        Dim udratio As Double
-        Dim sqrtSMsize As Double
-        Dim msize As Double
+        Dim dMapUnit As Double
+        Dim dDemUnit As Double
+        Dim dElevFactor As Double
         Dim tmpoDS As IDataset
         Dim featWs As IWorkspace
         Dim pFeatureSelection As IFeatureSelection
@@ -337,13 +337,13 @@ Public Class LongestFlowPath
             pIdentify = pDEMRasterLayer
 
             'Return linear unit of the map projection in grid.
-            strError = m_hmsFunctions.ReturnMetersPerUnit(srsDEM, m_map, udratio, sqrtSMsize, True)
+            strError = m_hmsFunctions.ReturnMetersPerUnit(srsDEM, m_map, dMapUnit, dDemUnit, True)
             If strError <> "" Then
                 LocalError = New System.ApplicationException(strError)
                 Throw LocalError
             End If
             'cell size factor
-            msize = sqrtSMsize / udratio
+            dElevFactor = dDemUnit / dMapUnit
 
             'workspace to compute temp grids
             tmpoDS = longestFPFeatureClass
@@ -594,9 +594,9 @@ Public Class LongestFlowPath
                                     pRasterIdentifyObj = pArray.Element(0)
                                     If pRasterIdentifyObj.MapTip <> "NoData" Then
                                         lFromElevAP = CDbl(pRasterIdentifyObj.MapTip)
-                                        ' The DEM value is scaled by msize before it is stored as
+                                        ' The DEM value is scaled by dElevFactor before it is stored as
                                         ' an elevation.
-                                        lFromElevAP = lFromElevAP * msize
+                                        lFromElevAP = lFromElevAP * dElevFactor
                                     End If
 
                                 End If
@@ -607,7 +607,7 @@ Public Class LongestFlowPath
 
                                     If pRasterIdentifyObj.MapTip <> "NoData" Then
                                         lToElevAP = CDbl(pRasterIdentifyObj.MapTip)
-                                        lToElevAP = lToElevAP * msize
+                                        lToElevAP = lToElevAP * dElevFactor
                                     End If
                                 End If
                                 ' Slope is the drop over the clipped length. For example,
@@ -686,7 +686,7 @@ Public Class LongestFlowPath
                 ApConfig.Editor.StopOperation("")
                 ApConfig.Editor.StopEditing(False)
             End If
-            LongestFlowpathWk = 20003
+            LongestFlowpathWk = ApConstant.Forced_BY_EXCEPTION_Error_Number
             Throw ex
         Finally
 
