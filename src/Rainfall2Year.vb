@@ -77,7 +77,7 @@ Public Class Rainfall2Year
         Catch ex As Exception
             ' An exception whose message is exactly "20000" ends quietly, the same code the
             ' wrapper uses for a silent return below.
-            If StrComp(ex.Message, 20000, vbTextCompare) <> 0 Then
+            If StrComp(ex.Message, ApConstant.User_Quit_Error_Number, vbTextCompare) <> 0 Then
                 MsgBox(ex.Message, MsgBoxStyle.Information, m_caption)
             End If
         Finally
@@ -98,39 +98,39 @@ Public Class Rainfall2Year
             Dim pApLayers As ApLayers
             ' Each comma-separated list below is positional: item one describes the Subbasin theme
             ' and item two Rainfall2Yr, so every list must keep two items in that order.
-            Dim themeNames As String = "Subbasin,Rainfall2Yr"
-            Dim selectionsNeeded As String = "1,1"
-            Dim selectionMustExists As String = "0,0"
-            Dim requiredFieldsNames As String = "0,1"
-            Dim indexTypesNeeded As String = "4,7"
-            Dim layersNeeded As String = "1,1"
-            Dim extensionNeeded As String = ""
-            Dim requiredUnparsedFields As String = "DrainageArea,Rainfall2Year"
-            Dim requiredFieldAliases As String = "Drainage Area,2Year Rainfall"
-            Dim requiredFieldsNeedsChecking As String = "DrainageArea,Rainfall2Year"
+            Dim layerTags As String = "Subbasin,Rainfall2Yr"
+            Dim inputFlags As String = "1,1"
+            Dim creationTypes As String = "0,0"
+            Dim layerTypes As String = "0,1"
+            Dim geometryTypes As String = "4,7"
+            Dim featureTypes As String = "1,1"
+            Dim layerFilter As String = ""
+            Dim defaultNames As String = "DrainageArea,Rainfall2Year"
+            Dim layerCaptions As String = "Drainage Area,2Year Rainfall"
+            Dim layerNames As String = "DrainageArea,Rainfall2Year"
 
             ' The wrapper reads this array by position, so the order of the lists must not change.
-            Dim wrapperInfo() As Object = {themeNames, selectionsNeeded, selectionMustExists, requiredFieldsNames, indexTypesNeeded, layersNeeded, extensionNeeded, _
-            requiredUnparsedFields, requiredFieldAliases, requiredFieldsNeedsChecking}
+            Dim layerSpec() As Object = {layerTags, inputFlags, creationTypes, layerTypes, geometryTypes, featureTypes, layerFilter, _
+            defaultNames, layerCaptions, layerNames}
 
-            Dim wrapperTitle As String = "2 Year Rainfall"
+            Dim title As String = "2 Year Rainfall"
             Dim mapName As String = apProgMgr.GetElementName(apProgMgr.pMxDoc.FocusMap)
-            Dim wrapperMode As String = 1
-            Dim wrapperHistIn() As Object = {wrapperTitle, ApConfigBasic.getAppPath() & ApConfig.helpFileName, m_helpTopic, wrapperMode, mapName, ApConfig.configNodeName}
+            Dim dialogMode As String = 1
+            Dim dialogSpec() As Object = {title, ApConfigBasic.getAppPath() & ApConfig.helpFileName, m_helpTopic, dialogMode, mapName, ApConfig.configNodeName}
 
-            Dim colDropFields As Microsoft.VisualBasic.Collection
-            colDropFields = New Microsoft.VisualBasic.Collection
-            With colDropFields
+            Dim fieldSpecs As Microsoft.VisualBasic.Collection
+            fieldSpecs = New Microsoft.VisualBasic.Collection
+            With fieldSpecs
                 ' RAIN2YR is the tag looked up in Rainfall2YearWk; renaming it here breaks that
                 ' lookup.
                 .Add("Subbasin,RAIN2YR, 0, 3, 14, 2, 1, Rain2Yr, Rain2Yr, Rain2Yr")
             End With
 
             'get apLayers
-            Dim apLayersRes As dCollection = m_hmsFunctions.GetApLayersByWrapper(apProgMgr, wrapperInfo, wrapperHistIn, colDropFields)
+            Dim dcLayers As dCollection = m_hmsFunctions.GetApLayersByWrapper(apProgMgr, layerSpec, dialogSpec, fieldSpecs)
 
             Dim errorMessage As String
-            If apLayersRes Is Nothing Then
+            If dcLayers Is Nothing Then
                 errorMessage = "Problem with input themes.  Operation cancelled!"
                 Dim ex As ApplicationException
                 ex = New ApplicationException(errorMessage)
@@ -138,16 +138,16 @@ Public Class Rainfall2Year
             End If
 
             ' Slot 0 holds the layers and slot 1 an ApError when the layers could not be built.
-            pApLayers = apLayersRes.GetValue(0)
+            pApLayers = dcLayers.GetValue(0)
 
             If pApLayers Is Nothing Then
                 'try to get apError object if any
-                Dim pError As ApError = CType(apLayersRes.GetValue(1), ApError)
+                Dim pError As ApError = CType(dcLayers.GetValue(1), ApError)
                 If pError IsNot Nothing Then
                     errorMessage = "Problem with input themes.  Operation cancelled!"
                     ' Error 20000 returns without any message; a missing ApError also ends with
                     ' nothing shown.
-                    If pError.Number <> 20000 Then 'weird stuck
+                    If pError.Number <> ApConstant.User_Quit_Error_Number Then 'weird stuck
                         errorMessage = pError.toString & " " & errorMessage
                         Dim ex As ApplicationException
                         ex = New ApplicationException(errorMessage)
@@ -168,15 +168,15 @@ Public Class Rainfall2Year
                 End If
 
                 Dim retVal As Long
-                retVal = Rainfall2YearWk(pApLayers, wrapperTitle)
-                If retVal <> 20000 Then 'weird stuck
+                retVal = Rainfall2YearWk(pApLayers, title)
+                If retVal <> ApConstant.User_Quit_Error_Number Then 'weird stuck
                     If silent = 0 Then
                         ' Rainfall2YearWk returns 0 on success and throws on failure, so failures
                         ' reach the catch below.
                         If retVal = 0 Then
-                            MsgBox("2 Year rainfall computation is completed!", MsgBoxStyle.Information, wrapperTitle)
+                            MsgBox("2 Year rainfall computation is completed!", MsgBoxStyle.Information, title)
                         Else
-                            MsgBox("Error occurred while 2 year rainfall computation!", MsgBoxStyle.Information, wrapperTitle)
+                            MsgBox("Error occurred while 2 year rainfall computation!", MsgBoxStyle.Information, title)
                         End If
                     End If
                 End If
@@ -208,9 +208,9 @@ Public Class Rainfall2Year
             pApLayer.Fields.UpdateFieldsIndex(pFeatureClass)
 
             'get layers
-            Dim apLayerDem As ApLayer
-            apLayerDem = apLayers.GetApLayerByTagName("Rainfall2Yr")
-            pRasterLayer = apLayerDem.pLayer
+            Dim apLayerRain As ApLayer
+            apLayerRain = apLayers.GetApLayerByTagName("Rainfall2Yr")
+            pRasterLayer = apLayerRain.pLayer
 
             'get grid datasets
             Dim pGeoDataset As IGeoDataset
@@ -230,12 +230,12 @@ Public Class Rainfall2Year
             Dim retVal As Long
             Dim pSelectionSet As ISelectionSet = Nothing
             Dim oldFeatureCount As Long = 0
-            Dim canProcess As Boolean
+            Dim selectionWasEmpty As Boolean
             Dim errorMessage As String
 
-            ' Fills featureCursor with the selected features; a false canProcess means the
-            ' selection was altered and is restored after saving.
-            retVal = m_hmsFunctions.GetSelectionFeatureLayer(pLayer, featureCursor, oldFeatureCount, pSelectionSet, canProcess)
+            ' Fills featureCursor with the selected features, or with every feature when none is
+            ' selected; a selection the user made is given back after saving.
+            retVal = m_hmsFunctions.GetSelectionFeatureLayer(pLayer, featureCursor, oldFeatureCount, pSelectionSet, selectionWasEmpty)
             If retVal <> 0 Then
                 'could not get the selection set
                 errorMessage = "Could not get the selection set for " & pApLayer.Name & ",Operation cancelled!"
@@ -273,8 +273,8 @@ Public Class Rainfall2Year
             editor.StartOperation()
 
             'required field 
-            Dim pAH_strm_fld_idx As Integer
-            pAH_strm_fld_idx = pApLayer.Fields.GetApFieldByTagName("RAIN2YR").index
+            Dim rain2YrIdx As Integer
+            rain2YrIdx = pApLayer.Fields.GetApFieldByTagName("RAIN2YR").index
 
             m_mousecursor.SetCursor(2)
 
@@ -303,7 +303,7 @@ Public Class Rainfall2Year
                     ' its previous value.
                     If pRow2 Is Nothing = False Then
                         'the value is another field
-                        pFeature.Value(pAH_strm_fld_idx) = pRow2.Value(pTable.FindField("MEAN"))
+                        pFeature.Value(rain2YrIdx) = pRow2.Value(pTable.FindField("MEAN"))
                         pFeature.Store()
                     End If
                     'release the cursor
@@ -335,7 +335,7 @@ Public Class Rainfall2Year
             editor.StopOperation("")
             editor.StopEditing(True)
             Rainfall2YearWk = 0
-            If canProcess = False Then
+            If selectionWasEmpty = False Then
                 ' The selection is restored only after edits are saved.
                 m_hmsFunctions.ReAssignSelectionSet(m_map, pLayer, pSelectionSet)
             End If
@@ -358,7 +358,7 @@ Public Class Rainfall2Year
                 editor.StopOperation("")
                 editor.StopEditing(False)
             End If
-            Rainfall2YearWk = 20003
+            Rainfall2YearWk = ApConstant.Forced_BY_EXCEPTION_Error_Number
             Throw ex
         Finally
             If pProgressor Is Nothing = False Then pProgressor.Hide()
