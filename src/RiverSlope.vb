@@ -73,7 +73,7 @@ Public Class RiverSlope
             RiverSlopeWp()
         Catch ex As Exception
             ' A message equal to "20000" is the cancel code and is not shown.
-            If StrComp(ex.Message, CStr(20000), CompareMethod.Text) <> 0 Then
+            If StrComp(ex.Message, CStr(ApConstant.User_Quit_Error_Number), CompareMethod.Text) <> 0 Then
                 MsgBox(ex.Message, vbInformation, m_caption)
             End If
         Finally
@@ -101,32 +101,32 @@ Public Class RiverSlope
             End If
 
             'get input layers
-            Dim lytArr(9) As Object
+            Dim layerSpec(9) As Object
             ' RawDEM and River are the tags later passed to GetApLayerByTagName.
-            lytArr(0) = "RawDEM,River"
-            lytArr(1) = "1,1"
-            lytArr(2) = "0,0"
-            lytArr(3) = "1,0"
-            lytArr(4) = "7,3"
-            lytArr(5) = "1,1"
-            lytArr(6) = ""
-            lytArr(7) = "RawDEM,River"
-            lytArr(8) = "RawDEM,River"
-            lytArr(9) = "RawDEM,River"
+            layerSpec(0) = "RawDEM,River"
+            layerSpec(1) = "1,1"
+            layerSpec(2) = "0,0"
+            layerSpec(3) = "1,0"
+            layerSpec(4) = "7,3"
+            layerSpec(5) = "1,1"
+            layerSpec(6) = ""
+            layerSpec(7) = "RawDEM,River"
+            layerSpec(8) = "RawDEM,River"
+            layerSpec(9) = "RawDEM,River"
 
             'get ap fields
-            Dim strFuncName As String = "River Slope Computation"
+            Dim title As String = "River Slope Computation"
 
-            Dim aryParams(5) As Object
-            aryParams(0) = strFuncName
-            aryParams(1) = ApConfigBasic.getAppPath() & ApConfig.helpFileName & "::/GARNEMEX-GeoHMS4.2.htm#" & Replace(Trim(m_helpTopic), " ", "_")
-            aryParams(2) = ""
-            aryParams(3) = CStr(1)
-            aryParams(4) = ApConfig.apProgMgr.GetElementName(ApConfig.apProgMgr.pMxDoc.FocusMap)
-            aryParams(5) = ApConfig.configNodeName("")
+            Dim dialogSpec(5) As Object
+            dialogSpec(0) = title
+            dialogSpec(1) = ApConfigBasic.getAppPath() & ApConfig.helpFileName & "::/GARNEMEX-GeoHMS4.2.htm#" & Replace(Trim(m_helpTopic), " ", "_")
+            dialogSpec(2) = ""
+            dialogSpec(3) = CStr(1)
+            dialogSpec(4) = ApConfig.apProgMgr.GetElementName(ApConfig.apProgMgr.pMxDoc.FocusMap)
+            dialogSpec(5) = ApConfig.configNodeName("")
 
-            Dim newFlds As Collection = New Collection
-            With newFlds
+            Dim fieldSpecs As Collection = New Collection
+            With fieldSpecs
                 ' The tags SLP, ELEVUP and ELEVDS must match the tags looked up with
                 ' GetApFieldByTagName in RiverSlopeWk.
                 .Add("River,SLP, 0, 3, 12, 2, 1, Slp, Slp, Slp")
@@ -134,8 +134,8 @@ Public Class RiverSlope
                 .Add("River,ELEVDS, 0, 3, 12, 2, 1, ElevDS, ElevDS, ElevDS")
             End With
 
-            Dim dicLytFld As dCollection = m_hmsFunctions.GetApLayersByWrapper(ApConfig.apProgMgr, lytArr, aryParams, newFlds)
-            If dicLytFld Is Nothing Then 'Error
+            Dim dcLayers As dCollection = m_hmsFunctions.GetApLayersByWrapper(ApConfig.apProgMgr, layerSpec, dialogSpec, fieldSpecs)
+            If dcLayers Is Nothing Then 'Error
                 Dim strErr As String = "Problem with input themes.  Operation cancelled!"
                 Dim ex As New ApplicationException(strErr)
                 Throw ex
@@ -143,15 +143,15 @@ Public Class RiverSlope
 
             ' Slot 0 of the result holds the layers and slot 1 holds the error when the layers are
             ' missing.
-            Dim lys As ApLayers = CType(dicLytFld.GetValue(0), ApLayers)
-            If lys Is Nothing Then 'Error
-                Dim pError As ApError = CType(dicLytFld.GetValue(1), ApError)
+            Dim apLayers As ApLayers = CType(dcLayers.GetValue(0), ApLayers)
+            If apLayers Is Nothing Then 'Error
+                Dim pError As ApError = CType(dcLayers.GetValue(1), ApError)
 
                 'error
                 If Not pError Is Nothing Then
                     Dim strError1 = "Problem with input themes.  Operation cancelled!"
                     ' Number 20000 marks a cancel, which ends quietly with no message.
-                    If pError.Number <> 20000 Then
+                    If pError.Number <> ApConstant.User_Quit_Error_Number Then
                         strError1 = pError.toString() & " " & strError1
                         Dim ex As ApplicationException = New ApplicationException(strError1)
                         Throw ex
@@ -160,21 +160,21 @@ Public Class RiverSlope
                     End If
                 End If
             Else
-                If lys.Count = 0 Then
+                If apLayers.Count = 0 Then
                     Dim strError1 = "Problem with input layers,Operation cancelled!"
                     Dim ex As ApplicationException = New ApplicationException(strError1)
                     Throw ex
                 End If
 
                 'actual work start here
-                Dim lRet As Long = RiverSlopeWk(lys, strFuncName)
+                Dim lRet As Long = RiverSlopeWk(apLayers, title)
                 ' A result of 20000, or a non-zero silent flag, suppresses both the success and
                 ' the error message.
-                If lRet <> 20000 AndAlso silent = 0 Then
+                If lRet <> ApConstant.User_Quit_Error_Number AndAlso silent = 0 Then
                     If lRet = 0 Then
-                        MsgBox("River slope computation is completed!", vbInformation, CStr(strFuncName))
+                        MsgBox("River slope computation is completed!", vbInformation, title)
                     Else
-                        MsgBox("Error occurred while river slope computation!", vbInformation, strFuncName)
+                        MsgBox("Error occurred while river slope computation!", vbInformation, title)
                     End If
                 End If
             End If
@@ -304,11 +304,11 @@ Public Class RiverSlope
                 ApConfig.Editor.StopEditing(False)
             End If
             ' A message equal to "20000" is the cancel code and is not shown.
-            If StrComp(ex.Message, CStr(20000), CompareMethod.Text) <> 0 Then
+            If StrComp(ex.Message, CStr(ApConstant.User_Quit_Error_Number), CompareMethod.Text) <> 0 Then
                 MsgBox(ex.Message, vbInformation, title)
             End If
             ' Any non-zero value other than 20000 makes the caller report an error.
-            Return 20003
+            Return ApConstant.Forced_BY_EXCEPTION_Error_Number
         Finally
         End Try
     End Function
