@@ -74,7 +74,7 @@ Public Class SubbasinCN
 
         Catch ex As Exception
             ' A message of 20000 is treated as a cancel, which closes silently.
-            If StrComp(ex.Message, CStr(20000), CompareMethod.Text) <> 0 Then
+            If StrComp(ex.Message, CStr(ApConstant.User_Quit_Error_Number), CompareMethod.Text) <> 0 Then
                 MsgBox(ex.Message, vbInformation, m_caption)
             End If
         End Try
@@ -88,8 +88,8 @@ Public Class SubbasinCN
     Private Sub SubBasinWp(Optional ByVal silent As Integer = 0)
 
 
-        Dim pLayers As ApFramework9.ApLayers
-        Dim pOutputs As ApFramework9.dCollection
+        Dim apLayers As ApFramework9.ApLayers
+        Dim dcLayers As ApFramework9.dCollection
         Try
 
             If ApConfig.apProgMgr Is Nothing Then
@@ -102,31 +102,31 @@ Public Class SubbasinCN
             ' These comma-separated lists are parallel, so position 1 always refers to the
             ' subbasin layer and position 2 to the curve number grid, and reordering one list
             ' means reordering all of them.
-            Dim pInputLayerTags As String = CType("Subbasin,CNGrid", String)
-            Dim pDefaultVariables As String = CType("1,1", String)
-            Dim pDefaultFlags As String = CType("0,0", String)
-            Dim pDefaultEnable As String = CType("0,1", String)
-            Dim pInputMasks As String = CType("4,7", String)
-            Dim pCheckListFlags As String = CType("1,1", String)
-            Dim pDefQuery As String = CType("", String)
-            Dim pOutputLayerTags As String = CType("Subbasin,CurveNumber", String)
-            Dim pOutputLayerNames As String = CType("Drainage Area,Curve Number Grid", String)
-            Dim pOutputClassNames As String = CType("Subbasin,CurveNumber", String)
+            Dim layerTags As String = "Subbasin,CNGrid"
+            Dim inputFlags As String = "1,1"
+            Dim creationTypes As String = "0,0"
+            Dim layerTypes As String = "0,1"
+            Dim geometryTypes As String = "4,7"
+            Dim featureTypes As String = "1,1"
+            Dim layerFilter As String = ""
+            Dim defaultNames As String = "Subbasin,CurveNumber"
+            Dim layerCaptions As String = "Drainage Area,Curve Number Grid"
+            Dim layerNames As String = "Subbasin,CurveNumber"
 
 
-            Dim [paramArray]() As Object = {pInputLayerTags, pDefaultVariables, pDefaultFlags, pDefaultEnable, pInputMasks, pCheckListFlags, pDefQuery, _
-                                          pOutputLayerTags, pOutputLayerNames, pOutputClassNames}
-            Dim pName As String = "Basin Curve Number"
-            Dim paramInfo() As Object = {pName, ApConfigBasic.getAppPath & ApConfig.helpFileName, m_helpTopic, _
+            Dim layerSpec() As Object = {layerTags, inputFlags, creationTypes, layerTypes, geometryTypes, featureTypes, layerFilter, _
+                                          defaultNames, layerCaptions, layerNames}
+            Dim title As String = "Basin Curve Number"
+            Dim dialogSpec() As Object = {title, ApConfigBasic.getAppPath & ApConfig.helpFileName, m_helpTopic, _
                                          CStr(1), _
                                          ApConfig.apProgMgr.GetElementName(ApConfig.apProgMgr.pMxDoc.FocusMap), _
                                          ApConfig.configNodeName}
-            Dim pFnArray As New Collection
+            Dim fieldSpecs As New Collection
             ' BASINCN is the field tag that SubbasinCNWk looks up to find the field it writes.
-            pFnArray.Add("Subbasin,BASINCN, 0, 3, 14, 2, 1, BasinCN, BasinCN, BasinCN")
+            fieldSpecs.Add("Subbasin,BASINCN, 0, 3, 14, 2, 1, BasinCN, BasinCN, BasinCN")
 
-            pOutputs = m_hmsFunctions.GetApLayersByWrapper(ApConfig.apProgMgr, [paramArray], paramInfo, pFnArray)
-            If pOutputs Is Nothing Then
+            dcLayers = m_hmsFunctions.GetApLayersByWrapper(ApConfig.apProgMgr, layerSpec, dialogSpec, fieldSpecs)
+            If dcLayers Is Nothing Then
                 Dim msg As String
                 msg = "Problem with input themes.  Operation cancelled!"
                 Dim ex As ApplicationException = New ApplicationException(msg)
@@ -134,14 +134,14 @@ Public Class SubbasinCN
             Else
                 ' Key "0" holds the chosen layers and key "1" holds the error when no layers came
                 ' back.
-                pLayers = CType(pOutputs.GetValue(CType(0, String)), ApFramework9.ApLayers)
-                If pLayers Is Nothing Then
-                    Dim pError As ApFramework9.ApError = CType(pOutputs.GetValue(CType(1, String)), ApFramework9.ApError)
+                apLayers = CType(dcLayers.GetValue(CType(0, String)), ApFramework9.ApLayers)
+                If apLayers Is Nothing Then
+                    Dim pError As ApFramework9.ApError = CType(dcLayers.GetValue(CType(1, String)), ApFramework9.ApError)
                     If Not pError Is Nothing Then
                         Dim msg As String
                         msg = "Problem with input themes.  Operation cancelled!"
                         ' 20000 marks a cancel, so it returns without a message.
-                        If pError.Number = 20000 Then
+                        If pError.Number = ApConstant.User_Quit_Error_Number Then
                             'make sure the error is not a cancel error.
                             Return
                         Else
@@ -152,7 +152,7 @@ Public Class SubbasinCN
                     End If
                 Else
                     'identify
-                    If pLayers.Count = 0 Then
+                    If apLayers.Count = 0 Then
                         Dim msg As String
                         msg = "Problem with input layers,Operation cancelled!"
                         Dim ex As ApplicationException = New ApplicationException(msg)
@@ -160,14 +160,14 @@ Public Class SubbasinCN
                     End If
 
                     Dim lngReturn As Long
-                    lngReturn = SubbasinCNWk(pLayers, pName)
+                    lngReturn = SubbasinCNWk(apLayers, title)
                     ' No message is shown for a cancel code or when silent is nonzero.
-                    If lngReturn <> 20000 And silent = 0 Then
+                    If lngReturn <> ApConstant.User_Quit_Error_Number And silent = 0 Then
                         If lngReturn = 0 Then
                             'success
-                            MsgBox("Basin curve number computation is completed!", vbInformation + vbOKOnly, pName)
+                            MsgBox("Basin curve number computation is completed!", vbInformation + vbOKOnly, title)
                         Else
-                            MsgBox("Error occurred while Basin curve number computation!", vbInformation + vbOKOnly, pName)
+                            MsgBox("Error occurred while Basin curve number computation!", vbInformation + vbOKOnly, title)
 
                         End If
                     End If
@@ -196,7 +196,7 @@ Public Class SubbasinCN
         Dim pDAFeatureClass As IFeatureClass
         Dim pDAFeatureLayer As IFeatureLayer
         Dim pGeoDataSet As IGeoDataset
-        Dim pSDE As IDataset
+        Dim pDataset As IDataset
         Dim curveNumberGridLayer As IRasterLayer
 
         Dim DAFeatureCursor As IFeatureCursor
@@ -264,12 +264,12 @@ Public Class SubbasinCN
                 pGDS = CType(pGPFCDescriptor, IGeoDataset)
             End With
 
-            pSDE = CType(pDAFeatureClass, IDataset)
+            pDataset = CType(pDAFeatureClass, IDataset)
 
 
             Dim pWSpace As IWorkspace
-            pWSpace = pSDE.Workspace
-            m_utilsGen.Try2RegisterAsVersioned(pSDE, True)
+            pWSpace = pDataset.Workspace
+            m_utilsGen.Try2RegisterAsVersioned(pDataset, True)
 
             'start the editing session
             ApConfig.editor.StartEditing(pWSpace)
@@ -324,9 +324,9 @@ Public Class SubbasinCN
 
                 ' The statistics table is only needed for this run, so it is deleted once every
                 ' subbasin has been read.
-                pSDE = CType(pCurveNumberStatTable, IDataset)
-                If pSDE.CanDelete Then
-                    pSDE.Delete()
+                pDataset = CType(pCurveNumberStatTable, IDataset)
+                If pDataset.CanDelete Then
+                    pDataset.Delete()
                 End If
                 pCurveNumberStatTable = Nothing
             Else
@@ -366,7 +366,7 @@ Public Class SubbasinCN
                 ApConfig.editor.StopOperation("")
                 ApConfig.editor.StopEditing(False)
             End If
-            SubbasinCNWk = 20003
+            SubbasinCNWk = ApConstant.Forced_BY_EXCEPTION_Error_Number
             Throw ex
 
         Finally
@@ -382,8 +382,8 @@ Public Class SubbasinCN
             End If
             ' A failure before the statistics table was deleted above leaves it behind; it goes here.
             If Not pCurveNumberStatTable Is Nothing Then
-                pSDE = CType(pCurveNumberStatTable, IDataset)
-                If pSDE.CanDelete Then pSDE.Delete()
+                pDataset = CType(pCurveNumberStatTable, IDataset)
+                If pDataset.CanDelete Then pDataset.Delete()
             End If
 
         End Try
