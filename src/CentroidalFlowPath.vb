@@ -235,7 +235,7 @@ Public Class CentroidalFlowPath
     '**************************************************************
     Public Function CentroidalLongestFlowpathWk(ByVal apLayers As ApFramework9.ApLayers, ByVal title As String) As Long
         Dim pSubbasinLayer As ApFramework9.ApLayer
-        Dim pRegionLayer As ApFramework9.ApLayer
+        Dim pPointLayer As ApFramework9.ApLayer
         Dim pCentroidalFlowpathLayer As ApFramework9.ApLayer
         Dim pLongestFlowpathLayer As ApFramework9.ApLayer
         Dim pCentroidalFLField As ApFramework9.ApField
@@ -250,8 +250,8 @@ Public Class CentroidalFlowPath
         Dim pFeatureClass As IFeatureClass
         Dim pLongestFlowpathFeatureLayer As IFeatureLayer
         Dim pLongestFlowpathFeatureClass As IFeatureClass
-        Dim pRegionFeatureLayer As IFeatureLayer
-        Dim pRegionFeatureClass As IFeatureClass
+        Dim pPointFeatureLayer As IFeatureLayer
+        Dim pPointFeatureClass As IFeatureClass
         Dim pCentroidalFeatureLayer As IFeatureLayer
         Dim pCentroidalFeatureClass As IFeatureClass
         Dim pDataset As IDataset
@@ -262,7 +262,7 @@ Public Class CentroidalFlowPath
         Dim selectionWasEmpty As Boolean
         Dim pCentroidalFlowpathFLD As ApFramework9.ApField
         Dim pDrainageIDFLD As ApFramework9.ApField
-        Dim pRegionIDFLD As ApFramework9.ApField
+        Dim pPointIDFLD As ApFramework9.ApField
         Dim pFlowpathIDFLD As ApFramework9.ApField
         Dim queryFilter As IQueryFilter
         Dim strMessage As String
@@ -294,10 +294,10 @@ Public Class CentroidalFlowPath
             pLongestFlowpathFeatureClass = pLongestFlowpathFeatureLayer.FeatureClass
             pLongestFlowpathLayer.Fields.UpdateFieldsIndex(pLongestFlowpathFeatureClass) 'update field index
 
-            pRegionLayer = apLayers.GetApLayerByTagName("Centroid")
-            pRegionFeatureLayer = CType(pRegionLayer.pLayer, IFeatureLayer)
-            pRegionFeatureClass = pRegionFeatureLayer.FeatureClass
-            pRegionLayer.Fields.UpdateFieldsIndex(pRegionFeatureClass) 'update field index
+            pPointLayer = apLayers.GetApLayerByTagName("Centroid")
+            pPointFeatureLayer = CType(pPointLayer.pLayer, IFeatureLayer)
+            pPointFeatureClass = pPointFeatureLayer.FeatureClass
+            pPointLayer.Fields.UpdateFieldsIndex(pPointFeatureClass) 'update field index
 
             pCentroidalFlowpathLayer = apLayers.GetApLayerByTagName("CentroidalLongestFlowpath")
             pCentroidalFeatureLayer = CType(pCentroidalFlowpathLayer.pLayer, IFeatureLayer)
@@ -308,7 +308,7 @@ Public Class CentroidalFlowPath
             pDrainageIDFLD = pSubbasinLayer.Fields.GetApFieldByTagName("HYDROID")
             pCentroidalFLField = pCentroidalFlowpathLayer.Fields.GetApFieldByTagName("CENTROIDALFL")
             pCentroidalFlowpathFLD = pCentroidalFlowpathLayer.Fields.GetApFieldByTagName("DRAINID")
-            pRegionIDFLD = pRegionLayer.Fields.GetApFieldByTagName("DRAINID")
+            pPointIDFLD = pPointLayer.Fields.GetApFieldByTagName("DRAINID")
             pFlowpathIDFLD = pLongestFlowpathLayer.Fields.GetApFieldByTagName("DRAINID")
 
             pDataset = CType(pCentroidalFeatureClass, IDataset)
@@ -357,9 +357,9 @@ Public Class CentroidalFlowPath
                     pLongestFlowPathCursor = Nothing
 
                     queryFilter = New QueryFilter
-                    queryFilter.WhereClause = pRegionIDFLD.Name & _
+                    queryFilter.WhereClause = pPointIDFLD.Name & _
                         " = " & Val(hydroID) & ""
-                    pPointCursor = pRegionFeatureClass.Search(queryFilter, False)
+                    pPointCursor = pPointFeatureClass.Search(queryFilter, False)
                     pPointFeature = pPointCursor.NextFeature
                     If pPointFeature Is Nothing Then
                         strMessage = "Compute centroid for the drainage area and try again!"
