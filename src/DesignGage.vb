@@ -118,83 +118,83 @@ Public Class DesignGage
             Dim pDic As ApFramework9.dCollection
             Dim sDesignRainfallField As String
             Dim msg As String
-            Dim aInFlds As Collection
+            Dim fieldSpecs As Collection
             Dim Result As Long
             If apConfig.apProgMgr Is Nothing Then
                 MsgBox("ApFramework9 is not loaded, load the framework and try again!")
                 Exit Sub
             End If
 
-            Dim In_Theme_Names As String
-            Dim Out_Theme_Tags As String
-            Dim Optional_In_Themes As String
-            Dim Optional_Out_Themes As String
-            Dim In_Theme_Descriptions As String
-            Dim Output_Descriptions As String
-            Dim Output_Names As String
+            Dim layerTags As String
+            Dim inputFlags As String
+            Dim creationTypes As String
+            Dim layerTypes As String
+            Dim geometryTypes As String
+            Dim featureTypes As String
+            Dim layerFilter As String
 
-            In_Theme_Names = "Subbasin"
+            layerTags = "Subbasin"
 
-            Out_Theme_Tags = "1"
+            inputFlags = "1"
 
-            Optional_In_Themes = "0"
-            Optional_Out_Themes = "0"
+            creationTypes = "0"
+            layerTypes = "0"
 
-            In_Theme_Descriptions = "4"
-            Output_Descriptions = "1"
-            Output_Names = ""
+            geometryTypes = "4"
+            featureTypes = "1"
+            layerFilter = ""
 
-            Dim In_Theme_Tags As String = "Subbasin"
-            Dim Input_Types As String = "Subbasin"
-            Dim Output_Theme_Tags As String = "Subbasin"
+            Dim defaultNames As String = "Subbasin"
+            Dim layerCaptions As String = "Subbasin"
+            Dim layerNames As String = "Subbasin"
 
             ' The array is passed by position, so the slot order must be kept.
-            Dim In_Themes(9) As Object
+            Dim layerSpec(9) As Object
 
-            In_Themes(0) = In_Theme_Names
-            In_Themes(1) = Out_Theme_Tags
-            In_Themes(2) = Optional_In_Themes
-            In_Themes(3) = Optional_Out_Themes
-            In_Themes(4) = In_Theme_Descriptions
-            In_Themes(5) = Output_Descriptions
-            In_Themes(6) = Output_Names
-            In_Themes(7) = In_Theme_Tags
-            In_Themes(8) = Input_Types
-            In_Themes(9) = Output_Theme_Tags
+            layerSpec(0) = layerTags
+            layerSpec(1) = inputFlags
+            layerSpec(2) = creationTypes
+            layerSpec(3) = layerTypes
+            layerSpec(4) = geometryTypes
+            layerSpec(5) = featureTypes
+            layerSpec(6) = layerFilter
+            layerSpec(7) = defaultNames
+            layerSpec(8) = layerCaptions
+            layerSpec(9) = layerNames
 
             Dim Tool_Title As String = "Design Gage"
 
             Dim sMapName As String
             sMapName = apConfig.apProgMgr.GetElementName(apConfig.apProgMgr.pMxDoc.FocusMap)
 
-            Dim Out_Theme_Tags_Index As String
-            Out_Theme_Tags_Index = CStr(1)
+            Dim dialogMode As String
+            dialogMode = CStr(1)
 
-            Dim Out_Themes_1(0 To 5) As Object
-            Out_Themes_1(0) = Tool_Title
+            Dim dialogSpec(0 To 5) As Object
+            dialogSpec(0) = Tool_Title
             ' Spaces in the topic become underscores, so "Meteorologic Model" becomes the anchor
             ' "#Meteorologic_Model".
-            Out_Themes_1(1) = ApConfigBasic.getAppPath & apConfig.helpFileName & "::/BrinoDor4.2.htm#" & Replace(Trim(m_helpTopic), " ", "_")
-            Out_Themes_1(2) = ""
-            Out_Themes_1(3) = Out_Theme_Tags_Index
-            Out_Themes_1(4) = sMapName
-            Out_Themes_1(5) = apConfig.configNodeName
+            dialogSpec(1) = ApConfigBasic.getAppPath & apConfig.helpFileName & "::/BrinoDor4.2.htm#" & Replace(Trim(m_helpTopic), " ", "_")
+            dialogSpec(2) = ""
+            dialogSpec(3) = dialogMode
+            dialogSpec(4) = sMapName
+            dialogSpec(5) = apConfig.configNodeName
 
             sDesignRainfallField = apConfig.apProgMgr.GetFunctionParam(ApConfig.configNodeName, "DesignGage", "DesignRainfallField", "")
             ' Must match the same lookup in DesignGageWk, because that name is used there as the
             ' tag to find the depth field.
             sDesignRainfallField = IIf(sDesignRainfallField = "", "DesignRain", sDesignRainfallField)
 
-            aInFlds = New Collection
+            fieldSpecs = New Collection
 
-            With aInFlds
+            With fieldSpecs
                 ' Each entry is one comma-separated field spec for the Subbasin layer; the second
                 ' item is the tag later passed to GetApFieldByTagName.
                 .Add("Subbasin" & "," & "NAME" & ", " + "1" + ", " + "4" + ", " + "20" & ", " & "0" & ", " & "1" & ", " & "Name" & ", " & "Name" & ", " & "Name")
                 .Add("Subbasin" & "," & sDesignRainfallField & ", " + "1" + ", " + "3" + ", " + "12" & ", " & "2" & ", " & "1" & ", " & "RainDesign" & ", " & "RainDesign" & ", " & "RainDesign")
             End With
 
-            pDic = m_hmsFunctions.GetApLayersByWrapper(apconfig.apProgMgr, In_Themes, Out_Themes_1, aInFlds)
+            pDic = m_hmsFunctions.GetApLayersByWrapper(apconfig.apProgMgr, layerSpec, dialogSpec, fieldSpecs)
 
             ' Index 0 of the result holds the chosen layers and index 1 holds an error.
             If pDic Is Nothing Then
