@@ -174,53 +174,51 @@ Imports ApHydro
             End If
 
             'Param Polygon
-            Dim tagNames As String = m_paramPolygon
-            Dim showAttrsInUIDMgr As String = "1"
-            Dim attrModel As String = "0"
-            Dim attr2UIDMgr As String = "0"
-            Dim backdrop As String = "4"
-            Dim exclude2UIDMgr As String = "1"
-            Dim attrNames As String = ""
-            Dim uidAttrFieldNames As String = ""
-            Dim uidAttrFieldDefinitions As String = ""
-            Dim uidDefColNames As String = ""
+            Dim layerTags As String = m_paramPolygon
+            Dim inputFlags As String = "1"
+            Dim creationTypes As String = "0"
+            Dim layerTypes As String = "0"
+            Dim geometryTypes As String = "4"
+            Dim featureTypes As String = "1"
+            Dim layerFilter As String = ""
+            Dim defaultNames As String = ""
+            Dim layerCaptions As String = ""
+            Dim layerNames As String = ""
             ' The wrapper reads these settings by position, so the order must stay as written.
-            Dim param(9) As Object
-            param(0) = tagNames
-            param(1) = showAttrsInUIDMgr
-            param(2) = attrModel
-            param(3) = attr2UIDMgr
-            param(4) = backdrop
-            param(5) = exclude2UIDMgr
-            param(6) = attrNames
-            param(7) = uidAttrFieldNames
-            param(8) = uidAttrFieldDefinitions
-            param(9) = uidDefColNames
-            Dim validateParam As Object = param
+            Dim layerSpec(9) As Object
+            layerSpec(0) = layerTags
+            layerSpec(1) = inputFlags
+            layerSpec(2) = creationTypes
+            layerSpec(3) = layerTypes
+            layerSpec(4) = geometryTypes
+            layerSpec(5) = featureTypes
+            layerSpec(6) = layerFilter
+            layerSpec(7) = defaultNames
+            layerSpec(8) = layerCaptions
+            layerSpec(9) = layerNames
 
             Dim title As String = m_caption
-            Dim wrapperParams(5) As Object
-            Dim layoutTemplateName As String = ApConfig.apProgMgr.GetElementName(ApConfig.apProgMgr.pMxDoc.FocusMap)
-            Dim mapNumber As String = 1
-            wrapperParams(0) = title
-            wrapperParams(1) = ApConfigBasic.getAppPath & ApConfig.helpFileName
-            wrapperParams(2) = m_helpTopic
-            wrapperParams(3) = mapNumber
-            wrapperParams(4) = layoutTemplateName
-            wrapperParams(5) = ApConfig.configNodeName
-            Dim validateWrapperParams As Object = wrapperParams
+            Dim dialogSpec(5) As Object
+            Dim mapName As String = ApConfig.apProgMgr.GetElementName(ApConfig.apProgMgr.pMxDoc.FocusMap)
+            Dim dialogMode As String = 1
+            dialogSpec(0) = title
+            dialogSpec(1) = ApConfigBasic.getAppPath & ApConfig.helpFileName
+            dialogSpec(2) = m_helpTopic
+            dialogSpec(3) = dialogMode
+            dialogSpec(4) = mapName
+            dialogSpec(5) = ApConfig.configNodeName
 
             'Construct Feature Statements here
-            Dim FeatStmts As New Collection
+            Dim fieldSpecs As New Collection
             ' These statements make the framework find the polygon layer by tag, with the cell X,
             ' cell Y, cell area and selected parameter fields. Their order and the fixed numbers
             ' are passed through as written.
-            FeatStmts.Add(m_paramPolygon & ",CELL_Area, 1, 3, 12, 2, 1,CELL_Area, CELL_Area, CELL_Area")
-            FeatStmts.Add(m_paramPolygon & ",CELL_X, 1, 3, 12, 2, 1,CELL_X, CELL_X, CELL_X")
-            FeatStmts.Add(m_paramPolygon & ",CELL_Y, 1, 3, 12, 2, 1,CELL_Y, CELL_Y, CELL_Y")
-            FeatStmts.Add(m_paramPolygon & "," & m_paramField & ", 1, 3, 12, 2, 1, " & m_paramField & "," & m_paramField & ", " & m_paramField)
+            fieldSpecs.Add(m_paramPolygon & ",CELL_Area, 1, 3, 12, 2, 1,CELL_Area, CELL_Area, CELL_Area")
+            fieldSpecs.Add(m_paramPolygon & ",CELL_X, 1, 3, 12, 2, 1,CELL_X, CELL_X, CELL_X")
+            fieldSpecs.Add(m_paramPolygon & ",CELL_Y, 1, 3, 12, 2, 1,CELL_Y, CELL_Y, CELL_Y")
+            fieldSpecs.Add(m_paramPolygon & "," & m_paramField & ", 1, 3, 12, 2, 1, " & m_paramField & "," & m_paramField & ", " & m_paramField)
 
-            apColl = m_hmsFunctions.GetApLayersByWrapper(ApConfig.apProgMgr, validateParam, validateWrapperParams, FeatStmts)
+            apColl = m_hmsFunctions.GetApLayersByWrapper(ApConfig.apProgMgr, layerSpec, dialogSpec, fieldSpecs)
 
             If apColl Is Nothing Then
                 Dim errstr As String = "Problem with input themes.  Operation cancelled!"
