@@ -88,7 +88,7 @@ Public Class SubbasinTimeSeries
         Try
             Dim apLayers As ApFramework9.ApLayers
             Dim retVal As Long
-            Dim apLayersLst As ApFramework9.dCollection
+            Dim dcLayers As ApFramework9.dCollection
             Dim apErr As ApFramework9.ApError
             Dim layerFields As Collection
             Dim errString As String
@@ -107,52 +107,52 @@ Public Class SubbasinTimeSeries
             If IsNumeric(projectID) Then m_hmsConfig.ProjectID = CLng(projectID)
 
             'invoke the apLayers collection UI
-            Dim acceptables(3, 9) As String
+            Dim layerSpec(3, 9) As String
             Dim mults(3) As String
 
             'fields
             mults(0) = "Subbasin"
-            acceptables(0, 0) = "Subbasin"
-            acceptables(0, 1) = "1"
-            acceptables(0, 2) = "0"
-            acceptables(0, 3) = "0"
-            acceptables(0, 4) = "4"
-            acceptables(0, 5) = "1"
-            acceptables(0, 6) = ""
-            acceptables(0, 7) = "Subbasin"
-            acceptables(0, 8) = "Subbasin"
-            acceptables(0, 9) = "Subbasin"
+            layerSpec(0, 0) = "Subbasin"
+            layerSpec(0, 1) = "1"
+            layerSpec(0, 2) = "0"
+            layerSpec(0, 3) = "0"
+            layerSpec(0, 4) = "4"
+            layerSpec(0, 5) = "1"
+            layerSpec(0, 6) = ""
+            layerSpec(0, 7) = "Subbasin"
+            layerSpec(0, 8) = "Subbasin"
+            layerSpec(0, 9) = "Subbasin"
 
             'inputs
-            Dim reqThemes(2, 9) As String
-            Dim amsg As String = "Meteorologic Model Definition"
-            reqThemes(0, 0) = "Meteorologic Model Definition"
-            reqThemes(0, 1) = ApConfigBasic.getAppPath() & ApConfig.helpFileName & "::/GARNEMEX-GeoHMS4.2.htm#" & Replace(Trim(m_helpTopic), " ", "_")
-            reqThemes(0, 2) = ""
-            reqThemes(0, 3) = "1"
-            reqThemes(0, 4) = ApConfig.apProgMgr.GetElementName(ApConfig.apProgMgr.pMxDoc.FocusMap)
-            reqThemes(0, 5) = ApConfig.configNodeName("") 'configname
+            Dim dialogSpec(2, 9) As String
+            Dim title As String = "Meteorologic Model Definition"
+            dialogSpec(0, 0) = "Meteorologic Model Definition"
+            dialogSpec(0, 1) = ApConfigBasic.getAppPath() & ApConfig.helpFileName & "::/GARNEMEX-GeoHMS4.2.htm#" & Replace(Trim(m_helpTopic), " ", "_")
+            dialogSpec(0, 2) = ""
+            dialogSpec(0, 3) = "1"
+            dialogSpec(0, 4) = ApConfig.apProgMgr.GetElementName(ApConfig.apProgMgr.pMxDoc.FocusMap)
+            dialogSpec(0, 5) = ApConfig.configNodeName("") 'configname
 
-            Dim userDomains As New Collection
-            With userDomains
+            Dim fieldSpecs As New Collection
+            With fieldSpecs
                 ' The tags NAME and HYDROID are looked up by name in SubbasinTimeSeriesWk, and
-                ' "Subbasin" matches the layer tag in acceptables. Keep these strings in step.
+                ' "Subbasin" matches the layer tag in layerSpec. Keep these strings in step.
                 .Add("Subbasin,NAME, 1, 4, 20, 0, 1, Name, Name, Name")
                 .Add("Subbasin,HYDROID, 1, 3, 12, 2, 1, HydroID, HydroID, HydroID")
             End With
 
-            apLayersLst = m_hmsFunctions.GetApLayersByWrapper(ApConfig.apProgMgr, acceptables, reqThemes, userDomains)
-            If apLayersLst Is Nothing Then
+            dcLayers = m_hmsFunctions.GetApLayersByWrapper(ApConfig.apProgMgr, layerSpec, dialogSpec, fieldSpecs)
+            If dcLayers Is Nothing Then
                 errString = "Problem with input themes.  Operation cancelled!"
                 Dim appException As New System.ApplicationException(errString)
                 Throw (appException)
             Else
-                apLayers = apLayersLst(0)
+                apLayers = dcLayers(0)
                 ' Item 0 holds the layers and item 1 the error. If both are Nothing, the method
                 ' ends with no message.
                 If apLayers Is Nothing Then
                     'check error is user cancel
-                    apErr = apLayersLst(1)
+                    apErr = dcLayers(1)
                     If Not apErr Is Nothing Then
                         errString = "Problem with input themes.  Operation cancelled!"
                         ' Error number 20000 is a user cancel and ends the command silently.
@@ -169,15 +169,15 @@ Public Class SubbasinTimeSeries
                     Dim appException As New System.ApplicationException(errString)
                     Throw (appException)
                 Else
-                    retVal = SubbasinTimeSeriesWk(apLayers, amsg)
+                    retVal = SubbasinTimeSeriesWk(apLayers, title)
                     If retVal <> 20000 Then
                         ' A nonzero silent value suppresses only the final result dialogs. Errors
                         ' are still shown by the Catch below.
                         If silent = 0 Then
                             If retVal = 0 Then
-                                MsgBox("Subbasin time series model definition is completed!", MsgBoxStyle.Information, amsg)
+                                MsgBox("Subbasin time series model definition is completed!", MsgBoxStyle.Information, title)
                             Else
-                                MsgBox("Error occurred during subbasin time series model definition!", MsgBoxStyle.Information, amsg)
+                                MsgBox("Error occurred during subbasin time series model definition!", MsgBoxStyle.Information, title)
                             End If
                         End If
                     End If
