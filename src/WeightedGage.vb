@@ -85,15 +85,15 @@ Public Class WeightedGage
     '
     Private Sub GageWeightsWp(ByVal silent As Integer)
         Dim aplayers As ApFramework9.ApLayers
-        Dim dFlags As ApFramework9.dCollection
+        Dim dcLayers As ApFramework9.dCollection
         Dim exc As ApplicationException
-        Dim inputTagNames, inputFieldNames, inputTypes, inputReqs, inputWidths, inputDistances As String
-        Dim inputAliasNames, inputDefaultVals, inputMinVals, inputMaxVals As String
-        Dim inputParams() As Object
+        Dim layerTags, inputFlags, creationTypes, layerTypes, geometryTypes, featureTypes As String
+        Dim layerFilter, defaultNames, layerCaptions, layerNames As String
+        Dim layerSpec() As Object
         Dim mapName As String
-        Dim outputAssigns() As Object
-        Dim operation, startuppath As String
-        Dim outputFields As Collection
+        Dim dialogSpec() As Object
+        Dim operation, dialogMode As String
+        Dim fieldSpecs As Collection
         Dim inputError As ApFramework9.ApError
         Dim status As Long
         Try
@@ -103,42 +103,42 @@ Public Class WeightedGage
                 Exit Sub
             End If
             ' Define required input layers and fields
-            inputTagNames = "Subbasin,GagePoly,IntersectPoly"
-            inputFieldNames = "1,1,1"
-            inputTypes = "0,0,0"
-            inputReqs = "0,0,0"
-            inputWidths = "4,4,4"
-            inputDistances = "1,1,1"
-            inputAliasNames = ""
-            inputDefaultVals = ""
-            inputMinVals = ""
-            inputMaxVals = ""
+            layerTags = "Subbasin,GagePoly,IntersectPoly"
+            inputFlags = "1,1,1"
+            creationTypes = "0,0,0"
+            layerTypes = "0,0,0"
+            geometryTypes = "4,4,4"
+            featureTypes = "1,1,1"
+            layerFilter = ""
+            defaultNames = ""
+            layerCaptions = ""
+            layerNames = ""
             ' The lists are parallel and comma separated, with one position per layer tag in
-            ' inputTagNames. All of them must keep the same number of entries.
-            inputParams = New Object() {inputTagNames, inputFieldNames, inputTypes, inputReqs, inputWidths, _
-                                        inputDistances, inputAliasNames, inputDefaultVals, inputMinVals, inputMaxVals}
-            ' Define operation tag name, help file and topic, startup path and current map document
+            ' layerTags. All of them must keep the same number of entries.
+            layerSpec = New Object() {layerTags, inputFlags, creationTypes, layerTypes, geometryTypes, _
+                                        featureTypes, layerFilter, defaultNames, layerCaptions, layerNames}
+            ' Define operation tag name, help file and topic, dialog mode and current map document
             operation = "Weighted Gage"
             mapName = ApConfig.apProgMgr.GetElementName(ApConfig.apProgMgr.pMxDoc.FocusMap)
-            startuppath = 1
+            dialogMode = 1
             ' Spaces in the topic are replaced with underscores to form the anchor in the help
             ' page link.
-            outputAssigns = New Object() {operation, ApConfig.getAppPath() + ApConfig.helpFileName + "::/BrinoDor4.2.htm#" + Replace(Trim(m_helpTopic), " ", "_"), "", startuppath, mapName, ApConfig.configNodeName}
+            dialogSpec = New Object() {operation, ApConfig.getAppPath() + ApConfig.helpFileName + "::/BrinoDor4.2.htm#" + Replace(Trim(m_helpTopic), " ", "_"), "", dialogMode, mapName, ApConfig.configNodeName}
             ' Define output fields
-            outputFields = New Collection
+            fieldSpecs = New Collection
             ' Each entry starts with the layer tag and the field tag. These are the same tags
             ' later looked up with GetApFieldByTagName: NAME, HYDROID, KEYFROM, KEYTO and PCTTO.
-            outputFields.Add("Subbasin,NAME, 1, 4, 20, 0, 1, Name, Name, Name")
-            outputFields.Add("Subbasin,HYDROID, 1, 3, 12, 2, 1, HydroID, HydroID, HydroID")
-            outputFields.Add("GagePoly,NAME, 1, 4, 20, 0, 1, Name, Name, Name")
-            outputFields.Add("GagePoly,HYDROID, 1, 3, 12, 2, 1, HydroID, HydroID, HydroID")
-            outputFields.Add("IntersectPoly,KEYFROM, 1, 3, 12, 2, 1, KeyFrom, KeyFrom, KeyFrom")
-            outputFields.Add("IntersectPoly,KEYTO, 1, 3, 12, 2, 1, KeyTo, KeyTo, KeyTo")
-            outputFields.Add("IntersectPoly,PCTTO, 1, 3, 14, 2, 1, PctTo, PctTo, PctTo")
+            fieldSpecs.Add("Subbasin,NAME, 1, 4, 20, 0, 1, Name, Name, Name")
+            fieldSpecs.Add("Subbasin,HYDROID, 1, 3, 12, 2, 1, HydroID, HydroID, HydroID")
+            fieldSpecs.Add("GagePoly,NAME, 1, 4, 20, 0, 1, Name, Name, Name")
+            fieldSpecs.Add("GagePoly,HYDROID, 1, 3, 12, 2, 1, HydroID, HydroID, HydroID")
+            fieldSpecs.Add("IntersectPoly,KEYFROM, 1, 3, 12, 2, 1, KeyFrom, KeyFrom, KeyFrom")
+            fieldSpecs.Add("IntersectPoly,KEYTO, 1, 3, 12, 2, 1, KeyTo, KeyTo, KeyTo")
+            fieldSpecs.Add("IntersectPoly,PCTTO, 1, 3, 14, 2, 1, PctTo, PctTo, PctTo")
             ' Get feature layers from ap framework input
-            dFlags = m_hmsFunctions.GetApLayersByWrapper(ApConfig.apProgMgr, inputParams, outputAssigns, outputFields)
+            dcLayers = m_hmsFunctions.GetApLayersByWrapper(ApConfig.apProgMgr, layerSpec, dialogSpec, fieldSpecs)
             ' Check if there is any error
-            If (dFlags Is Nothing) Then
+            If (dcLayers Is Nothing) Then
                 ' If there is no output fields array returned
                 ' then there is an error in fetching the input layers
                 ' so simply exit throwing an exception
@@ -148,10 +148,10 @@ Public Class WeightedGage
             ' Value(0) holds the chosen layers and Value(1) holds an error. A null layer
             ' collection with a cancel error means the user backed out, and the method returns
             ' without a message.
-            aplayers = dFlags.Value(0)
+            aplayers = dcLayers.Value(0)
             If (aplayers Is Nothing) Then
                 ' Check if array is empty meaning user cancelled the operation
-                inputError = dFlags.Value(1)
+                inputError = dcLayers.Value(1)
                 If (Not inputError Is Nothing) Then
                     ' there is an error user entered
                     exc = New ApplicationException("Problem with input themes.  Operation cancelled!")
