@@ -170,7 +170,7 @@ Public NotInheritable Class AsciiToDSS
                 ' StrComp is non-zero when the strings differ. A message is therefore shown for
                 ' every error except one whose text is exactly "20000", compared without regard to
                 ' case.
-                If StrComp(ex.Message, CStr(20000), CompareMethod.Text) Then MsgBox(ex.Message, MsgBoxStyle.Information, m_caption)
+                If StrComp(ex.Message, CStr(ApConstant.User_Quit_Error_Number), CompareMethod.Text) Then MsgBox(ex.Message, MsgBoxStyle.Information, m_caption)
             Finally
             End Try
         Catch ex As Exception

@@ -101,7 +101,7 @@ Public Class DesignGage
 
         Catch ex As System.Exception
             ' An exception whose message is exactly "20000" is not shown; any other message is.
-            If StrComp(ex.Message, CStr(20000), CompareMethod.Text) <> 0 Then MsgBox(ex.Message, MsgBoxStyle.Information, m_caption)
+            If StrComp(ex.Message, CStr(ApConstant.User_Quit_Error_Number), CompareMethod.Text) <> 0 Then MsgBox(ex.Message, MsgBoxStyle.Information, m_caption)
         Finally
 
         End Try
@@ -512,7 +512,7 @@ Public Class DesignGage
                 End If
             End With
 
-            DesignGageWk = 20003
+            DesignGageWk = ApConstant.Forced_BY_EXCEPTION_Error_Number
             Throw excError
 
         Finally

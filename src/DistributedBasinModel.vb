@@ -79,7 +79,7 @@ Public Class DistributedBasinModel
             ' The fixed "20000" message marks an unsaved document; the catch below recognises it
             ' and shows no box of its own.
             If m_utilsGen.IsDocumentSaved(m_app, "", m_caption, False) = False Then
-                Throw New System.ApplicationException(CStr(20000))
+                Throw New System.ApplicationException(CStr(ApConstant.User_Quit_Error_Number))
             End If
 
             Me.m_mousecursor = New MouseCursor
@@ -111,7 +111,7 @@ Public Class DistributedBasinModel
         Catch ex As Exception
             ' Any other failure, including one raised by the export, is shown as an information
             ' box and the command ends.
-            If StrComp(ex.Message, CStr(20000), CompareMethod.Text) <> 0 Then
+            If StrComp(ex.Message, CStr(ApConstant.User_Quit_Error_Number), CompareMethod.Text) <> 0 Then
                 MsgBox(ex.Message, MsgBoxStyle.Information, m_caption)
             End If
             Exit Sub

@@ -87,7 +87,7 @@ Public Class ExportShapeFiles
                 m_mousecursor.SetCursor(2)
                 Call ExportShapeFilesWp(0)
             Catch ex As Exception
-                If StrComp(ex.Message, CStr(20000), vbTextCompare) <> 0 Then MsgBox(ex.Message, MsgBoxStyle.Information, Me.Caption)
+                If StrComp(ex.Message, CStr(ApConstant.User_Quit_Error_Number), vbTextCompare) <> 0 Then MsgBox(ex.Message, MsgBoxStyle.Information, Me.Caption)
             Finally
 
             End Try
@@ -173,7 +173,7 @@ Public Class ExportShapeFiles
                     Dim msg As String = "Problem with input themes." & "  Operation cancelled!"
                     ' Error number 20000 ends the command quietly. Any other number is reported
                     ' with the error text.
-                    If (apError.Number <> 20000) Then
+                    If (apError.Number <> ApConstant.User_Quit_Error_Number) Then
                         msg = apError.toString & " " & msg
                         Dim excepError As New ApplicationException(msg)
                         Throw excepError

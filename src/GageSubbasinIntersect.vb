@@ -110,7 +110,7 @@ Public Class GageSubbasinIntersect
             Catch exc As Exception
                 ' StrComp returns nonzero when the strings differ, so every error is shown except
                 ' one whose message is exactly "20000" (any case).
-                If StrComp(exc.Message, CStr(20000), CompareMethod.Text) Then
+                If StrComp(exc.Message, CStr(ApConstant.User_Quit_Error_Number), CompareMethod.Text) Then
                     MsgBox(exc.Message, MsgBoxStyle.Information, Caption)
                 End If
             Finally
@@ -207,7 +207,7 @@ Public Class GageSubbasinIntersect
                 If Not ApInputFrameWorkAnalysisError Is Nothing Then  'error exist
                     apReturnCode = "Problem with input themes.  Operation cancelled!"
                     ' Error 20000 marks a user cancel, so no message is shown.
-                    If ApInputFrameWorkAnalysisError.Number = 20000 Then
+                    If ApInputFrameWorkAnalysisError.Number = ApConstant.User_Quit_Error_Number Then
                         Exit Sub  'user cancelled, handle it silently
                     Else
                         apReturnCode = ApInputFrameWorkAnalysisError.toString & " " & apReturnCode

@@ -126,7 +126,7 @@ Public Class GageThiessenPolygon
             Catch ex As Exception
                 ' A message of exactly "20000" is shown to no one, matching the user-cancel code
                 ' that is checked below; every other failure is reported.
-                If StrComp(ex.Message, 20000, CompareMethod.Text) <> 0 Then
+                If StrComp(ex.Message, ApConstant.User_Quit_Error_Number, CompareMethod.Text) <> 0 Then
                     MsgBox(ex.Message, vbInformation, Caption)
                 End If
             Finally
@@ -236,7 +236,7 @@ Public Class GageThiessenPolygon
                 If Not Aperr Is Nothing Then
                     errMsg = "Problem with input themes.  Operation cancelled!"
                     'Ignore user cancel
-                    If Aperr.Number <> 20000 Then
+                    If Aperr.Number <> ApConstant.User_Quit_Error_Number Then
                         errMsg = Aperr.toString & " " & errMsg
                         Dim err70 As New System.ApplicationException(errMsg)
 

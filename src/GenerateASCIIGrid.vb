@@ -135,7 +135,7 @@ Imports ApHydro
             Catch ex As Exception
                 ' Exceptions whose message is exactly "20000" are silent cancels and are not
                 ' shown. All other failures are shown with their message.
-                If StrComp(ex.Message, CStr(20000), CompareMethod.Text) <> 0 Then
+                If StrComp(ex.Message, CStr(ApConstant.User_Quit_Error_Number), CompareMethod.Text) <> 0 Then
                     MsgBox(ex.Message, MsgBoxStyle.Information, m_caption)
                 End If
             Finally
@@ -235,7 +235,7 @@ Imports ApHydro
                     Dim errstr As String = "Problem with input themes.  Operation cancelled!"
                     ' Error 20000 from the framework means the user cancelled, so it ends without
                     ' a message.
-                    If Not apError.Number = 20000 Then
+                    If Not apError.Number = ApConstant.User_Quit_Error_Number Then
                         errstr = apError.toString & " " & errstr
                         Dim err As New ApplicationException(errstr)
                         Throw (err)
@@ -256,7 +256,7 @@ Imports ApHydro
                 lRes = GenerateASCIIGridsWk(apLayers, title)
                 ' 20000 means the user declined to overwrite, and no message follows. Any other
                 ' nonzero result is reported only when not silent.
-                If lRes <> 20000 Then
+                If lRes <> ApConstant.User_Quit_Error_Number Then
                     If silent = 0 Then
                         If lRes <> 0 Then MsgBox("Error occurred while " & m_lookupParam & " ascii grid computation!", MsgBoxStyle.Information, title)
                     End If
@@ -304,7 +304,7 @@ Imports ApHydro
             If di.Exists() Then
                 If MsgBox(srcdir & " already exists. Do you want to overwrite?", MsgBoxStyle.YesNo, "Overwrite") = MsgBoxResult.No Then
                     ' Returning 20000 makes the wrapper end without an error message.
-                    GenerateASCIIGridsWk = 20000
+                    GenerateASCIIGridsWk = ApConstant.User_Quit_Error_Number
                     Exit Function
                 End If
                 ' The old file is deleted before opening, so OpenOrCreate always starts from an
@@ -469,7 +469,7 @@ Imports ApHydro
         Catch ex As Exception
             ' The return code is set but the exception is rethrown, so the caller's Catch shows
             ' the message.
-            GenerateASCIIGridsWk = 20003
+            GenerateASCIIGridsWk = ApConstant.Forced_BY_EXCEPTION_Error_Number
             Throw (ex)
         Finally
             ' This block runs on success, failure and cancel. A cancelled or failed run leaves the

@@ -69,7 +69,7 @@ Public Class GridCellParameter
             ' The export needs a saved document. The "20000" exception ends the click without a
             ' message box from this handler.
             If Not m_utilsGen.IsDocumentSaved(m_app, "", m_caption, False) Then
-                Throw (New System.ApplicationException(20000))
+                Throw (New System.ApplicationException(ApConstant.User_Quit_Error_Number))
             End If
 
             m_mousecursor = New MouseCursor
@@ -98,7 +98,7 @@ Public Class GridCellParameter
             MsgBox(exType & vbNewLine & "Gridcell file location=" & gridCellLocation, , m_caption)
         Catch ex As Exception
             ' The message "20000" marks the unsaved-document abort and is not shown to the user.
-            If (StrComp(ex.Message, 20000, vbTextCompare) <> 0) Then
+            If (StrComp(ex.Message, ApConstant.User_Quit_Error_Number, vbTextCompare) <> 0) Then
                 MsgBox(ex.Message, MsgBoxStyle.Information, m_caption)
             End If
 

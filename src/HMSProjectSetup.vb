@@ -268,7 +268,7 @@ Public Class HMSProjectSetup
             Return 0
         Catch ex As Exception
             ' The exception still propagates, so HMSProjectSetupWp's Catch shows its message.
-            HMSProjectSetupWk = 20003
+            HMSProjectSetupWk = ApConstant.Forced_BY_EXCEPTION_Error_Number
 
             Throw ex
         Finally

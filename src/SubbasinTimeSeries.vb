@@ -71,7 +71,7 @@ Public Class SubbasinTimeSeries
         Catch ex As Exception
             ' 20000 is the cancel code used throughout, so an exception whose message is exactly
             ' "20000" ends the command without a dialog.
-            If StrComp(ex.Message, CStr(20000), vbTextCompare) <> 0 Then
+            If StrComp(ex.Message, CStr(ApConstant.User_Quit_Error_Number), vbTextCompare) <> 0 Then
                 MsgBox(ex.Message, MsgBoxStyle.Information, m_caption)
             End If
         Finally
@@ -156,7 +156,7 @@ Public Class SubbasinTimeSeries
                     If Not apErr Is Nothing Then
                         errString = "Problem with input themes.  Operation cancelled!"
                         ' Error number 20000 is a user cancel and ends the command silently.
-                        If apErr.Number = 20000 Then
+                        If apErr.Number = ApConstant.User_Quit_Error_Number Then
                             Exit Sub
                         Else
                             errString = apErr.toString & " " & errString
@@ -170,7 +170,7 @@ Public Class SubbasinTimeSeries
                     Throw (appException)
                 Else
                     retVal = SubbasinTimeSeriesWk(apLayers, title)
-                    If retVal <> 20000 Then
+                    If retVal <> ApConstant.User_Quit_Error_Number Then
                         ' A nonzero silent value suppresses only the final result dialogs. Errors
                         ' are still shown by the Catch below.
                         If silent = 0 Then
@@ -265,7 +265,7 @@ Public Class SubbasinTimeSeries
             Dim metFileClass As FileInfo = New FileInfo(prjMetFileName)
             If metFileClass.Exists Then
                 If MsgBox(prjMetFileName & " already exists. Do you want to overwrite?", MsgBoxStyle.YesNo, "Overwrite") = MsgBoxResult.No Then
-                    SubbasinTimeSeriesWk = 20000
+                    SubbasinTimeSeriesWk = ApConstant.User_Quit_Error_Number
                     Exit Function
                 Else
                     metFileClass.Delete()
@@ -422,7 +422,7 @@ Public Class SubbasinTimeSeries
             If (skipZeroAreaSb) Then
                 MsgBox("Subbasins with Null name are skipped and no entry is made" _
                        & " in the met file!", MsgBoxStyle.OkOnly, title)
-                SubbasinTimeSeriesWk = 20000
+                SubbasinTimeSeriesWk = ApConstant.User_Quit_Error_Number
                 Exit Function
             End If
 
@@ -437,14 +437,14 @@ Public Class SubbasinTimeSeries
             End If
             ' Returning 20000 rather than 0 stops SubbasinTimeSeriesWp from showing a second
             ' completion message.
-            SubbasinTimeSeriesWk = 20000
+            SubbasinTimeSeriesWk = ApConstant.User_Quit_Error_Number
         Catch ex As Exception
             ' An edit session opened during the run is stopped without saving edits.
             If ApConfig.Editor.EditState = ESRI.ArcGIS.Editor.esriEditState.esriStateEditing AndAlso Not bUserEditing Then
                 ApConfig.Editor.StopOperation("")
                 ApConfig.Editor.StopEditing(False)
             End If
-            SubbasinTimeSeriesWk = 20003
+            SubbasinTimeSeriesWk = ApConstant.Forced_BY_EXCEPTION_Error_Number
             ' The exception goes on to the handler in SubbasinTimeSeriesWp, which shows its
             ' message. The 20003 value never reaches that caller.
             Throw ex
