@@ -98,15 +98,15 @@ Public Class GageThiessenPolygon
     End Property
 
     Public Sub OnClick() Implements ESRI.ArcGIS.SystemUI.ICommand.OnClick
-        Dim exitForm As Boolean
+        Dim docSaved As Boolean
         Try
             Try
                 '
                 ' Make sure the document is saved
-                exitForm = apProgMgr.pUtils.IsDocumentSaved(m_app, "Please save the ArcMap document before continuing.", Tooltip, False)
+                docSaved = apProgMgr.pUtils.IsDocumentSaved(m_app, "Please save the ArcMap document before continuing.", Tooltip, False)
                 ' The call returns False when the document is not saved; the command then stops
                 ' before any licence check.
-                If Not exitForm Then Exit Sub
+                If Not docSaved Then Exit Sub
                 'check license
                 Dim pAO As AoInitialize = New AoInitialize
                 ' Stops only when neither licence is available; either one alone lets the command
@@ -225,8 +225,8 @@ Public Class GageThiessenPolygon
             ' existed.
             If pDCollection Is Nothing Then
                 errMsg = "Problem with input themes.  Operation cancelled!"
-                Dim err10 As New System.ApplicationException(errMsg)
-                Throw err10
+                Dim err As New System.ApplicationException(errMsg)
+                Throw err
             End If
             ' Slot 0 holds the resolved layers. When that is Nothing, slot 1 holds the ApError
             ' that explains why.
@@ -238,9 +238,9 @@ Public Class GageThiessenPolygon
                     'Ignore user cancel
                     If Aperr.Number <> ApConstant.User_Quit_Error_Number Then
                         errMsg = Aperr.toString & " " & errMsg
-                        Dim err70 As New System.ApplicationException(errMsg)
+                        Dim err As New System.ApplicationException(errMsg)
 
-                        Throw err70
+                        Throw err
                     Else
                         Exit Sub
                     End If
@@ -248,8 +248,8 @@ Public Class GageThiessenPolygon
             Else
                 If pLayers.Count = 0 Then
                     errMsg = "Problem with input layers,Operation cancelled!"
-                    Dim erp20 As New System.ApplicationException(errMsg)
-                    Throw erp20
+                    Dim err As New System.ApplicationException(errMsg)
+                    Throw err
                 End If
 
                 errString = GageThiessenWk(pLayers, Caption)
@@ -281,20 +281,20 @@ Public Class GageThiessenPolygon
             ' return value.
             commandItem.Execute()
             'define the parameter variant array
-            Dim [paramArray] As IVariantArray
-            [paramArray] = New VarArray
+            Dim gpParams As IVariantArray
+            gpParams = New VarArray
 
             ' The tool reads its parameters by position: input gage points, output polygons, then
             ' "ALL". Each path is location\dataset\name.
-            [paramArray].Add(gagelayer.TargetLocation & "\" & gagelayer.TargetDatasets & "\" & gagelayer.Name)
-            [paramArray].Add(polyLayer.TargetLocation & "\" & polyLayer.TargetDatasets & "\" & polyLayer.Name)
-            [paramArray].Add("ALL")
+            gpParams.Add(gagelayer.TargetLocation & "\" & gagelayer.TargetDatasets & "\" & gagelayer.Name)
+            gpParams.Add(polyLayer.TargetLocation & "\" & polyLayer.TargetDatasets & "\" & polyLayer.Name)
+            gpParams.Add("ALL")
 
             Dim gp As ESRI.ArcGIS.Geoprocessing.GeoProcessor
             Dim geoProcRes As ESRI.ArcGIS.Geoprocessing.IGeoProcessorResult
             m_mousecursor.SetCursor(2)
             gp = New ESRI.ArcGIS.Geoprocessing.GeoProcessor
-            geoProcRes = gp.Execute("CreateThiessenPolygons_archydro", [paramArray], Nothing)
+            geoProcRes = gp.Execute("CreateThiessenPolygons_archydro", gpParams, Nothing)
             commandItem.Execute()
             ' Geoprocessing severity is 0 for messages, 1 for warnings and 2 for errors, so
             ' warnings still count as success.
