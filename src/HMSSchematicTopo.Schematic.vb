@@ -30,10 +30,10 @@ Partial Class HMSSchematicTopo
     ''' subbasin drains through it. Each subbasin is a node at its centroid, linked to the node at
     ''' the end of its most downstream river. Every node and link gets its name (Name, else R or W
     ''' and the OID), its type and DSName, the name of the element downstream of it. The elements
-    ''' that cannot be placed are written to the log and counted in sRID; a cancelled layer dialog
-    ''' leaves sRID blank.
+    ''' that cannot be placed are written to the log and counted in sMsg; a cancelled layer dialog
+    ''' leaves sMsg blank.
     ''' </summary>
-    Private Function doSchematic(ByRef sRID As String) As Boolean
+    Private Function doSchematic(ByRef sMsg As String) As Boolean
         Dim timeS As DateTime = DateTime.Now
         Dim lngS As Long = timeS.Ticks
 
@@ -58,14 +58,14 @@ Partial Class HMSSchematicTopo
         Dim htSubRiver As New Hashtable     ' subbasin OID -> one of its rivers
         Dim htRiverSub As New Hashtable     ' river OID -> its subbasin OID
 
-        sRID = ""
+        sMsg = ""
         Try
             m_progMgr = apProgMgr
             m_utilsGen = m_progMgr.pUtils
 
             Select Case FindLayers(cApLayers)
                 Case 1
-                    sRID = "HMSNode" & m_HMSConfig.ProjectID & " and HMSLink" & m_HMSConfig.ProjectID & " already exist."
+                    sMsg = "HMSNode" & m_HMSConfig.ProjectID & " and HMSLink" & m_HMSConfig.ProjectID & " already exist."
                     Return False
                 Case 2
                     Return False
@@ -107,7 +107,7 @@ Partial Class HMSSchematicTopo
                 pFeature = pFCursor.NextFeature
             End While
             If htTypes.Count = 0 Then
-                sRID = "No river ends at the project point."
+                sMsg = "No river ends at the project point."
                 Return False
             End If
 
@@ -204,13 +204,13 @@ Partial Class HMSSchematicTopo
 
             write2Log("HMS schematic: " & htTypes.Count & " river nodes, " & htReaches.Count & " reaches.", True, lngS, True)
             If nProblems > 0 Then
-                sRID = nProblems & " element(s) could not be placed in the schematic, see the log."
+                sMsg = nProblems & " element(s) could not be placed in the schematic, see the log."
                 Return False
             End If
             Return True
         Catch ex As Exception
             write2Log(Me.GetType.ToString & ", " & ex.ToString, True, -1, True)
-            sRID = ex.Message
+            sMsg = ex.Message
             Return False
         End Try
     End Function

@@ -52,7 +52,7 @@ Public Class HMSSchematicTopo
     End Sub
 
     Public Overrides Sub OnClick()
-        Dim sRID As String
+        Dim sMsg As String
         Dim processOK As Boolean
 
         Dim strProjectID As String
@@ -89,14 +89,14 @@ Public Class HMSSchematicTopo
             m_HMSConfig.ProjectID = CLng(sID)
         End If
 
-        ' On failure, a message is shown only when sRID is non-blank after this call. Otherwise
+        ' On failure, a message is shown only when sMsg is non-blank after this call. Otherwise
         ' the command ends silently.
-        processOK = doSchematic(sRID)
+        processOK = doSchematic(sMsg)
         If processOK Then
             ShowMsg("HMS Schematic is created.", MsgBoxStyle.OkOnly, "", False, -1)
         Else
-            If Trim(sRID) <> "" Then
-                ShowMsg("HMS Schematic: " & sRID, MsgBoxStyle.OkOnly, "", False, -1)
+            If Trim(sMsg) <> "" Then
+                ShowMsg("HMS Schematic: " & sMsg, MsgBoxStyle.OkOnly, "", False, -1)
             End If
         End If
     End Sub
@@ -301,13 +301,13 @@ Public Class HMSSchematicTopo
         Dim timeS As DateTime = DateTime.Now
         Dim lngS As Long = timeS.Ticks
 
-        Dim pFName As IFeature, sWhere As String = ""
+        Dim pFeature As IFeature, sWhere As String = ""
         Try
-            For Each pFName In htFeatures.Values
+            For Each pFeature In htFeatures.Values
                 If sWhere = "" Then
-                    sWhere = pFName.OID
+                    sWhere = pFeature.OID
                 Else
-                    sWhere = sWhere & "," & pFName.OID
+                    sWhere = sWhere & "," & pFeature.OID
                 End If
             Next
         Catch ex As Exception
