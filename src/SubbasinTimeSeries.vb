@@ -247,7 +247,7 @@ Public Class SubbasinTimeSeries
 
         Dim unitString As String
         Dim strBldr As System.Text.StringBuilder
-        Dim skipZeroAreaSb As Boolean
+        Dim nullNameFound As Boolean
         Dim bUserEditing As Boolean
 
 
@@ -379,7 +379,7 @@ Public Class SubbasinTimeSeries
                 ' A subbasin with a null name gets no met or gage entry. The flag only triggers
                 ' the warning after the loop and does not stop it.
                 If (IsDBNull(stationStr)) Then
-                    skipZeroAreaSb = True
+                    nullNameFound = True
                 Else
                     bFeature = True
                     'Metfile Stuff
@@ -419,7 +419,7 @@ Public Class SubbasinTimeSeries
 
             ' This exits before the success dialog, but Finally still flushes and closes both
             ' files. They keep every subbasin that had a name.
-            If (skipZeroAreaSb) Then
+            If (nullNameFound) Then
                 MsgBox("Subbasins with Null name are skipped and no entry is made" _
                        & " in the met file!", MsgBoxStyle.OkOnly, title)
                 SubbasinTimeSeriesWk = ApConstant.User_Quit_Error_Number
