@@ -193,7 +193,7 @@ Public Class WeightedGage
         Dim polyGagesCursor, subbasinsCursor As ESRI.ArcGIS.Geodatabase.IFeatureCursor
         Dim polyGagesFeat, subbasinsFeat, intersectFeat As ESRI.ArcGIS.Geodatabase.IFeature
         Dim pctTo, weightTo As Double
-        Dim curElev As Object
+        Dim pctToValue As Object
         '
         Dim gagePolyLayer As ApFramework9.ApLayer
         Dim gagePolyTheme As ESRI.ArcGIS.Carto.IFeatureLayer
@@ -227,10 +227,10 @@ Public Class WeightedGage
         '
         Dim metFile, stationFile As System.IO.FileStream
         Dim metStreamW, stationStreamW As System.IO.StreamWriter
-        Dim vClosedMetFile As Boolean
+        Dim bWriteGageFile As Boolean
         '
         Dim i As Integer
-        Dim bSucceeded As Boolean
+        Dim subbasinNullFound As Boolean
         Dim relationshipClass, relationshipClass1 As ESRI.ArcGIS.Geodatabase.IRelationshipClass
         Dim setRelation, setGages As ESRI.ArcGIS.esriSystem.ISet
         Dim status As Long
@@ -286,21 +286,21 @@ Public Class WeightedGage
             '
             gageFileName = metFilePath & metName & ".gage"
             fi = New FileInfo(gageFileName)
-            ' vClosedMetFile is True only when the gage file is new or the user agreed to
+            ' bWriteGageFile is True only when the gage file is new or the user agreed to
             ' overwrite it. If the user declines, no gage file is written, the existing one is
             ' left untouched and the met file is still produced.
             If fi.Exists Then
                 If (MsgBox(gageFileName & " already exists. Do you want to overwrite?", MsgBoxStyle.YesNo, "Gage File Overwrite") = MsgBoxResult.Yes) Then
-                    vClosedMetFile = True
+                    bWriteGageFile = True
                     fi.Delete()
                 End If
             Else
-                vClosedMetFile = True
+                bWriteGageFile = True
             End If
             version = ApConfig.apProgMgr.GetFunctionParam(ApConfig.configNodeName, "HMSModel", "HMSVersion", "")
             ' When no version is configured, 3.2.0 is written to both files.
             version = IIf(version = "", "3.2.0", version)
-            If vClosedMetFile Then
+            If bWriteGageFile Then
                 stationFile = New FileStream(gageFileName, FileMode.OpenOrCreate, FileAccess.Write)
                 stationStreamW = New StreamWriter(stationFile)
                 ' Input the header meta-data
@@ -387,7 +387,7 @@ Public Class WeightedGage
                     metStreamW.WriteLine("   Type: Recording")
                     metStreamW.WriteLine("End:")
                     metStreamW.WriteLine("")
-                    If vClosedMetFile Then
+                    If bWriteGageFile Then
                         stationStreamW.WriteLine("Gage: " & gageValue)
                         stationStreamW.WriteLine("     Gage Type: " & "Precipitation")
                         ' Every gage gets the same fixed one-day time window.
@@ -430,7 +430,7 @@ Public Class WeightedGage
                     ' A null subbasin name ends the run here. The subbasins before it are already
                     ' written to the met file.
                     If IsDBNull(subbasin) Then
-                        bSucceeded = True
+                        subbasinNullFound = True
                         MsgBox("Subbasin with Null name found. Assign names and try again!", MsgBoxStyle.OkOnly, title)
                         GageWeightsWk = ApFramework9.ApKeyConstants.apOperationCancelledError
                         Exit Function
@@ -463,15 +463,15 @@ Public Class WeightedGage
                         '
                         i = i + 1
                         '
-                        curElev = intersectFeat.Value(pctToField.index)
-                        If IsDBNull(curElev) Then
+                        pctToValue = intersectFeat.Value(pctToField.index)
+                        If IsDBNull(pctToValue) Then
                             MsgBox("Intersect polygon with Null value found for PctTo field. Please run the intersection and try again!", MsgBoxStyle.OkOnly, title)
                             GageWeightsWk = ApFramework9.ApKeyConstants.apOperationCancelledError
                             Exit Function
                         Else
                             ' PctTo holds a percentage. It is scaled to a fraction and rounded to
                             ' four decimals, so 25.12345 becomes 0.2512.
-                            pctTo = curElev / 100
+                            pctTo = pctToValue / 100
                             weight = CDbl(Format(pctTo, "0.0000"))
                             ' The last polygon is found by comparing the running index with the
                             ' set's Count. This relies on Next returning exactly Count objects.
@@ -508,13 +508,13 @@ Public Class WeightedGage
                 ReleaseComObject(subbasinsCursor)
                 subbasinsCursor = Nothing
                 ' Throw out a message if any subbasin with null names are skipped and inform the user
-                If bSucceeded Then
+                If subbasinNullFound Then
                     MsgBox("Subbasins with Null name are skipped and no entry is made in the met file!", MsgBoxStyle.OkOnly, title)
                     GageWeightsWk = ApFramework9.ApKeyConstants.apOperationCancelledError
                     Exit Function
                 End If
                 '
-                If vClosedMetFile Then
+                If bWriteGageFile Then
                     msg = "Following met and gage files are successfully created!"
                     msg = msg & vbNewLine & "Met file " & weightFilename & "."
                     msg = msg & vbNewLine & "Gage file " & gageFileName & "."
