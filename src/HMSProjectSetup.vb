@@ -95,10 +95,10 @@ Public Class HMSProjectSetup
                 Exit Sub
             End If
             Dim ttlstr As String = "HMS Project Setup"
-            Dim retbln As Long = HMSProjectSetupWk(ttlstr)
+            Dim retVal As Long = HMSProjectSetupWk(ttlstr)
             ' Cancellation and success (0) stay quiet; only other return codes are reported, and
             ' only when not silent.
-            If retbln <> APPLICATION_CANCELED AndAlso silent = 0 AndAlso retbln <> 0 Then
+            If retVal <> APPLICATION_CANCELED AndAlso silent = 0 AndAlso retVal <> 0 Then
                 MsgBox("Error occurred HMS project setup definition!", MsgBoxStyle.Information, ttlstr)
                 Exit Sub
             End If
