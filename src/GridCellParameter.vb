@@ -93,9 +93,9 @@ Public Class GridCellParameter
 
             ' The output is written to gridCellLocation, and the returned text heads the message
             ' shown to the user.
-            Dim exType As String = hmsFunctions.ExportFromGDB(xmlName, xmlLocation, gridCellLocation, _
+            Dim exportMsg As String = hmsFunctions.ExportFromGDB(xmlName, xmlLocation, gridCellLocation, _
                         xmlForXMLDump, xslForXMLSmart, xslForASCII, workSpaceLocation, m_caption)
-            MsgBox(exType & vbNewLine & "Gridcell file location=" & gridCellLocation, , m_caption)
+            MsgBox(exportMsg & vbNewLine & "Gridcell file location=" & gridCellLocation, , m_caption)
         Catch ex As Exception
             ' The message "20000" marks the unsaved-document abort and is not shown to the user.
             If (StrComp(ex.Message, ApConstant.User_Quit_Error_Number, vbTextCompare) <> 0) Then
