@@ -140,17 +140,17 @@ Public Class ExportShapeFiles
             inputThemes.Add(ApConfigBasic.getAppPath & helpFileName & "::/BrinoDor4.2.htm#" & Replace(Trim(Me.m_helpTopic), " ", "_"), apProgMgr.GetResString(ApKeyConstants.AP_FNHELPFILENAME))
             inputThemes.Add("", apProgMgr.GetResString(ApKeyConstants.AP_FNPREFIX))
 
-            ' The suffix is added as an Object to match what the dCollection entry takes.
-            Dim suffix As Object = 1
-            inputThemes.Add(suffix, apProgMgr.GetResString(ApKeyConstants.AP_FNSUFFIX))
-            Dim defaultFolder As String
+            ' The dialog mode is added as an Object to match what the dCollection entry takes.
+            Dim dialogMode As Object = 1
+            inputThemes.Add(dialogMode, apProgMgr.GetResString(ApKeyConstants.AP_FNSUFFIX))
+            Dim configFile As String
 
             With m_map
                 inputThemes.Add(.Name, apProgMgr.GetResString(ApKeyConstants.AP_FNRESULTNAME))
             End With
 
-            defaultFolder = "BrinoDor.xml"
-            inputThemes.Add(ApConfig.configNodeName(defaultFolder), apProgMgr.GetResString(ApKeyConstants.AP_FNRESULTFOLDER))
+            configFile = "BrinoDor.xml"
+            inputThemes.Add(ApConfig.configNodeName(configFile), apProgMgr.GetResString(ApKeyConstants.AP_FNRESULTFOLDER))
 
             ' The returned collection holds the resolved ApLayers at index 0, or Nothing plus an
             ' ApError at index 1. A Nothing collection is treated as failure.
@@ -188,8 +188,8 @@ Public Class ExportShapeFiles
                     Throw excepError
                 End If
 
-                Dim qualifier As String = ExportShapeFilesWk(layers, Me.Caption)
-                If (qualifier <> "" AndAlso silent = 0) Then MsgBox(qualifier, MsgBoxStyle.Information, Me.Caption)
+                Dim resultMsg As String = ExportShapeFilesWk(layers, Me.Caption)
+                If (resultMsg <> "" AndAlso silent = 0) Then MsgBox(resultMsg, MsgBoxStyle.Information, Me.Caption)
             End If
         Catch ex As Exception
             MsgBox(ex.Message, vbInformation, "ExportShapeFilesWp")
