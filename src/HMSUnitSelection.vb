@@ -50,7 +50,6 @@ Public Class HMSUnitSelection
     End Sub
 
     Private Sub btnHelp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnHelp.Click
-        Dim myUtilsGen As ApFramework9.ApUtilsGen = ApConfig.apProgMgr.pUtils
-        Call myUtilsGen.OpenHelpFile(0, ApConfigBasic.getAppPath & ApConfig.helpFileName & m_helptopic, "")
+        Call ApConfig.apProgMgr.pUtils.OpenHelpFile(0, ApConfigBasic.getAppPath & ApConfig.helpFileName & m_helptopic, "")
     End Sub
 End Class
