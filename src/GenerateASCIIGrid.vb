@@ -292,27 +292,27 @@ Imports ApHydro
             Dim cellYIndex As Long = paramPolyAltLayer.Fields.GetApFieldByTagName("CELL_Y").index
             Dim cellAreaIndex As Double = paramPolyAltLayer.Fields.GetApFieldByTagName("CELL_Area").index
             Dim paramValueIndex As Double = paramPolyAltLayer.Fields.GetApFieldByTagName(m_paramField).index
-            Dim tmpPath As String = ApConfig.apProgMgr.GetRasterLocation(ApConfig.configNodeName, m_map.Name)
+            Dim rasterPath As String = ApConfig.apProgMgr.GetRasterLocation(ApConfig.configNodeName, m_map.Name)
             ' This guarantees a trailing backslash, so the map name is appended inside the folder.
-            tmpPath = IIf(Right(tmpPath, 1) = "\", tmpPath, tmpPath & "\")
-            Dim m As String = ApConfig.apProgMgr.pMap.Name
+            rasterPath = IIf(Right(rasterPath, 1) = "\", rasterPath, rasterPath & "\")
+            Dim mapName As String = ApConfig.apProgMgr.pMap.Name
             ' The output path is the raster folder, then the map name, then the configured grid
             ' name, joined with no separator between the last two.
-            Dim srcdir As String = tmpPath & m & m_paramGrid
+            Dim gridFile As String = rasterPath & mapName & m_paramGrid
 
-            Dim di As New IO.FileInfo(srcdir)
-            If di.Exists() Then
-                If MsgBox(srcdir & " already exists. Do you want to overwrite?", MsgBoxStyle.YesNo, "Overwrite") = MsgBoxResult.No Then
+            Dim fi As New IO.FileInfo(gridFile)
+            If fi.Exists() Then
+                If MsgBox(gridFile & " already exists. Do you want to overwrite?", MsgBoxStyle.YesNo, "Overwrite") = MsgBoxResult.No Then
                     ' Returning 20000 makes the wrapper end without an error message.
                     GenerateASCIIGridsWk = ApConstant.User_Quit_Error_Number
                     Exit Function
                 End If
                 ' The old file is deleted before opening, so OpenOrCreate always starts from an
                 ' empty file and no old content is left past the new end.
-                di.Delete()
+                fi.Delete()
             End If
 
-            fs = New FileStream(srcdir, FileMode.OpenOrCreate, FileAccess.Write)
+            fs = New FileStream(gridFile, FileMode.OpenOrCreate, FileAccess.Write)
             w = New StreamWriter(fs)
 
             '===================================================
@@ -465,7 +465,7 @@ Imports ApHydro
             Next
             GenerateASCIIGridsWk = 0
             If Not paramPolyFeatCursor Is Nothing Then ReleaseComObject(paramPolyFeatCursor)
-            MsgBox("ASCII grid file " & srcdir & " is successfully created!", MsgBoxStyle.OkOnly, title)
+            MsgBox("ASCII grid file " & gridFile & " is successfully created!", MsgBoxStyle.OkOnly, title)
         Catch ex As Exception
             ' The return code is set but the exception is rethrown, so the caller's Catch shows
             ' the message.
