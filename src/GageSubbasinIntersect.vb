@@ -250,7 +250,7 @@ Public Class GageSubbasinIntersect
         Dim gpResult As IGeoProcessorResult
         Dim vArray As ESRI.ArcGIS.esriSystem.IVariantArray
 
-        Dim ueduid_show_GPCommand As ESRI.ArcGIS.esriSystem.UID
+        Dim cmdUID As ESRI.ArcGIS.esriSystem.UID
 
         Try
 
@@ -268,12 +268,12 @@ Public Class GageSubbasinIntersect
             vArray.Add(apSubLayer.TargetLocation & "\" & apSubLayer.TargetDatasets & "\" & apSubLayer.Name)
             vArray.Add(apOutLayer.TargetLocation & "\" & apOutLayer.TargetDatasets & "\" & apOutLayer.Name)
 
-            ueduid_show_GPCommand = New ESRI.ArcGIS.esriSystem.UID
-            ueduid_show_GPCommand.Value = "esriGeoprocessingUI.GPCommandLineCmd"
+            cmdUID = New ESRI.ArcGIS.esriSystem.UID
+            cmdUID.Value = "esriGeoprocessingUI.GPCommandLineCmd"
 
             ' If the command is not found, cmdItem1 is Nothing. Execute then throws and the Catch
             ' returns the exception text.
-            cmdItem1 = m_app.Document.CommandBars.Find(ueduid_show_GPCommand, False, False)
+            cmdItem1 = m_app.Document.CommandBars.Find(cmdUID, False, False)
             cmdItem1.Execute()
 
             ' Create a geoprocessor object
