@@ -276,7 +276,6 @@ Public Class DesignGage
         Dim BasinString As System.IO.StreamWriter
         Dim gageHash As Hashtable
         Dim gageHashNode As MSXML2.IXMLDOMNode
-        Dim GageSelectionFormInstance As GageSelection
         Dim hmsUnit As String
         Dim hmsversion As String
         Dim FeatureCount As Long
@@ -379,8 +378,7 @@ Public Class DesignGage
                 HMSGageSelectionForms.GageSelectionForm.Close()
             End If
 
-            GageSelectionFormInstance = New GageSelection(gageHash)
-            HMSGageSelectionForms.GageSelectionForm = GageSelectionFormInstance
+            HMSGageSelectionForms.GageSelectionForm = New GageSelection(gageHash)
             HMSGageSelectionForms.GageSelectionForm.ShowDialog()
 
             If HMSGageSelectionForms.GageSelectionForm Is Nothing Then
