@@ -231,7 +231,7 @@ Public Class HMSProjectSetup
             d.Add("sbn", ".sbn")
             d.Add("prj", ".prj")
 
-            Dim attrFileName As String
+            Dim destFileName As String
             ' If either folder is missing, nothing is copied and the report holds only its header.
             If rasterDir.Exists AndAlso hmsDir.Exists Then
                 rasterFiles = rasterDir.GetFiles()
@@ -239,19 +239,19 @@ Public Class HMSProjectSetup
                     ' The list includes ".hms", so a source project file with the same name as the
                     ' one just written is reported as already existing and is not copied.
                     If d.ContainsValue(rasterFile.Extension) Then
-                        attrFileName = outProjLocation & rasterFile.Name
+                        destFileName = outProjLocation & rasterFile.Name
                         ' hmsName is reused here to hold the source path.
                         hmsName = rasterWorkspaceLocation & rasterFile.Name
                         ' Existing destination files are never overwritten; they are only
                         ' reported. This also keeps File.Copy with overwrite False from throwing
                         ' on them.
-                        If ApConfigBasic.fileExist(attrFileName) Then
+                        If ApConfigBasic.fileExist(destFileName) Then
                             lstrng.Append(rasterFile.Name & " already exists in the HMS project directory and NOT copied")
                             lstrng.Append(vbCrLf)
 
                         Else
                             If ApConfigBasic.fileExist(hmsName) Then
-                                System.IO.File.Copy(hmsName, attrFileName, False)
+                                System.IO.File.Copy(hmsName, destFileName, False)
                                 lstrng.Append(rasterFile.Name & " successfully copied")
                                 lstrng.Append(vbCrLf)
                             Else
