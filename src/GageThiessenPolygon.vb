@@ -98,15 +98,15 @@ Public Class GageThiessenPolygon
     End Property
 
     Public Sub OnClick() Implements ESRI.ArcGIS.SystemUI.ICommand.OnClick
-        Dim docSaved As Boolean
+        Dim exitForm As Boolean
         Try
             Try
                 '
                 ' Make sure the document is saved
-                docSaved = apProgMgr.pUtils.IsDocumentSaved(m_app, "Please save the ArcMap document before continuing.", Tooltip, False)
+                exitForm = apProgMgr.pUtils.IsDocumentSaved(m_app, "Please save the ArcMap document before continuing.", Tooltip, False)
                 ' The call returns False when the document is not saved; the command then stops
                 ' before any licence check.
-                If Not docSaved Then Exit Sub
+                If Not exitForm Then Exit Sub
                 'check license
                 Dim pAO As AoInitialize = New AoInitialize
                 ' Stops only when neither licence is available; either one alone lets the command
