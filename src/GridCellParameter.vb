@@ -25,8 +25,7 @@ Public Class GridCellParameter
 
 
     ''' <summary>
-    ''' Must equal the Guid attribute above, because ComClass registers the class under these
-    ''' identifiers.
+    ''' ComClass registers the class under these identifiers.
     ''' </summary>
     Public Const ClassId As String = "A82F3DBB-3A15-44B7-A339-DD74BB8AF38B"
     Public Const InterfaceId As String = "1BBCB630-89CA-4BE4-8341-53EE682D0E21"
