@@ -67,7 +67,7 @@ Public Class BasinAutoName
         Catch ex As Exception
             ' A message equal to "20000" is not shown, matching the quiet exit for code 20000 in
             ' BasinAutoNameWp.
-            If StrComp(ex.Message, CStr(20000), CompareMethod.Text) <> 0 Then
+            If StrComp(ex.Message, CStr(ApConstant.User_Quit_Error_Number), CompareMethod.Text) <> 0 Then
                 MsgBox(ex.Message, MsgBoxStyle.Information, m_caption)
             End If
         Finally
@@ -76,23 +76,23 @@ Public Class BasinAutoName
     Private Sub BasinAutoNameWp(Optional ByVal silent As Integer = 0)
         '*** prepare
         Dim eTitle As String  ' procedure descrip for the benefit of the message box
-        Dim eProcedureName As String 'real name of the procedure
-        Dim eKey As String 'key name for the above procedure
-        Dim eDisplayKey As String
-        Dim eTooltipKey As String
-        Dim eLayerCount As String
-        Dim showTooltip As String
-        Dim eOptional As String
-        Dim eFieldCount As String
-        Dim eUpdate As String
-        Dim eFilter As String
+        Dim layerTags As String
+        Dim defaultNames As String
+        Dim layerCaptions As String
+        Dim layerNames As String
+        Dim inputFlags As String
+        Dim creationTypes As String
+        Dim layerTypes As String
+        Dim geometryTypes As String
+        Dim featureTypes As String
+        Dim layerFilter As String
         Dim eMapName As String
-        Dim paramStr_Proc() As Object
-        Dim paramStr_Work() As Object
+        Dim layerSpec() As Object
+        Dim dialogSpec() As Object
         Dim eError As String
         Dim pErrorMgr As ApUniqueIDMgrExt.UniqueIDMgr
         Dim pUID As UID
-        Dim varApLayers As Collection
+        Dim fieldSpecs As Collection
         Dim dc As dCollection
         Dim apLayers As ApLayers
         Dim apError As ApError
@@ -115,50 +115,50 @@ Public Class BasinAutoName
             End If
 
             '*** 1. define the procedure info  
-            eProcedureName = "Subbasin"
-            eLayerCount = "1"
-            'for showTooltip or not
-            showTooltip = "0"
-            eOptional = "0"
-            eFieldCount = "4"
-            eUpdate = "1"
-            eFilter = ""
-            eKey = "Subbasin"
-            eDisplayKey = "Subbasin"
-            eTooltipKey = "Subbasin"
+            layerTags = "Subbasin"
+            inputFlags = "1"
+            '0: an existing layer, not a new one
+            creationTypes = "0"
+            layerTypes = "0"
+            geometryTypes = "4"
+            featureTypes = "1"
+            layerFilter = ""
+            defaultNames = "Subbasin"
+            layerCaptions = "Subbasin"
+            layerNames = "Subbasin"
 
             '*** 2. collect the procedure params
-            paramStr_Proc = {eProcedureName, _
-                            eLayerCount, showTooltip, eOptional, _
-                            eFieldCount, eUpdate, _
-                            eFilter, _
-                            eKey, eDisplayKey, eTooltipKey _
+            layerSpec = {layerTags, _
+                            inputFlags, creationTypes, layerTypes, _
+                            geometryTypes, featureTypes, _
+                            layerFilter, _
+                            defaultNames, layerCaptions, layerNames _
                             }
 
             '*** 3. define the title of the workprocess
             eTitle = "Basin Auto Name Computation"
             eMapName = ApConfig.apProgMgr.GetElementName(ApConfig.apProgMgr.pMxDoc.FocusMap)
-            Dim SGHMsgId As String
-            SGHMsgId = 1
+            Dim dialogMode As String
+            dialogMode = 1
             '*** 4. collect the work params
-            paramStr_Work = {eTitle, _
+            dialogSpec = {eTitle, _
                             ApConfigBasic.getAppPath() & ApConfig.helpFileName & "::/GARNEMEX-GeoHMS4.2.htm#" & Replace(Trim(m_helpTopic), " ", "_"), _
                             "", _
-                            SGHMsgId, _
+                            dialogMode, _
                             eMapName, _
                             ApConfig.configNodeName() _
                             }
 
             '*** 5. define cols
-            varApLayers = New Collection
+            fieldSpecs = New Collection
 
-            With varApLayers
+            With fieldSpecs
                 '1 name, 2 type, 3 index, 4 length, 5 precision, 6 updatingFlag, 7 joinIndex, 8 valueFieldTag, 9 displayFieldTag, 10 showTooltipFieldTag
                 .Add("Subbasin,NAME, 0, 4, 20, 0, 1, Name, Name, Name")
                 .Add("Subbasin,HYDROID, 1, 3, 12, 2, 1, HydroID, HydroID, HydroID")
             End With
 
-            dc = m_hmsFunctions.GetApLayersByWrapper(ApConfig.apProgMgr, paramStr_Proc, paramStr_Work, varApLayers)
+            dc = m_hmsFunctions.GetApLayersByWrapper(ApConfig.apProgMgr, layerSpec, dialogSpec, fieldSpecs)
             If dc Is Nothing Then
                 eError = "Problem with input themes.  Operation cancelled!"
                 Throw New ApplicationException(eError)
@@ -172,7 +172,7 @@ Public Class BasinAutoName
                     eError = "Problem with input themes.  Operation cancelled!"
                     ' Code 20000 ends without any message; any other code is prefixed to the text
                     ' and reported.
-                    If apError.Number <> 20000 Then
+                    If apError.Number <> ApConstant.User_Quit_Error_Number Then
                         eError = apError.toString + " " + eError
                         Throw New ApplicationException(eError)
                     Else
@@ -186,7 +186,7 @@ Public Class BasinAutoName
             Else
                 lRetVal = BasinAutoNameWk(apLayers, eTitle)
                 'determine whether to display warning message box or not
-                If lRetVal <> 20000 AndAlso silent = 0 Then
+                If lRetVal <> ApConstant.User_Quit_Error_Number AndAlso silent = 0 Then
                     If lRetVal = 0 Then
                         MsgBox("Basin autoname computation is completed!", MsgBoxStyle.Information, eTitle)
                     Else
@@ -221,7 +221,7 @@ Public Class BasinAutoName
             Dim eMessage As String
             Dim pWorkspace As IWorkspace
 
-            ' The tag must match the layer name used in the column strings and in eKey.
+            ' The tag must match the layer name used in the column strings and in layerTags.
             layer = apLayers.GetApLayerByTagName("Subbasin")
             pFeatureLayer = layer.pLayer
             pFClass = pFeatureLayer.FeatureClass
@@ -309,7 +309,7 @@ Public Class BasinAutoName
                 ApConfig.Editor.StopOperation("")
                 ApConfig.Editor.StopEditing(False)
             End If
-            BasinAutoNameWk = 20003
+            BasinAutoNameWk = ApConstant.Forced_BY_EXCEPTION_Error_Number
             ' The exception is rethrown, so BasinAutoNameWp reports it in its own Catch and the
             ' 20003 set above is not what it receives.
             Throw ex
