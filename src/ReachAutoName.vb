@@ -87,7 +87,7 @@ Imports ApFramework9
         Catch ex As Exception
             ' A message equal to "20000" is not shown; the wrapper treats that number as the user
             ' pressing Exit.
-            If StrComp(ex.Message, 20000, vbTextCompare) <> 0 Then
+            If StrComp(ex.Message, ApConstant.User_Quit_Error_Number, vbTextCompare) <> 0 Then
                 MsgBox(ex.Message, vbInformation, m_caption)
             End If
         Finally
@@ -103,15 +103,15 @@ Imports ApFramework9
 
         'gets the hydrography themes, calls the work function and takes care of the errors
         Dim nRes As Long
-        Dim apLayers As ApLayers, dsFiles As dCollection
+        Dim apLayers As ApLayers, dcLayers As dCollection
         Dim errAux As ApError, errDesc As String
 
-        Dim apApLayerIDs() As Object
-        Dim apApFieldFC As Collection
+        Dim layerSpec() As Object
+        Dim fieldSpecs As Collection
         Dim opname As String, elementName As String
-        Dim dataArr() As Object
+        Dim dialogSpec() As Object
 
-        Dim filter As String
+        Dim layerTags As String
 
 
         Try
@@ -134,9 +134,9 @@ Imports ApFramework9
             End If
 
             'the queries to findout if the filtered input themes exists
-            filter = "River"
+            layerTags = "River"
             ' The "River" tag must match the tag the worker looks up with GetApLayerByTagName.
-            apApLayerIDs = {filter, _
+            layerSpec = {layerTags, _
                         "1", _
                         "0", _
                         "0", _
@@ -151,7 +151,7 @@ Imports ApFramework9
             elementName = ApConfig.apProgMgr.GetElementName(ApConfig.apProgMgr.pMxDoc.FocusMap)
 
             'complete the set of parameters and list them
-            dataArr = {opname, _
+            dialogSpec = {opname, _
                          ApConfigBasic.getAppPath() & ApConfig.helpFileName & "::/GARNEMEX-GeoHMS4.2.htm#" & Replace(Trim(m_helpTopic), " ", "_"), _
                          "", _
                          "1", _
@@ -159,29 +159,29 @@ Imports ApFramework9
                          ApConfig.configNodeName}
             'need to add the apField objects. for the output layer
 
-            apApFieldFC = New Collection
-            With apApFieldFC
+            fieldSpecs = New Collection
+            With fieldSpecs
                 'tag FileName GridCode DataType Precision Scale Visible Index(?) Alias(?)
                 .Add("River,HYDROID, 1, 3, 12, 2, 1, HydroID, HydroID, HydroID")
                 .Add("River,NAME, 0, 4, 20, 0, 1, Name, Name, Name")
             End With
             'set input theme criteria
-            dsFiles = m_hmsFunctions.GetApLayersByWrapper(ApConfig.apProgMgr, apApLayerIDs, dataArr, apApFieldFC)
-            If (dsFiles Is Nothing) Then
+            dcLayers = m_hmsFunctions.GetApLayersByWrapper(ApConfig.apProgMgr, layerSpec, dialogSpec, fieldSpecs)
+            If (dcLayers Is Nothing) Then
                 errDesc = "Problem with input themes.  Operation cancelled!"
                 Throw New ApplicationException(errDesc)
             End If
 
             ' Slot 0 holds the selected layers; when it is Nothing, slot 1 holds the error.
-            apLayers = dsFiles.GetValue(0)
+            apLayers = dcLayers.GetValue(0)
 
             ' When both slots are Nothing, the sub returns without any message.
             If (apLayers Is Nothing) Then
-                errAux = dsFiles.GetValue(1)
+                errAux = dcLayers.GetValue(1)
                 If (Not errAux Is Nothing) Then
                     errDesc = "Problem with input themes.  Operation cancelled!"
                     ' 20000 is the user pressing Exit, so the sub returns quietly.
-                    If (errAux.Number = 20000) Then
+                    If (errAux.Number = ApConstant.User_Quit_Error_Number) Then
                         ' Exit button hit
                         Exit Sub
                     Else
@@ -200,7 +200,7 @@ Imports ApFramework9
                 'This is the main part of the wrapper. Call real work function
                 nRes = RiverAutoNameWk(apLayers, opname)
 
-                If (nRes <> 20000) AndAlso ([silent] = 0) Then
+                If (nRes <> ApConstant.User_Quit_Error_Number) AndAlso ([silent] = 0) Then
                     If (nRes = 0) Then
                         MsgBox("River autoname computation is completed!", vbInformation, opname)
                     Else
@@ -227,7 +227,7 @@ Imports ApFramework9
         Dim errText As String
         Dim PolyId As Long
         Dim nFeats As Long, pProg As IStepProgressor
-        Dim arcChainField As ApField
+        Dim hydroIDField As ApField
         Dim nameField As ApField
         Dim dataset As IDataset
         Dim tmpval As Object
@@ -246,7 +246,7 @@ Imports ApFramework9
                 apLayer.Fields.UpdateFieldsIndex(hydrographyFC)
 
                 'get the HydroID and name fields
-                arcChainField = apLayer.Fields.GetApFieldByTagName("HYDROID")
+                hydroIDField = apLayer.Fields.GetApFieldByTagName("HYDROID")
                 nameField = apLayer.Fields.GetApFieldByTagName("NAME")
 
 
@@ -257,7 +257,7 @@ Imports ApFramework9
                 pProg.Show()
                 ' The progress bar is set up only for more than one feature, and the same check
                 ' guards stepping it.
-                If (nFeats > &H1) Then
+                If (nFeats > 1) Then
                     pProg.MaxRange = nFeats
                     pProg.MinRange = 0
                     'Initialize text
@@ -302,7 +302,7 @@ Imports ApFramework9
 
                     'Chk if the value is present
 
-                    tmpval = feat.Value(arcChainField.index)
+                    tmpval = feat.Value(hydroIDField.index)
                     ' One null HydroID stops the whole run, and names already written are
                     ' discarded.
                     If (IsDBNull(tmpval)) Then
@@ -316,7 +316,7 @@ Imports ApFramework9
 
                     'update the feature and move on
                     feat = fCursor.NextFeature
-                    If (nFeats > &H1) Then
+                    If (nFeats > 1) Then
                         pProg.Step()
                         pProg.Message = "Computing river autoname " & PolyId & ".. Hit Esc to Cancel"
                     End If
@@ -345,7 +345,7 @@ Imports ApFramework9
                 ApConfig.Editor.StopOperation("")
                 ApConfig.Editor.StopEditing(False)
             End If
-            RiverAutoNameWk = 20003
+            RiverAutoNameWk = ApConstant.Forced_BY_EXCEPTION_Error_Number
             Throw ex
         Finally
             If Not pProg Is Nothing Then
