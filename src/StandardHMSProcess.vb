@@ -90,22 +90,22 @@ Imports ESRI.APWR.ApHydro
                 Exit Sub
             End If
             Dim pSubbasinLayer As ApLayer
-            Dim layersToPopulate, layersOptions, layersSelect, layersConfig, layersToolTips As String
-            Dim layersSort, layersCalculateOnly, layersHideIfNotUtil, layersPreSelectedLayerName, layersDisplayNames As String
-            layersToPopulate = "Subbasin,River"
-            layersOptions = "1,1"
-            layersSelect = "0,0"
-            layersConfig = "0,0"
-            layersSort = "4,3"
-            layersCalculateOnly = "1,1"
-            layersPreSelectedLayerName = ""
-            layersToolTips = "Subbasin,River"
-            layersHideIfNotUtil = "Subbasin,River"
-            layersDisplayNames = "Subbasin,River"
+            Dim layerTags, inputFlags, creationTypes, layerTypes, defaultNames As String
+            Dim geometryTypes, featureTypes, layerCaptions, layerFilter, layerNames As String
+            layerTags = "Subbasin,River"
+            inputFlags = "1,1"
+            creationTypes = "0,0"
+            layerTypes = "0,0"
+            geometryTypes = "4,3"
+            featureTypes = "1,1"
+            layerFilter = ""
+            defaultNames = "Subbasin,River"
+            layerCaptions = "Subbasin,River"
+            layerNames = "Subbasin,River"
             Dim layerTable As Object = _
-            {layersToPopulate, layersOptions, layersSelect, layersConfig, _
-             layersSort, layersCalculateOnly, layersPreSelectedLayerName, _
-             layersToolTips, layersHideIfNotUtil, layersDisplayNames}
+            {layerTags, inputFlags, creationTypes, layerTypes, _
+             geometryTypes, featureTypes, layerFilter, _
+             defaultNames, layerCaptions, layerNames}
 
             Dim title As String = "Select HMS Process"
 
