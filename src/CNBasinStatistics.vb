@@ -81,22 +81,22 @@ Public Class CNBasinStatistics
     ''' </summary>
     Private Sub LUSoilCNStatisticsWp(Optional ByVal silent As Integer = QuareVik.ApConstant.Produce_Error_Message)
         Dim apLayers As ApFramework9.ApLayers
-        Dim atcwrapper As ApFramework9.dCollection
+        Dim dcLayers As ApFramework9.dCollection
         Dim e As ApplicationException
-        Dim lndCNGridTag, subbasinTag, cnstatTag As String
-        Dim subbasinDef, subbasinSpec, cnstatDef, lndCNgridDef As String
-        Dim funcNumberOfArgs, lndCNgridSpec, cnstatSpec As String
-        Dim funcArgs() As Object
+        Dim layerFilter, defaultNames, layerCaptions As String
+        Dim layerTags, creationTypes, featureTypes, inputFlags As String
+        Dim layerNames, geometryTypes, layerTypes As String
+        Dim layerSpec() As Object
 
-        Dim mapTitle As String
-        Dim fArgs() As Object
-        Dim argIdfs As Collection
+        Dim mapName As String
+        Dim dialogSpec() As Object
+        Dim fieldSpecs As Collection
         Dim msg As String
         Dim funcTitle As String
         Dim retFun As Long
         Dim uid As ESRI.ArcGIS.esriSystem.UID
         Dim uidv As ApUniqueIDMgrExt.UniqueIDMgr
-        Dim helpTopic As String
+        Dim dialogMode As String
 
         Try
             If ApConfig.apProgMgr Is Nothing Then
@@ -114,28 +114,28 @@ Public Class CNBasinStatistics
 
             ' These tags must match the names passed to GetApLayerByTagName in
             ' LUSoilCNStatisticsWk.
-            subbasinDef = "Subbasin,SoilLUCNGrid,CNStat"
-            lndCNgridDef = "1,1,0"
-            subbasinSpec = "0,0,3"
-            cnstatSpec = ""
-            lndCNgridSpec = ""
-            cnstatDef = ""
-            lndCNGridTag = ""
-            subbasinTag = ""
-            cnstatTag = ""
-            funcNumberOfArgs = ""
-            funcArgs = {subbasinDef, lndCNgridDef, subbasinSpec, _
-                        cnstatSpec, lndCNgridSpec, cnstatDef, _
-                        lndCNGridTag, subbasinTag, cnstatTag, funcNumberOfArgs}
+            layerTags = "Subbasin,SoilLUCNGrid,CNStat"
+            inputFlags = "1,1,0"
+            creationTypes = "0,0,3"
+            layerTypes = ""
+            geometryTypes = ""
+            featureTypes = ""
+            layerFilter = ""
+            defaultNames = ""
+            layerCaptions = ""
+            layerNames = ""
+            layerSpec = {layerTags, inputFlags, creationTypes, _
+                        layerTypes, geometryTypes, featureTypes, _
+                        layerFilter, defaultNames, layerCaptions, layerNames}
             funcTitle = "Curve Number Statistics"
-            mapTitle = ApConfig.apProgMgr.GetElementName(ApConfig.apProgMgr.pMxDoc.FocusMap)
-            helpTopic = CStr(1)
+            mapName = ApConfig.apProgMgr.GetElementName(ApConfig.apProgMgr.pMxDoc.FocusMap)
+            dialogMode = CStr(1)
 
-            fArgs = {funcTitle, ApConfigBasic.getAppPath & ApConfig.helpFileName, _
-                    m_helpTopic, helpTopic, mapTitle, _
+            dialogSpec = {funcTitle, ApConfigBasic.getAppPath & ApConfig.helpFileName, _
+                    m_helpTopic, dialogMode, mapName, _
                     ApConfig.configNodeName}
-            argIdfs = New Collection
-            With argIdfs
+            fieldSpecs = New Collection
+            With fieldSpecs
                 ' The field tags here (HYDROID, LANDUSE and the rest) must match those passed to
                 ' GetApFieldByTagName in the worker.
                 .Add("Subbasin,HYDROID, 1, 3, 12, 2, 1, HydroID, HydroID, HydroID")
@@ -149,15 +149,15 @@ Public Class CNBasinStatistics
 
             ' Value(0) holds the resolved layers and Value(1) an error. If both are Nothing, the
             ' command ends without a message.
-            atcwrapper = m_hmsFunctions.GetApLayersByWrapper(ApConfig.apProgMgr, funcArgs, fArgs, argIdfs)
-            If atcwrapper Is Nothing Then
+            dcLayers = m_hmsFunctions.GetApLayersByWrapper(ApConfig.apProgMgr, layerSpec, dialogSpec, fieldSpecs)
+            If dcLayers Is Nothing Then
                 msg = "Problem with input themes.  Operation cancelled!"
                 e = New ApplicationException(msg)
                 Throw e
             Else
-                apLayers = atcwrapper.Value(0)
+                apLayers = dcLayers.Value(0)
                 If apLayers Is Nothing Then
-                    Dim apError As ApFramework9.ApError = atcwrapper.Value(1)
+                    Dim apError As ApFramework9.ApError = dcLayers.Value(1)
                     If Not apError Is Nothing Then
                         msg = "Problem with input themes.  Operation cancelled!"
                         ' A user quit in the layer dialog ends quietly; any other error is
