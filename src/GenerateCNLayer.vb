@@ -62,7 +62,7 @@ Public Class GenerateCNLayer : Inherits ESRI.ArcGIS.Utility.BaseClasses.BaseComm
         Catch ex As Exception
             ' A message of 20000 is treated as a user cancel and closes without a dialog, matching
             ' the 20000 checks in GenerateCNWp.
-            If StrComp(ex.Message, CStr(20000), CompareMethod.Text) <> 0 Then
+            If StrComp(ex.Message, CStr(ApConstant.User_Quit_Error_Number), CompareMethod.Text) <> 0 Then
                 MsgBox(ex.Message, MsgBoxStyle.Information, m_caption)
             End If
         Finally
@@ -83,9 +83,9 @@ Public Class GenerateCNLayer : Inherits ESRI.ArcGIS.Utility.BaseClasses.BaseComm
     '******************************************************************************
     Private Sub GenerateCNWp(ByVal silent As Integer)
         Try
-            Dim inputParam() As Object
+            Dim layerSpec() As Object
             Dim title As String
-            Dim paramValues As Collection
+            Dim fieldSpecs As Collection
             ' Both the framework and the UniqueIDMgr extension must be loaded before the input
             ' dialog opens. Otherwise the command stops with a message.
             If ApConfig.apProgMgr Is Nothing Then
@@ -101,51 +101,51 @@ Public Class GenerateCNLayer : Inherits ESRI.ArcGIS.Utility.BaseClasses.BaseComm
                 Exit Sub
             End If
 
-            inputParam = New Object(9) {}
+            layerSpec = New Object(9) {}
             ' Each entry holds two comma-separated values, the first for SoilLUPoly and the second
             ' for CNLookup.
-            inputParam(0) = "SoilLUPoly,CNLookup"
-            inputParam(1) = "1,1"
-            inputParam(2) = "0,0"
-            inputParam(3) = "0,10"
-            inputParam(4) = "4,7"
-            inputParam(5) = "1,1"
-            inputParam(6) = ""
-            inputParam(7) = "cnPoly,CNLookup"
-            inputParam(8) = "Curve Number Polygon,Curve Number Lookup Table"
-            inputParam(9) = "cnPoly,CNLookup"
+            layerSpec(0) = "SoilLUPoly,CNLookup"
+            layerSpec(1) = "1,1"
+            layerSpec(2) = "0,0"
+            layerSpec(3) = "0,10"
+            layerSpec(4) = "4,7"
+            layerSpec(5) = "1,1"
+            layerSpec(6) = ""
+            layerSpec(7) = "cnPoly,CNLookup"
+            layerSpec(8) = "Curve Number Polygon,Curve Number Lookup Table"
+            layerSpec(9) = "cnPoly,CNLookup"
 
             title = "Curve Number Generation"
 
-            Dim elementName As String = ApConfig.apProgMgr.GetElementName(ApConfig.apProgMgr.pMxDoc.FocusMap)
-            Dim textParam(5) As Object
-            textParam(0) = title
-            textParam(1) = ApConfigBasic.getAppPath() & ApConfig.helpFileName
-            textParam(2) = m_helpTopic
-            textParam(3) = CStr(1)
-            textParam(4) = elementName
-            textParam(5) = ApConfig.configNodeName
+            Dim mapName As String = ApConfig.apProgMgr.GetElementName(ApConfig.apProgMgr.pMxDoc.FocusMap)
+            Dim dialogSpec(5) As Object
+            dialogSpec(0) = title
+            dialogSpec(1) = ApConfigBasic.getAppPath() & ApConfig.helpFileName
+            dialogSpec(2) = m_helpTopic
+            dialogSpec(3) = CStr(1)
+            dialogSpec(4) = mapName
+            dialogSpec(5) = ApConfig.configNodeName
 
-            paramValues = New Collection
-            ' Each entry starts with a layer tag from inputParam(0) followed by the field tag
+            fieldSpecs = New Collection
+            ' Each entry starts with a layer tag from layerSpec(0) followed by the field tag
             ' GenerateCNWk looks up.
-            paramValues.Add("SoilLUPoly,LANDUSE, 1, 3, 12, 2, 1, LandUse, LandUse, LandUse")
-            paramValues.Add("SoilLUPoly,PCTA, 1, 3, 12, 2, 1, PctA, PctA, PctA")
-            paramValues.Add("SoilLUPoly,PCTB, 1, 3, 12, 2, 1, PctB, PctB, PctB")
-            paramValues.Add("SoilLUPoly,PCTC, 1, 3, 12, 2, 1, PctC, PctC, PctC")
-            paramValues.Add("SoilLUPoly,PCTD, 1, 3, 12, 2, 1, PctD, PctD, PctD")
-            paramValues.Add("SoilLUPoly,CN, 0, 3, 12, 2, 1, CN, CN, CN")
-            paramValues.Add("CNLookup,A, 1, 3, 12, 2, 1, A, A, A")
-            paramValues.Add("CNLookup,B, 1, 3, 12, 2, 1, B, B, B")
-            paramValues.Add("CNLookup,C, 1, 3, 12, 2, 1, C, C, C")
-            paramValues.Add("CNLookup,D, 1, 3, 12, 2, 1, D, D, D")
-            paramValues.Add("CNLookup,LUVALUE, 1, 3, 12, 2, 1, Value, Value, Value")
+            fieldSpecs.Add("SoilLUPoly,LANDUSE, 1, 3, 12, 2, 1, LandUse, LandUse, LandUse")
+            fieldSpecs.Add("SoilLUPoly,PCTA, 1, 3, 12, 2, 1, PctA, PctA, PctA")
+            fieldSpecs.Add("SoilLUPoly,PCTB, 1, 3, 12, 2, 1, PctB, PctB, PctB")
+            fieldSpecs.Add("SoilLUPoly,PCTC, 1, 3, 12, 2, 1, PctC, PctC, PctC")
+            fieldSpecs.Add("SoilLUPoly,PCTD, 1, 3, 12, 2, 1, PctD, PctD, PctD")
+            fieldSpecs.Add("SoilLUPoly,CN, 0, 3, 12, 2, 1, CN, CN, CN")
+            fieldSpecs.Add("CNLookup,A, 1, 3, 12, 2, 1, A, A, A")
+            fieldSpecs.Add("CNLookup,B, 1, 3, 12, 2, 1, B, B, B")
+            fieldSpecs.Add("CNLookup,C, 1, 3, 12, 2, 1, C, C, C")
+            fieldSpecs.Add("CNLookup,D, 1, 3, 12, 2, 1, D, D, D")
+            fieldSpecs.Add("CNLookup,LUVALUE, 1, 3, 12, 2, 1, Value, Value, Value")
 
             Dim pApLayers As ApLayers
             Dim pError As ApError
             Dim msg As String
             Dim returnres As Long
-            Dim dCol As dCollection = m_hmsFunctions.GetApLayersByWrapper(ApConfig.apProgMgr, inputParam, textParam, paramValues)
+            Dim dCol As dCollection = m_hmsFunctions.GetApLayersByWrapper(ApConfig.apProgMgr, layerSpec, dialogSpec, fieldSpecs)
             If dCol Is Nothing Then
                 msg = "Problem with input themes.  Operation cancelled!"
                 Dim areEx As New ApplicationException(msg)
@@ -158,7 +158,7 @@ Public Class GenerateCNLayer : Inherits ESRI.ArcGIS.Utility.BaseClasses.BaseComm
                         msg = "Problem with input themes.  Operation cancelled!"
                         ' Error number 20000 means the input dialog was cancelled, so the command
                         ' ends without any message.
-                        If pError.Number = 20000 Then
+                        If pError.Number = ApConstant.User_Quit_Error_Number Then
                             Exit Sub
                         Else
                             msg = pError.toString & " " & msg
@@ -174,7 +174,7 @@ Public Class GenerateCNLayer : Inherits ESRI.ArcGIS.Utility.BaseClasses.BaseComm
                     returnres = GenerateCNWk(pApLayers, title)
                     ' A silent value other than 0 suppresses the completion and error dialogs.
                     ' OnClick always passes 0.
-                    If returnres <> 20000 AndAlso silent = 0 Then
+                    If returnres <> ApConstant.User_Quit_Error_Number AndAlso silent = 0 Then
                         If returnres = 0 Then
                             MsgBox("Curve Number computation is completed!", MsgBoxStyle.Information, title)
                         Else
@@ -246,7 +246,7 @@ Public Class GenerateCNLayer : Inherits ESRI.ArcGIS.Utility.BaseClasses.BaseComm
             Dim pLUVTable As ITable = cnLookupApLayer.pTable
             cnLookupApLayer.Fields.UpdateFieldsIndex2(pLUVTable)
 
-            ' These tag names must match the field entries added to paramValues in GenerateCNWp.
+            ' These tag names must match the field entries added to fieldSpecs in GenerateCNWp.
             pctAIndex = lookupApLayer.Fields.GetApFieldByTagName("PCTA").index
             pctBIndex = lookupApLayer.Fields.GetApFieldByTagName("PCTB").index
             pctCIndex = lookupApLayer.Fields.GetApFieldByTagName("PCTC").index
@@ -404,7 +404,7 @@ Public Class GenerateCNLayer : Inherits ESRI.ArcGIS.Utility.BaseClasses.BaseComm
                 ApConfig.Editor.StopEditing(False)
             End If
             ' The return value is set to 20003 before the exception is rethrown to GenerateCNWp.
-            GenerateCNWk = 20003
+            GenerateCNWk = ApConstant.Forced_BY_EXCEPTION_Error_Number
             Throw ex
         Finally
             ' The progressor is hidden and the view refreshed whether the run succeeded, failed or
