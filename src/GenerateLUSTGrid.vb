@@ -75,7 +75,7 @@ Public Class GenerateLUSTGrid
         Catch ex As Exception
             ' An exception whose message is exactly "20000" is treated as a cancel and shown
             ' silently.
-            If StrComp(ex.Message, 20000, CompareMethod.Text) <> 0 Then
+            If StrComp(ex.Message, ApConstant.User_Quit_Error_Number, CompareMethod.Text) <> 0 Then
                 MsgBox(ex.Message, MsgBoxStyle.Information, m_caption)
             End If
         Finally
@@ -86,25 +86,25 @@ Public Class GenerateLUSTGrid
 
         Dim apLayers As ApLayers 'all theme layers of the map
         Dim dLayers As dCollection
-        Dim progLayers As Collection
-        Dim reqNames As String
-        Dim reqThemeTypes As String
-        Dim reqThemeGeometries As String
-        Dim reqMinNumFields As String
-        Dim reqMinGeometricNets As String
-        Dim reqMinLayers As String
-        Dim reqSelecions As String
-        Dim reqMapNames As String
-        Dim reqTagNames As String
-        Dim reqBufs As String
-        Dim appCookies(9) As Object
-        Dim processCookies(5) As Object
+        Dim fieldSpecs As Collection
+        Dim layerTags As String
+        Dim inputFlags As String
+        Dim creationTypes As String
+        Dim layerTypes As String
+        Dim geometryTypes As String
+        Dim featureTypes As String
+        Dim layerFilter As String
+        Dim defaultNames As String
+        Dim layerCaptions As String
+        Dim layerNames As String
+        Dim layerSpec(9) As Object
+        Dim dialogSpec(5) As Object
         Dim processName As String
-        Dim functionName As String
+        Dim mapName As String
         Dim pUID As UID
         Dim idMgr As UniqueIDMgr
         Dim functionReturn As ApError
-        Dim returnType As String
+        Dim dialogMode As String
         Dim returnCode As Long
         Dim s As String
 
@@ -124,40 +124,40 @@ Public Class GenerateLUSTGrid
 
             ' These lists are parallel. Position i in every comma list describes the same layer,
             ' so all of them must keep three entries in the same order.
-            reqNames = "HydroDEM,SoilLUPoly,SoilLUCNGrid"
-            reqThemeTypes = "1,1,0"
-            reqThemeGeometries = "0,0,1"
-            reqMinNumFields = "1,0,1"
-            reqMinGeometricNets = "7,4,7"
-            reqMinLayers = "1,1,1"
-            reqSelecions = ""
-            reqMapNames = "HydroDEM,CNPoly,LUSoilType"
-            reqTagNames = "HydroDEM,Curve Number Polygon,Land Use Soil Type"
-            reqBufs = "HydroDEM,CNPoly,LUSoilType"
+            layerTags = "HydroDEM,SoilLUPoly,SoilLUCNGrid"
+            inputFlags = "1,1,0"
+            creationTypes = "0,0,1"
+            layerTypes = "1,0,1"
+            geometryTypes = "7,4,7"
+            featureTypes = "1,1,1"
+            layerFilter = ""
+            defaultNames = "HydroDEM,CNPoly,LUSoilType"
+            layerCaptions = "HydroDEM,Curve Number Polygon,Land Use Soil Type"
+            layerNames = "HydroDEM,CNPoly,LUSoilType"
 
-            appCookies(0) = reqNames
-            appCookies(1) = reqThemeTypes
-            appCookies(2) = reqThemeGeometries
-            appCookies(3) = reqMinNumFields
-            appCookies(4) = reqMinGeometricNets
-            appCookies(5) = reqMinLayers
-            appCookies(6) = reqSelecions
-            appCookies(7) = reqMapNames
-            appCookies(8) = reqTagNames
-            appCookies(9) = reqBufs
+            layerSpec(0) = layerTags
+            layerSpec(1) = inputFlags
+            layerSpec(2) = creationTypes
+            layerSpec(3) = layerTypes
+            layerSpec(4) = geometryTypes
+            layerSpec(5) = featureTypes
+            layerSpec(6) = layerFilter
+            layerSpec(7) = defaultNames
+            layerSpec(8) = layerCaptions
+            layerSpec(9) = layerNames
 
             processName = "Land Use Soil Type Grid Generation"
-            functionName = ApConfig.apProgMgr.GetElementName(ApConfig.apProgMgr.pMxDoc.FocusMap)
-            returnType = 1 'ApKeyConstants.apReturnStringCOOKIE
-            processCookies(0) = processName
-            processCookies(1) = ApConfigBasic.getAppPath & ApConfig.helpFileName 'help file
-            processCookies(2) = m_helpTopic 'help topic
-            processCookies(3) = returnType
-            processCookies(4) = functionName
-            processCookies(5) = ApConfig.configNodeName
+            mapName = ApConfig.apProgMgr.GetElementName(ApConfig.apProgMgr.pMxDoc.FocusMap)
+            dialogMode = 1 'ApKeyConstants.apReturnStringCOOKIE
+            dialogSpec(0) = processName
+            dialogSpec(1) = ApConfigBasic.getAppPath & ApConfig.helpFileName 'help file
+            dialogSpec(2) = m_helpTopic 'help topic
+            dialogSpec(3) = dialogMode
+            dialogSpec(4) = mapName
+            dialogSpec(5) = ApConfig.configNodeName
 
-            progLayers = New Collection
-            With progLayers
+            fieldSpecs = New Collection
+            With fieldSpecs
                 ' The tags used here (LANDUSE, PCTA, CN, SOILCODE, LUSOIL...) are the names looked
                 ' up with GetApFieldByTagName in GenerateLUSTWk. Renaming one breaks that lookup.
                 .Add("SoilLUPoly,LANDUSE, 1, 3, 12, 2, 1, LandUse, LandUse, LandUse")
@@ -171,7 +171,7 @@ Public Class GenerateLUSTGrid
             End With
 
 
-            dLayers = m_hmsFunctions.GetApLayersByWrapper(ApConfig.apProgMgr, appCookies, processCookies, progLayers)
+            dLayers = m_hmsFunctions.GetApLayersByWrapper(ApConfig.apProgMgr, layerSpec, dialogSpec, fieldSpecs)
 
             If dLayers Is Nothing Then
                 s = "Problem with input themes.  Operation cancelled!"
@@ -188,7 +188,7 @@ Public Class GenerateLUSTGrid
                     s = "Problem with input themes.  Operation cancelled!"
                     ' A return number of 20000 ends the command without a message. Nothing at all
                     ' means the user cancelled. Any other number is reported.
-                    If functionReturn.Number <> 20000 Then
+                    If functionReturn.Number <> ApConstant.User_Quit_Error_Number Then
                         s = functionReturn.toString & " " & s
                         Throw New ApplicationException(s)
                     End If
@@ -207,7 +207,7 @@ Public Class GenerateLUSTGrid
 
             ' 20000 suppresses all messages. A nonzero silent argument suppresses only the
             ' completion messages.
-            If returnCode <> 20000 Then
+            If returnCode <> ApConstant.User_Quit_Error_Number Then
                 If silent = 0 Then
                     If returnCode = 0 Then
                         MsgBox("Landuse soil type grid computation is completed!", MsgBoxStyle.Information, processName)
@@ -275,7 +275,7 @@ Public Class GenerateLUSTGrid
 
         Try
 
-            ' These tag names must match the entries in reqNames in GenerateLUSTWp.
+            ' These tag names must match the entries in layerTags in GenerateLUSTWp.
             pLayer = apLayers.GetApLayerByTagName("SoilLUPoly")
             pFLayer = pLayer.pLayer
             pClass = pFLayer.FeatureClass
@@ -479,7 +479,7 @@ Public Class GenerateLUSTGrid
                 ApConfig.Editor.StopOperation("")
                 ApConfig.Editor.StopEditing(False)
             End If
-            GenerateLUSTWk = 20003
+            GenerateLUSTWk = ApConstant.Forced_BY_EXCEPTION_Error_Number
             Throw ex
 
         Finally
