@@ -109,7 +109,7 @@ Public Class GenerateParamGrids
                 m_mousecursor.SetCursor(2)
 
                 ' These names act both as layer tags and as field tags. They must match the tags
-                ' in the apVLayers entries and the lookups in GenerateparamGridsWk.
+                ' in the fieldSpecs entries and the lookups in GenerateparamGridsWk.
                 m_paramField = "CN"
                 m_paramPolygon = "SoilLUPoly"
                 m_paramLookup = "CNLookup"
@@ -120,7 +120,7 @@ Public Class GenerateParamGrids
             Catch ex As Exception
                 ' "20000" is used as a quiet-cancel code, so an exception with that message is not
                 ' shown to the user.
-                If StrComp(ex.Message, CStr(20000), CompareMethod.Text) <> 0 Then
+                If StrComp(ex.Message, CStr(ApConstant.User_Quit_Error_Number), CompareMethod.Text) <> 0 Then
                     MsgBox(ex.Message, MsgBoxStyle.Information Or MsgBoxStyle.OkOnly, m_caption)
                 End If
             Finally
@@ -143,7 +143,7 @@ Public Class GenerateParamGrids
     ''' </summary>
     Private Sub GenerateparamGridsWp(ByVal silent As Integer)
 
-        Dim apGLayers As ApFramework9.dCollection
+        Dim dcLayers As ApFramework9.dCollection
         Dim lResults As Long
         Dim apGLayer As ApFramework9.ApLayers
         Dim sMsg As String
@@ -167,62 +167,62 @@ Public Class GenerateParamGrids
             End If
 
             'some initialization
-            Dim mapLayerEnvelopes As String = "HydroDEM," + Me.m_paramPolygon + "," + Me.m_paramLookup + "," + Me.m_paramGrid
-            Dim envelopSelFlags As String = "1,1,1,0"
-            Dim envelopOptFlags As String = "0,0,0,1"
-            Dim mapLayerDrawRefresh As String = "1,0,10,1"
-            Dim numBands As String = "7,4,7,7"
-            Dim recDefVis As String = "1,1,1,1"
-            Dim grdMinMaxValues As String = ""
+            Dim layerTags As String = "HydroDEM," + Me.m_paramPolygon + "," + Me.m_paramLookup + "," + Me.m_paramGrid
+            Dim inputFlags As String = "1,1,1,0"
+            Dim creationTypes As String = "0,0,0,1"
+            Dim layerTypes As String = "1,0,10,1"
+            Dim geometryTypes As String = "7,4,7,7"
+            Dim featureTypes As String = "1,1,1,1"
+            Dim layerFilter As String = ""
 
-            Dim grdJoinTables As String = ""
-            Dim grdRasterFileds As String = ""
-            Dim grdRelateFields As String = ""
+            Dim defaultNames As String = ""
+            Dim layerCaptions As String = ""
+            Dim layerNames As String = ""
 
             ' The ten strings are passed by position, so their order must not change.
-            Dim grdCompNames() As Object = New Object(9) {mapLayerEnvelopes, envelopSelFlags, envelopOptFlags, _
-                     mapLayerDrawRefresh, numBands, recDefVis, grdMinMaxValues, grdJoinTables, grdRasterFileds, grdRelateFields}
+            Dim layerSpec() As Object = New Object(9) {layerTags, inputFlags, creationTypes, _
+                     layerTypes, geometryTypes, featureTypes, layerFilter, defaultNames, layerCaptions, layerNames}
             Dim taskName As String = m_caption
             Dim crntMapName As String = ApConfig.apProgMgr.GetElementName(ApConfig.apProgMgr.pMxDoc.FocusMap)
-            Dim Bar As String = CStr(1)
+            Dim dialogMode As String = CStr(1)
 
-            Dim grdCompTitles() As Object = {taskName, _
+            Dim dialogSpec() As Object = {taskName, _
                                              (ApConfigBasic.getAppPath() & ApConfig.helpFileName & "::/BrinoDor4.2.htm#" & _
                                              Replace(Trim(m_helpTopic), " ", "_")), "", _
-                                             Bar, crntMapName, ApConfig.configNodeName}
+                                             dialogMode, crntMapName, ApConfig.configNodeName}
 
             'select the layers and their parameters
-            Dim apVLayers As New Collection
+            Dim fieldSpecs As New Collection
             ' Each entry begins with "layer tag,field tag". These tags are the ones later read
             ' with GetApFieldByTagName, so renaming one here means renaming it there too.
-            apVLayers.Add(Me.m_paramPolygon & ",LANDUSE, 1, 3, 12, 2, 1, " & _
+            fieldSpecs.Add(Me.m_paramPolygon & ",LANDUSE, 1, 3, 12, 2, 1, " & _
                                      "LandUse, LandUse, LandUse")
-            apVLayers.Add(Me.m_paramPolygon & ",PCTA, 1, 3, 12, 2, 1, " & _
+            fieldSpecs.Add(Me.m_paramPolygon & ",PCTA, 1, 3, 12, 2, 1, " & _
                                      "PctA, PctA, PctA")
-            apVLayers.Add(Me.m_paramPolygon & ",PCTB, 1, 3, 12, 2, 1, " & _
+            fieldSpecs.Add(Me.m_paramPolygon & ",PCTB, 1, 3, 12, 2, 1, " & _
                                      "PctB, PctB, PctB")
-            apVLayers.Add(Me.m_paramPolygon & ",PCTC, 1, 3, 12, 2, 1, " & _
+            fieldSpecs.Add(Me.m_paramPolygon & ",PCTC, 1, 3, 12, 2, 1, " & _
                                         "PctC, PctC, PctC")
-            apVLayers.Add(Me.m_paramPolygon & ",PCTD, 1, 3, 12, 2, 1, " & _
+            fieldSpecs.Add(Me.m_paramPolygon & ",PCTD, 1, 3, 12, 2, 1, " & _
                         "PctD, PctD, PctD")
-            apVLayers.Add(Me.m_paramPolygon & "," & Me.m_paramField & ", 0, 3, 12, 2, 1, " & _
+            fieldSpecs.Add(Me.m_paramPolygon & "," & Me.m_paramField & ", 0, 3, 12, 2, 1, " & _
              Me.m_paramField & "," & Me.m_paramField & ", " & Me.m_paramField)
-            apVLayers.Add(Me.m_paramLookup & ",A, 1, 3, 12, 2, 1, " & _
+            fieldSpecs.Add(Me.m_paramLookup & ",A, 1, 3, 12, 2, 1, " & _
                         "A, A, A")
-            apVLayers.Add(Me.m_paramLookup & ",B, 1, 3, 12, 2, 1, " & _
+            fieldSpecs.Add(Me.m_paramLookup & ",B, 1, 3, 12, 2, 1, " & _
            "B, B, B")
-            apVLayers.Add(Me.m_paramLookup & ",C, 1, 3, 12, 2, 1, " & _
+            fieldSpecs.Add(Me.m_paramLookup & ",C, 1, 3, 12, 2, 1, " & _
           "C, C, C")
-            apVLayers.Add(Me.m_paramLookup & ",D, 1, 3, 12, 2, 1, " & _
+            fieldSpecs.Add(Me.m_paramLookup & ",D, 1, 3, 12, 2, 1, " & _
              "D, D, D")
 
-            apVLayers.Add(Me.m_paramLookup & ",LUVALUE, 1, 3, 12, 2, 1, " & _
+            fieldSpecs.Add(Me.m_paramLookup & ",LUVALUE, 1, 3, 12, 2, 1, " & _
          "Value, Value, Value")
 
 
-            apGLayers = Me.m_hmsFunctions.GetApLayersByWrapper(ApConfig.apProgMgr, grdCompNames, grdCompTitles, apVLayers)
+            dcLayers = Me.m_hmsFunctions.GetApLayersByWrapper(ApConfig.apProgMgr, layerSpec, dialogSpec, fieldSpecs)
 
-            If apGLayers Is Nothing Then
+            If dcLayers Is Nothing Then
                 sMsg = "Problem with input themes.  Operation cancelled!"
                 eMsg = New ApplicationException(sMsg)
                 Throw eMsg
@@ -231,13 +231,13 @@ Public Class GenerateParamGrids
 
             ' Key "0" holds the chosen layers. When it is empty, key "1" holds the error, and
             ' error number 20000 means a cancel that ends the command without a message.
-            apGLayer = apGLayers.GetValue(CStr(0))
+            apGLayer = dcLayers.GetValue(CStr(0))
             If apGLayer Is Nothing Then
                 Dim apError As ApFramework9.ApError
-                apError = apGLayers.GetValue(CStr(1))
+                apError = dcLayers.GetValue(CStr(1))
                 If Not apError Is Nothing Then
                     sMsg = "Problem with input themes.  Operation cancelled!"
-                    If apError.Number <> 20000 Then
+                    If apError.Number <> ApConstant.User_Quit_Error_Number Then
                         sMsg = apError.toString() & " " & sMsg
                         eMsg = New ApplicationException(sMsg)
                         Throw eMsg
@@ -256,7 +256,7 @@ Public Class GenerateParamGrids
                 lResults = Me.GenerateparamGridsWk(apGLayer, taskName)
 
                 ' Result 20000 is never reported. Any other non-zero result counts as an error.
-                If lResults <> 20000 And silent = 0 Then
+                If lResults <> ApConstant.User_Quit_Error_Number And silent = 0 Then
                     If lResults = 0 Then
                         MsgBox(Me.m_lookupParam & " grid computation is successfully completed!", _
                                MsgBoxStyle.OkOnly + MsgBoxStyle.Information, taskName)
@@ -589,7 +589,7 @@ Public Class GenerateParamGrids
                 ApConfig.Editor.StopEditing(False)
             End If
 
-            GenerateparamGridsWk = 20003
+            GenerateparamGridsWk = ApConstant.Forced_BY_EXCEPTION_Error_Number
             Throw ex
 
         Finally
