@@ -109,7 +109,7 @@ Public Class IntersectPolygons
                 ' StrComp with compare mode 1 is a text comparison against "20000". An exception
                 ' whose message is exactly that code closes quietly, matching the silent exit for
                 ' ApError 20000 in IntersectPolygonsWp.
-                If StrComp(ex.Message, 20000, 1) <> 0 Then
+                If StrComp(ex.Message, ApConstant.User_Quit_Error_Number, CompareMethod.Text) <> 0 Then
                     MsgBox(ex.Message, MsgBoxStyle.Information, Caption)
                 End If
             Finally
@@ -235,7 +235,7 @@ Public Class IntersectPolygons
                     If Not pApError Is Nothing Then
                         Dim strError As String
                         strError = "Problem with input themes.  Operation cancelled!"
-                        If pApError.Number <> 20000 Then
+                        If pApError.Number <> ApConstant.User_Quit_Error_Number Then
                             strError = pApError.toString() & " " & strError
                             Dim pAppError As New System.ApplicationException(strError)
                             Throw pAppError
@@ -305,13 +305,13 @@ Public Class IntersectPolygons
             pVariableArray.Add(pCBSubbasin.TargetLocation & "\" & pCBSubbasin.TargetDatasets & "\" & pCBSubbasin.Name)
             pVariableArray.Add(pCBIntersectPoly.TargetLocation & "\" & pCBIntersectPoly.TargetDatasets & "\" & pCBIntersectPoly.Name)
             pVariableArray.Add("ONLY_FID")
-            Dim GPUtil As ESRI.ArcGIS.Geoprocessing.GeoProcessor
-            GPUtil = New ESRI.ArcGIS.Geoprocessing.GeoProcessor
+            Dim gp As ESRI.ArcGIS.Geoprocessing.GeoProcessor
+            gp = New ESRI.ArcGIS.Geoprocessing.GeoProcessor
 
             ' When the tool throws, pGPProcess stays Nothing: the command line window is closed
             ' again and the generic error is returned with the tool's message.
             Try
-                pGPProcess = GPUtil.Execute("IntersectAreas_archydro", pVariableArray, Nothing)
+                pGPProcess = gp.Execute("IntersectAreas_archydro", pVariableArray, Nothing)
                 pCmdItem.Execute()
 
 
