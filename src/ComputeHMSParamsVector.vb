@@ -130,7 +130,7 @@ Public Class ComputeHMSParamsVector
             Catch ex As Exception
                 ' An exception whose message is exactly "20000" is not shown. This matches the
                 ' export command, which stops quietly on ApError number 20000.
-                If StrComp(ex.Message, CStr(20000), vbTextCompare) <> 0 Then MsgBox(ex.Message, MsgBoxStyle.Information, Me.Caption)
+                If StrComp(ex.Message, CStr(ApConstant.User_Quit_Error_Number), vbTextCompare) <> 0 Then MsgBox(ex.Message, MsgBoxStyle.Information, Me.Caption)
             Finally
 
             End Try
@@ -209,9 +209,9 @@ Public Class ComputeHMSParamsVector
             ' MaxSeverity 0 is information, 1 is warning and 2 is error. Warnings alone count as
             ' success. On error, every message is collected, including informational ones.
             If gpResult.MaxSeverity > 1 Then
-                Dim msg As Integer
-                For msg = 0 To gpResult.MessageCount - 1
-                    errorMessage = errorMessage & vbCrLf & gpResult.GetMessage(msg)
+                Dim i As Integer
+                For i = 0 To gpResult.MessageCount - 1
+                    errorMessage = errorMessage & vbCrLf & gpResult.GetMessage(i)
                 Next
             End If
 
