@@ -46,16 +46,16 @@ Public Class frmHMSParamsVector
 
     Private Sub frmHMSParamsVector_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
-            AddPolyLayersToMap(Me.cboParamLayer)
-            AddPolyLayersToMap(Me.cboSubbasin)
-            AddPolyLayersToMap(Me.cboIntersectLayer)
+            AddPolyLayersToCombo(Me.cboParamLayer)
+            AddPolyLayersToCombo(Me.cboSubbasin)
+            AddPolyLayersToCombo(Me.cboIntersectLayer)
         Catch ex As Exception
 
         End Try
     End Sub
 
 
-    Private Sub AddPolyLayersToMap(ByVal cbo As ComboBox)
+    Private Sub AddPolyLayersToCombo(ByVal cbo As ComboBox)
         Dim FC As IFeatureClass
         Dim flyr As IFeatureLayer
         Dim lyr As ILayer
