@@ -83,7 +83,7 @@ Public Class ModclarkGridCN
         Catch ex As Exception
             ' 20000 is compared as text, so an exception whose message is exactly "20000" is not
             ' shown to the user.
-            If (StrComp(ex.Message, 20000, CompareMethod.Text) <> 0) Then
+            If (StrComp(ex.Message, ApConstant.User_Quit_Error_Number, CompareMethod.Text) <> 0) Then
                 MsgBox(ex.Message, MsgBoxStyle.Information, m_caption)
             End If
         Finally
