@@ -230,7 +230,7 @@ Public Class CNBasinStatistics
         Dim searchSubbasinRow As IFeature
         Dim lusoilRow As IRow
         Dim aValue As Object
-        Dim cnstatLayer As IFeatureLayer
+        Dim subbasinFeatLayer As IFeatureLayer
         Dim pctArea As Double
         Dim nextValue1 As Long
         Dim nSort As System.Collections.SortedList
@@ -239,7 +239,7 @@ Public Class CNBasinStatistics
         Dim nextRow As IRow
         Dim subbasinLayer, landcnLayer As ApFramework9.ApLayer
         Dim subbasinFields_DrainID As Long
-        Dim cnstatFields_DrainId, cnstatFields_LU, cnstatFields_SOIL, cnstatFields_CN, cnstatFields_Cum_Area, cnstatFields_Area As Long
+        Dim cnstatFields_DrainId, cnstatFields_LU, cnstatFields_SOIL, cnstatFields_CN, cnstatFields_Cum_Area, cnstatFields_PctArea As Long
 
         Dim lndCnGridRaster As IGeoDataset
         Dim lndCnGridRasterLayer As IRasterLayer
@@ -257,7 +257,7 @@ Public Class CNBasinStatistics
         Dim trackcancel As ESRI.ArcGIS.esriSystem.ITrackCancel
         Dim iRow As IRow
         Dim cnStatsFilter As IQueryFilter
-        Dim landTblValueFldIdx, landTblCountFldIdx, totareaFldidx As Long
+        Dim landTblValueFldIdx, landTblCountFldIdx, lusoilFldIdx As Long
 
         Dim newlurasterlayer As IRasterLayer
 
@@ -267,8 +267,8 @@ Public Class CNBasinStatistics
 
         Try
             subbasinLayer = apLayers.GetApLayerByTagName("Subbasin")
-            cnstatLayer = subbasinLayer.pLayer
-            cFeatureClass = cnstatLayer.FeatureClass
+            subbasinFeatLayer = subbasinLayer.pLayer
+            cFeatureClass = subbasinFeatLayer.FeatureClass
             subbasinLayer.Fields.UpdateFieldsIndex(cFeatureClass)
             landcnLayer = apLayers.GetApLayerByTagName("SoilLUCNGrid")
             lndCnGridRasterLayer = landcnLayer.pLayer
@@ -277,14 +277,14 @@ Public Class CNBasinStatistics
             landCNTable = cnstatApLayer.pTable
 
             subbasinFields_DrainID = subbasinLayer.Fields.GetApFieldByTagName("HYDROID").index
-            cnstatFields_Area = cnstatApLayer.Fields.GetApFieldByTagName("PCTAREA").index
+            cnstatFields_PctArea = cnstatApLayer.Fields.GetApFieldByTagName("PCTAREA").index
             cnstatFields_Cum_Area = cnstatApLayer.Fields.GetApFieldByTagName("CUMAREA").index
             cnstatFields_LU = cnstatApLayer.Fields.GetApFieldByTagName("LANDUSE").index
             cnstatFields_CN = cnstatApLayer.Fields.GetApFieldByTagName("BASINCN").index
             cnstatFields_SOIL = cnstatApLayer.Fields.GetApFieldByTagName("SOILCODE").index
             cnstatFields_DrainId = cnstatApLayer.Fields.GetApFieldByTagName("DRAINID").index
 
-            Dim fSelect As IFeatureSelection = cnstatLayer
+            Dim fSelect As IFeatureSelection = subbasinFeatLayer
             Dim selectionSet As ISelectionSet = fSelect.SelectionSet
             Dim ssCount As Long = selectionSet.Count
             ' With no selection, every subbasin is selected into an ID set in the scratch
@@ -321,11 +321,11 @@ Public Class CNBasinStatistics
             searchSubbasinRow = pFCursor.NextFeature
             cnstatDataset = landCNTable
 
-            Dim endwork_space As IWorkspace = cnstatDataset.Workspace
+            Dim editWorkspace As IWorkspace = cnstatDataset.Workspace
             Call m_utilsGen.Try2RegisterAsVersioned(cnstatDataset, True)
             ' The CNStat rows are written inside an edit session on that table's workspace, and
             ' the loop saves it in batches.
-            ApConfig.Editor.StartEditing(endwork_space)
+            ApConfig.Editor.StartEditing(editWorkspace)
             editStarted = True
             ApConfig.Editor.StartOperation()
 
@@ -349,9 +349,9 @@ Public Class CNBasinStatistics
             landTblValueFldIdx = lndCnGridTable.FindField("VALUE")
             landTblCountFldIdx = lndCnGridTable.FindField("COUNT")
 
-            totareaFldidx = lndCnGridTable.FindField("LUSOIL")
+            lusoilFldIdx = lndCnGridTable.FindField("LUSOIL")
             ' LUSOIL is the only field checked; VALUE and COUNT are assumed present.
-            If totareaFldidx = -1 Then
+            If lusoilFldIdx = -1 Then
                 msg = "Landuse Soil grid does not have LUSOIL field!"
                 e = New ApplicationException(msg)
                 Throw e
@@ -430,7 +430,7 @@ Public Class CNBasinStatistics
                     cur1 = lndCnGridTable.Search(cnStatsFilter, False)
                     lusoilRow = cur1.NextRow
                     If Not lusoilRow Is Nothing Then
-                        nextLuSoil = CStr(lusoilRow.Value(totareaFldidx))
+                        nextLuSoil = CStr(lusoilRow.Value(lusoilFldIdx))
                         ' LUSOIL must hold at least three parts separated by underscores. Fewer
                         ' makes splitArray(2) throw, which aborts the run and discards edits since
                         ' the last commit.
@@ -465,7 +465,7 @@ Public Class CNBasinStatistics
                     nextRow.Value(cnstatFields_SOIL) = nCollRec.Item(3)
                     nextRow.Value(cnstatFields_CN) = nCollRec.Item(4)
                     nextRow.Value(cnstatFields_Cum_Area) = nCollRec.Item(5)
-                    nextRow.Value(cnstatFields_Area) = nCollRec.Item(6)
+                    nextRow.Value(cnstatFields_PctArea) = nCollRec.Item(6)
                     nextRow.Store()
                 Next nextValue1
                 nSort = Nothing
@@ -482,7 +482,7 @@ Public Class CNBasinStatistics
                 If pcnt = 4999 Then
                     ApConfig.Editor.StopOperation("")
                     ApConfig.Editor.StopEditing(True)
-                    ApConfig.Editor.StartEditing(endwork_space)
+                    ApConfig.Editor.StartEditing(editWorkspace)
                     ApConfig.Editor.StartOperation()
                     pcnt = 0
                 End If
