@@ -213,10 +213,10 @@ Public Class GenerateCNLayer : Inherits ESRI.ArcGIS.Utility.BaseClasses.BaseComm
         Dim rowIndex As Long
         Dim editStarted As Boolean
         Try
-            Dim vPctA As Double
-            Dim vPctB As Double
-            Dim vPctC As Double
-            Dim vPctD As Double
+            Dim cnA As Double
+            Dim cnB As Double
+            Dim cnC As Double
+            Dim cnD As Double
             Dim cnValue As Double
             Dim cnIndex As Long
             Dim aIndex As Long
@@ -229,17 +229,17 @@ Public Class GenerateCNLayer : Inherits ESRI.ArcGIS.Utility.BaseClasses.BaseComm
             Dim pctCIndex As Long
             Dim pctDIndex As Long
             Dim cnLookupApLayer As ApLayer
-            Dim lookupApLayer As ApLayer
+            Dim soilLUApLayer As ApLayer
             Dim luColIndex As Long
             Dim msg As String
 
-            lookupApLayer = apLayers.GetApLayerByTagName("SoilLUPoly")
-            Dim pSLUVLayer As IFeatureLayer = lookupApLayer.pLayer
+            soilLUApLayer = apLayers.GetApLayerByTagName("SoilLUPoly")
+            Dim pSLUVLayer As IFeatureLayer = soilLUApLayer.pLayer
             Dim pSLUVFC As IFeatureClass = pSLUVLayer.FeatureClass
 
             ' Field indexes are refreshed from the actual feature class and table before the
             ' .index values below are read.
-            lookupApLayer.Fields.UpdateFieldsIndex(pSLUVFC)
+            soilLUApLayer.Fields.UpdateFieldsIndex(pSLUVFC)
 
             cnLookupApLayer = apLayers.GetApLayerByTagName("CNLookup")
 
@@ -247,12 +247,12 @@ Public Class GenerateCNLayer : Inherits ESRI.ArcGIS.Utility.BaseClasses.BaseComm
             cnLookupApLayer.Fields.UpdateFieldsIndex2(pLUVTable)
 
             ' These tag names must match the field entries added to fieldSpecs in GenerateCNWp.
-            pctAIndex = lookupApLayer.Fields.GetApFieldByTagName("PCTA").index
-            pctBIndex = lookupApLayer.Fields.GetApFieldByTagName("PCTB").index
-            pctCIndex = lookupApLayer.Fields.GetApFieldByTagName("PCTC").index
-            pctDIndex = lookupApLayer.Fields.GetApFieldByTagName("PCTD").index
-            luColIndex = lookupApLayer.Fields.GetApFieldByTagName("LANDUSE").index
-            cnIndex = lookupApLayer.Fields.GetApFieldByTagName("CN").index
+            pctAIndex = soilLUApLayer.Fields.GetApFieldByTagName("PCTA").index
+            pctBIndex = soilLUApLayer.Fields.GetApFieldByTagName("PCTB").index
+            pctCIndex = soilLUApLayer.Fields.GetApFieldByTagName("PCTC").index
+            pctDIndex = soilLUApLayer.Fields.GetApFieldByTagName("PCTD").index
+            luColIndex = soilLUApLayer.Fields.GetApFieldByTagName("LANDUSE").index
+            cnIndex = soilLUApLayer.Fields.GetApFieldByTagName("CN").index
 
             luIndex = cnLookupApLayer.Fields.GetApFieldByTagName("LUVALUE").index
             aIndex = cnLookupApLayer.Fields.GetApFieldByTagName("A").index
@@ -301,7 +301,7 @@ Public Class GenerateCNLayer : Inherits ESRI.ArcGIS.Utility.BaseClasses.BaseComm
             ' feature is edited.
             Dim returnres As Long = m_hmsFunctions.GetSelectionFeatureLayer(pSLUVLayer, pCatchmentCur, rowCount, Nothing, False)
             If returnres <> 0 Then
-                msg = "Could not get the selection set for " & lookupApLayer.Name & ",Operation cancelled!"
+                msg = "Could not get the selection set for " & soilLUApLayer.Name & ",Operation cancelled!"
                 Dim areEx As New ApplicationException(msg)
                 Throw areEx
             End If
@@ -350,10 +350,10 @@ Public Class GenerateCNLayer : Inherits ESRI.ArcGIS.Utility.BaseClasses.BaseComm
                         Dim ht2 As Hashtable = ht.Item(key)
                         ' A null lookup value, or a null percentage on the polygon, fails the
                         ' conversion to Double and ends the run through the catch block.
-                        vPctA = ht2.Item("A")
-                        vPctB = ht2.Item("B")
-                        vPctC = ht2.Item("C")
-                        vPctD = ht2.Item("D")
+                        cnA = ht2.Item("A")
+                        cnB = ht2.Item("B")
+                        cnC = ht2.Item("C")
+                        cnD = ht2.Item("D")
                         Dim fValA As Double = pCatchmentFeat.Value(pctAIndex)
                         Dim fValB As Double = pCatchmentFeat.Value(pctBIndex)
                         Dim fValC As Double = pCatchmentFeat.Value(pctCIndex)
@@ -365,7 +365,7 @@ Public Class GenerateCNLayer : Inherits ESRI.ArcGIS.Utility.BaseClasses.BaseComm
                         ' = 69.6. A polygon whose four percentages are all zero has no weighted
                         ' value and keeps its existing CN value.
                         If sum <> 0 Then
-                            cnValue = ((fValA * vPctA) + (fValB * vPctB) + (fValC * vPctC) + (fValD * vPctD)) / sum
+                            cnValue = ((fValA * cnA) + (fValB * cnB) + (fValC * cnC) + (fValD * cnD)) / sum
                             pCatchmentFeat.Value(cnIndex) = cnValue
                             pCatchmentFeat.Store()
                         End If
