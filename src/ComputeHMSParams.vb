@@ -161,7 +161,7 @@ Public Class ComputeHMSParams
         Dim apLayer As ApLayer = Nothing
         Dim apLayerNew As ApLayer
         Dim paramField As ApField
-        Dim RequestName As String
+        Dim errDesc As String
         Dim errItem As ApError = Nothing
 
         Try
@@ -216,8 +216,8 @@ Public Class ComputeHMSParams
 
             If inputParams Is Nothing Then
                 'problem with themes
-                RequestName = "Problem with input themes.  Operation cancelled!"
-                Throw New ApplicationException(RequestName)
+                errDesc = "Problem with input themes.  Operation cancelled!"
+                Throw New ApplicationException(errDesc)
             End If
 
             ' Slot 0 holds the chosen layers and slot 1 the error. When the layers are Nothing
@@ -226,20 +226,20 @@ Public Class ComputeHMSParams
             If apLayers Is Nothing Then
                 errItem = CType(inputParams.GetValue(1), ApError)
                 If Not errItem Is Nothing Then
-                    RequestName = "Problem with input themes.  Operation cancelled!"
+                    errDesc = "Problem with input themes.  Operation cancelled!"
                     ' A minimum-requirements error ends the command without a message. Any other
                     ' error is raised with its text.
                     If errItem.Number <> ApFramework9.ApKeyConstants.apMsgMinimumRequirements Then
-                        RequestName = errItem.toString() & " " & RequestName
-                        Throw New ApplicationException(RequestName)
+                        errDesc = errItem.toString() & " " & errDesc
+                        Throw New ApplicationException(errDesc)
                     End If
                     Exit Sub
                 End If
             Else
                 If apLayers.Count = 0 Then
                     'no themes 
-                    RequestName = "Problem with input layers,Operation cancelled!"
-                    Throw New ApplicationException(RequestName)
+                    errDesc = "Problem with input layers,Operation cancelled!"
+                    Throw New ApplicationException(errDesc)
                 End If
 
                 Dim msg As String
