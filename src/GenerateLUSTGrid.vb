@@ -267,8 +267,8 @@ Public Class GenerateLUSTGrid
         Dim pRaster As IRaster
         Dim pRasAnaEnv As IRasterAnalysisEnvironment
 
-        Dim pRLayerGroup As ApLayer
-        Dim pRLayerSpatialN As ApLayer
+        Dim apLayerDEM As ApLayer
+        Dim apLayerLUSoilGrid As ApLayer
         Dim pRasWS As IWorkspace
         Dim editStarted As Boolean
 
@@ -285,13 +285,13 @@ Public Class GenerateLUSTGrid
             pLayer.Fields.UpdateFieldsIndex(pClass)
 
 
-            pRLayerGroup = apLayers.GetApLayerByTagName("HydroDEM")
-            pRasterLayer = pRLayerGroup.pLayer
+            apLayerDEM = apLayers.GetApLayerByTagName("HydroDEM")
+            pRasterLayer = apLayerDEM.pLayer
 
             pGeoDataset = pRasterLayer.Raster
 
 
-            pRLayerSpatialN = apLayers.GetApLayerByTagName("SoilLUCNGrid")
+            apLayerLUSoilGrid = apLayers.GetApLayerByTagName("SoilLUCNGrid")
 
 
             Dim fdPCTA As Long
@@ -445,7 +445,7 @@ Public Class GenerateLUSTGrid
 
             ' The grid is written to the SoilLUCNGrid layer's target location and dataset folder,
             ' under that layer's name.
-            pRasWS = m_utilsGen.OpenRasterWorkspace(pRLayerSpatialN.TargetLocation & "\" & pRLayerSpatialN.TargetDatasets)
+            pRasWS = m_utilsGen.OpenRasterWorkspace(apLayerLUSoilGrid.TargetLocation & "\" & apLayerLUSoilGrid.TargetDatasets)
 
             m_mousecursor.SetCursor(2)
             pConversionOp = New RasterConversionOp
@@ -456,13 +456,13 @@ Public Class GenerateLUSTGrid
             pFCDescriptor.CreateFromSelectionSet(selectedIDs, Nothing, pLayer.Fields.GetApFieldByTagName("LUSOIL").Name)
 
 
-            pRasDataset = pConversionOp.ToRasterDataset(pFCDescriptor, "GRID", pRasWS, pRLayerSpatialN.Name)
+            pRasDataset = pConversionOp.ToRasterDataset(pFCDescriptor, "GRID", pRasWS, apLayerLUSoilGrid.Name)
 
             ' If conversion returns no dataset, no layer is added and the function still reports
             ' success.
             If Not pRasDataset Is Nothing Then
                 pRaster = pRasDataset.CreateDefaultRaster
-                m_utilsGen.AddRasterLayer(m_app, pRaster, pRLayerSpatialN.Name, True, True)
+                m_utilsGen.AddRasterLayer(m_app, pRaster, apLayerLUSoilGrid.Name, True, True)
             End If
 
             GenerateLUSTWk = 0 'completed successfully
