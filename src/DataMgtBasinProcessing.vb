@@ -122,7 +122,7 @@ Public Class DataMgtBasinProcessing : Inherits ESRI.ArcGIS.Utility.BaseClasses.B
 
             ' The message is compared as text with "20000". An exception with exactly that message
             ' is swallowed, and any other is shown titled with the caption.
-            If StrComp(ex.Message, 20000, CompareMethod.Text) <> 0 Then
+            If StrComp(ex.Message, ApConstant.User_Quit_Error_Number, CompareMethod.Text) <> 0 Then
                 MsgBox(ex.Message, MsgBoxStyle.Information, m_caption)
             End If
 

@@ -121,7 +121,7 @@ Public Class DataMgtHMS : Inherits ESRI.ArcGIS.Utility.BaseClasses.BaseCommand
 
             ' An exception whose message is exactly "20000" is not shown. All others appear in an
             ' information box.
-            If StrComp(ex.Message, 20000, CompareMethod.Text) <> 0 Then
+            If StrComp(ex.Message, ApConstant.User_Quit_Error_Number, CompareMethod.Text) <> 0 Then
                 MsgBox(ex.Message, MsgBoxStyle.Information, m_caption)
             End If
 

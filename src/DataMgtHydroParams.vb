@@ -123,7 +123,7 @@ Public Class DataMgtHydroParams : Inherits ESRI.ArcGIS.Utility.BaseClasses.BaseC
 
             ' An exception with exactly the message "20000" is suppressed. Every other one is
             ' shown with the caption as title.
-            If StrComp(ex.Message, 20000, CompareMethod.Text) <> 0 Then
+            If StrComp(ex.Message, ApConstant.User_Quit_Error_Number, CompareMethod.Text) <> 0 Then
                 MsgBox(ex.Message, MsgBoxStyle.Information, m_caption)
             End If
 

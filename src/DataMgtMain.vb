@@ -121,7 +121,7 @@ Public Class DataMgtMain : Inherits ESRI.ArcGIS.Utility.BaseClasses.BaseCommand
 
             ' Exceptions whose message is exactly "20000" are ignored. Others appear in an
             ' information box.
-            If StrComp(ex.Message, 20000, CompareMethod.Text) <> 0 Then
+            If StrComp(ex.Message, ApConstant.User_Quit_Error_Number, CompareMethod.Text) <> 0 Then
                 MsgBox(ex.Message, MsgBoxStyle.Information, m_caption)
             End If
 

@@ -66,7 +66,7 @@ Public Class Help
             apProgMgr.pUtils.OpenHelpFile(0, ApConfigBasic.getAppPath & ApConfig.helpFileName, Nothing)
 
         Catch ex As Exception
-            If (StrComp(ex.Message, 20000, vbTextCompare) <> 0) Then
+            If (StrComp(ex.Message, ApConstant.User_Quit_Error_Number, vbTextCompare) <> 0) Then
                 MsgBox(ex.Message, MsgBoxStyle.Information, m_caption)
             End If
 
