@@ -85,7 +85,7 @@ Public Class AddLatLong
             Call AddLatLongWp(0)
         Catch ex As Exception
             'Cancelled by the user...
-            If StrComp(ex.Message, 20000, vbTextCompare) <> 0 Then
+            If StrComp(ex.Message, ApConstant.User_Quit_Error_Number, vbTextCompare) <> 0 Then
                 MsgBox(ex.Message, MsgBoxStyle.Information, m_caption)
             End If
         Finally
@@ -160,7 +160,7 @@ Public Class AddLatLong
                     Dim s As String = "Problem with input themes.  Operation cancelled!"
                     ' Error 20000 from the layer dialog means the user cancelled, so the method
                     ' exits without a message. Any other error is raised together with its text.
-                    If (theError.Number <> 20000) Then
+                    If (theError.Number <> ApConstant.User_Quit_Error_Number) Then
                         s = theError.toString & " " & s
                         Dim ex As ApplicationException = New ApplicationException(s)
                         Throw ex

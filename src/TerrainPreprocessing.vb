@@ -117,7 +117,7 @@ Public Class TerrainPreprocessing
             Catch ex As Exception
                 ' StrComp returns nonzero for any text other than "20000", so only a message equal
                 ' to "20000" is hidden.
-                If StrComp(ex.Message, 20000, CompareMethod.Text) Then MsgBox(ex.Message, MsgBoxStyle.Information, Caption)
+                If StrComp(ex.Message, ApConstant.User_Quit_Error_Number, CompareMethod.Text) Then MsgBox(ex.Message, MsgBoxStyle.Information, Caption)
             End Try
         Catch ex As Exception
             ShowMsg("ApCommand activation failure: " & ex.Message, MsgBoxStyle.Exclamation)
@@ -196,7 +196,7 @@ Public Class TerrainPreprocessing
                     errString = "Problem with input themes.  Operation cancelled!"
                     ' Error 20000 is treated as a user cancel and exits quietly. Any other number
                     ' is reported.
-                    If apError.Number <> 20000 Then
+                    If apError.Number <> ApConstant.User_Quit_Error_Number Then
                         errString = apError.toString() & " " & errString
                         Throw New System.ApplicationException(errString)
                     Else
