@@ -26,9 +26,9 @@ Public Class ToolBar
           regKey.Substring(regKey.LastIndexOf("\") + 1)
         Const sub_key As String = "Software\ESRI\ArcCatalog\Settings\PremierToolbars\"
         Dim regToolbar As Microsoft.Win32.RegistryKey
-        regToolbar = CType( _
+        regToolbar = _
           Microsoft.Win32.Registry.CurrentUser.OpenSubKey( _
-          sub_key, True), Microsoft.Win32.RegistryKey)
+          sub_key, True)
         ' When the ArcCatalog settings key does not exist, no subkey is created.
         If Not regToolbar Is Nothing Then
             regToolbar.CreateSubKey(ToolbarName).Close()
@@ -47,9 +47,9 @@ Public Class ToolBar
           regKey.Substring(regKey.LastIndexOf("\") + 1)
         Const sub_key As String = "Software\ESRI\ArcCatalog\Settings\PremierToolbars\"
         Dim regToolbar As Microsoft.Win32.RegistryKey
-        regToolbar = CType( _
+        regToolbar = _
           Microsoft.Win32.Registry.CurrentUser.OpenSubKey( _
-          sub_key, True), Microsoft.Win32.RegistryKey)
+          sub_key, True)
         If Not regToolbar Is Nothing Then
             ' The subkey named after this class ID is deleted; an absent one is no error.
             regToolbar.DeleteSubKey(ToolbarName, False)
@@ -129,9 +129,9 @@ Public Class ToolbarProject
           regKey.Substring(regKey.LastIndexOf("\") + 1)
         Const sub_key As String = "Software\ESRI\ArcCatalog\Settings\PremierToolbars\"
         Dim regToolbar As Microsoft.Win32.RegistryKey
-        regToolbar = CType( _
+        regToolbar = _
           Microsoft.Win32.Registry.CurrentUser.OpenSubKey( _
-          sub_key, True), Microsoft.Win32.RegistryKey)
+          sub_key, True)
         If Not regToolbar Is Nothing Then
             regToolbar.CreateSubKey(ToolbarName).Close()
             regToolbar.Close()
@@ -148,9 +148,9 @@ Public Class ToolbarProject
           regKey.Substring(regKey.LastIndexOf("\") + 1)
         Const sub_key As String = "Software\ESRI\ArcCatalog\Settings\PremierToolbars\"
         Dim regToolbar As Microsoft.Win32.RegistryKey
-        regToolbar = CType( _
+        regToolbar = _
           Microsoft.Win32.Registry.CurrentUser.OpenSubKey( _
-          sub_key, True), Microsoft.Win32.RegistryKey)
+          sub_key, True)
         If Not regToolbar Is Nothing Then
             regToolbar.DeleteSubKey(ToolbarName, False)
             regToolbar.Close()
