@@ -129,10 +129,8 @@ Public Class TerrainPreprocessing
     ''' m_app may stay Nothing.
     ''' </summary>
     Public Sub OnCreate(ByVal hook As Object) Implements ESRI.ArcGIS.SystemUI.ICommand.OnCreate
-        Dim ApplicationRef As ESRI.ArcGIS.Framework.IApplication
         Try
-            ApplicationRef = hook
-            m_app = ApplicationRef
+            m_app = hook
             m_helpFile = apConfig.helpFileName
             m_hmsConfig = New HMSConfig(Nothing, True, "hms")
             m_helpTopic = apProgMgr.GetFunctionParam(apConfig.configNodeName(""), "TerrainPrepro", apProgMgr.GetResString(ApFramework9.ApKeyConstants.apKeyHelpTopic), "")
