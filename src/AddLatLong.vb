@@ -244,8 +244,8 @@ Public Class AddLatLong
             Dim pFeature As IFeature
             pFeature = pCursor.NextFeature()
             Dim countPolys As Long
-            Dim m As Long
-            Dim d As Long
+            Dim degrees As Long
+            Dim minutes As Long
             Dim secs As Double
             Dim latLongTextValue As String
             Dim pPnt As IPoint
@@ -276,21 +276,21 @@ Public Class AddLatLong
                 Dim tempPnt As IPoint = pPnt
                 tempPnt.Project(pSpatialReference)
                 'Calculate Latitude(y)
-                pLatLonFormat.GetDMS(tempPnt.Y, m, d, secs)
+                pLatLonFormat.GetDMS(tempPnt.Y, degrees, minutes, secs)
                 ' Math.Round with zero digits rounds halves to even, so 30.5 seconds becomes 30
                 ' and 31.5 becomes 32.
                 secs = Math.Round(secs, 0)
                 ' 60 seconds carry into the minutes, 60 minutes into the degrees.
-                If secs = 60 Then secs = 0 : d = d + 1
-                If d = 60 Then d = 0 : m = m + Math.Sign(tempPnt.Y)
-                pFeature.Value(latFldIndex) = CStr(m) & "_" & CStr(d) & "_" & CStr(secs)
+                If secs = 60 Then secs = 0 : minutes = minutes + 1
+                If minutes = 60 Then minutes = 0 : degrees = degrees + Math.Sign(tempPnt.Y)
+                pFeature.Value(latFldIndex) = CStr(degrees) & "_" & CStr(minutes) & "_" & CStr(secs)
 
                 'Calculate Longitude(x)
-                pLatLonFormat.GetDMS(tempPnt.X, m, d, secs)
+                pLatLonFormat.GetDMS(tempPnt.X, degrees, minutes, secs)
                 secs = Math.Round(secs, 0)
-                If secs = 60 Then secs = 0 : d = d + 1
-                If d = 60 Then d = 0 : m = m + Math.Sign(tempPnt.X)
-                pFeature.Value(longFldIndex) = CStr(m) & "_" & CStr(d) & "_" & CStr(secs)
+                If secs = 60 Then secs = 0 : minutes = minutes + 1
+                If minutes = 60 Then minutes = 0 : degrees = degrees + Math.Sign(tempPnt.X)
+                pFeature.Value(longFldIndex) = CStr(degrees) & "_" & CStr(minutes) & "_" & CStr(secs)
 
                 pFeature.Store()
 
