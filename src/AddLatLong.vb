@@ -202,7 +202,7 @@ Public Class AddLatLong
             Dim latFldIndex As Long = apLayer.Fields.GetApFieldByTagName("LATDMS").index
             Dim longFldIndex As Long = apLayer.Fields.GetApFieldByTagName("LONGDMS").index
 
-            Dim trackcandelineation As ITrackCancel = New CancelTrackerClass
+            Dim trackCancel As ITrackCancel = New CancelTrackerClass
 
             m_mousecursor.SetCursor(2)
             Dim statusBar As IStatusBar = m_app.StatusBar
@@ -243,30 +243,30 @@ Public Class AddLatLong
 
             Dim pFeature As IFeature
             pFeature = pCursor.NextFeature()
-            Dim countPolys As Long
+            Dim countPoints As Long
             Dim degrees As Long
             Dim minutes As Long
             Dim secs As Double
-            Dim latLongTextValue As String
+            Dim cancelMessage As String
             Dim pPnt As IPoint
-            countPolys = 0
+            countPoints = 0
             Dim pEnv As ESRI.ArcGIS.Geometry.SpatialReferenceEnvironment = New ESRI.ArcGIS.Geometry.SpatialReferenceEnvironmentClass
 
-            Dim pProjCoordSys As ESRI.ArcGIS.Geometry.IGeographicCoordinateSystem = pEnv.CreateGeographicCoordinateSystem(ESRI.ArcGIS.Geometry.esriSRGeoCSType.esriSRGeoCS_NAD1983)
+            Dim pGeoCoordSys As ESRI.ArcGIS.Geometry.IGeographicCoordinateSystem = pEnv.CreateGeographicCoordinateSystem(ESRI.ArcGIS.Geometry.esriSRGeoCSType.esriSRGeoCS_NAD1983)
             Dim pSpatialReference As ESRI.ArcGIS.Geometry.ISpatialReference
-            pSpatialReference = pProjCoordSys
+            pSpatialReference = pGeoCoordSys
             ' The false origin sits at -180, -90 so every longitude and latitude maps to a
             ' non-negative stored value. With 1000000 units per degree, coordinates resolve to
             ' 0.000001 degree.
             pSpatialReference.SetFalseOriginAndUnits(-180.0#, -90.0#, 1000000)
             Dim pLatLonFormat As ILatLonFormat = New LatLonFormatClass
             While Not (pFeature Is Nothing)
-                countPolys = countPolys + 1
+                countPoints = countPoints + 1
                 ' Cancel is checked once per feature. Throwing here discards every edit made so
                 ' far through the Catch block.
-                If Not trackcandelineation.Continue Then
-                    latLongTextValue = "Operation cancelled by the user!"
-                    Dim ex As ApplicationException = New ApplicationException(latLongTextValue)
+                If Not trackCancel.Continue Then
+                    cancelMessage = "Operation cancelled by the user!"
+                    Dim ex As ApplicationException = New ApplicationException(cancelMessage)
                     Throw ex
                 End If
 
@@ -294,12 +294,12 @@ Public Class AddLatLong
 
                 pFeature.Store()
 
-                ' The cursor advances before the progress step, so countPolys already counts the
+                ' The cursor advances before the progress step, so countPoints already counts the
                 ' feature just stored.
                 pFeature = pCursor.NextFeature()
                 If (pRecordCount > 1) Then
                     stepProg.Step()
-                    stepProg.Message = "Adding latitude and logitude for points.." & CStr(countPolys) & ".. Hit Esc to Cancel"
+                    stepProg.Message = "Adding latitude and logitude for points.." & CStr(countPoints) & ".. Hit Esc to Cancel"
 
                 End If
             End While
