@@ -147,8 +147,7 @@ Public Class AddLatLong
             dCol = ApConfig.apProgMgr.GetApLayersByCollection(apLayers, dCol)
             If (dCol Is Nothing) Then
                 Dim s As String = "Problem with input themes.  Operation cancelled!"
-                Dim ex As ApplicationException = New ApplicationException(s)
-                Throw ex
+                Throw New ApplicationException(s)
             End If
 
             apLayers = dCol.GetValue(0)
@@ -162,16 +161,14 @@ Public Class AddLatLong
                     ' exits without a message. Any other error is raised together with its text.
                     If (theError.Number <> ApConstant.User_Quit_Error_Number) Then
                         s = theError.toString & " " & s
-                        Dim ex As ApplicationException = New ApplicationException(s)
-                        Throw ex
+                        Throw New ApplicationException(s)
                     End If
                     Exit Sub
                 End If
             Else
                 If (apLayers.Count = 0) Then
                     Dim s As String = "Problem with input layers,Operation cancelled!"
-                    Dim ex As ApplicationException = New ApplicationException(s)
-                    Throw ex
+                    Throw New ApplicationException(s)
                 End If
 
                 Dim ret As String = Me.AddLatLongWk(apLayers, Caption)
@@ -213,8 +210,7 @@ Public Class AddLatLong
             If (ret) Then
                 Dim s As String
                 s = "Could not get the selection set for " & apLayer.Name & ",Operation cancelled!"
-                Dim ex As ApplicationException = New ApplicationException(s)
-                Throw ex
+                Throw New ApplicationException(s)
             End If
 
             ' The progressor is configured only for more than one record, and the loop steps it
@@ -266,8 +262,7 @@ Public Class AddLatLong
                 ' far through the Catch block.
                 If Not trackCancel.Continue Then
                     cancelMessage = "Operation cancelled by the user!"
-                    Dim ex As ApplicationException = New ApplicationException(cancelMessage)
-                    Throw ex
+                    Throw New ApplicationException(cancelMessage)
                 End If
 
                 ' ShapeCopy is used so that projecting the point never alters the geometry held by
