@@ -25,19 +25,19 @@ Public Class HMSFunctions
     Public Function GetApLayersByWrapper(ByVal progMgr As ApProgWorkMgr, ByVal layerSpec As Object, ByVal dialogSpec As Object, _
                                          ByVal fieldSpecs As Microsoft.VisualBasic.Collection) As dCollection
         Try
-            Dim procParams() As String = SpecRow(layerSpec, 10)
-            Dim workParams() As String = SpecRow(dialogSpec, 6)
+            Dim layerLists() As String = SpecRow(layerSpec, 10)
+            Dim dialogValues() As String = SpecRow(dialogSpec, 6)
 
             Dim pApLayers As New ApLayers
-            Dim tags() As String = Split(procParams(0), ",")
+            Dim tags() As String = Split(layerLists(0), ",")
             For i As Integer = 0 To tags.Length - 1
                 Dim tag As String = Trim(tags(i))
                 If tag = "" Then Continue For
-                Dim creation As String = SpecItem(procParams(2), i, "0")
-                Dim layerType As ApLayerType = CType(Val(SpecItem(procParams(3), i, "0")), ApLayerType)
+                Dim creation As String = SpecItem(layerLists(2), i, "0")
+                Dim layerType As ApLayerType = CType(Val(SpecItem(layerLists(3), i, "0")), ApLayerType)
                 If creation = "1" Then layerType = ApLayerType.apLtRaster
                 If creation = "3" Then layerType = CType(10, ApLayerType)
-                Dim layerName As String = SpecItem(procParams(7), i, tag)
+                Dim layerName As String = SpecItem(layerLists(7), i, tag)
                 Dim pFields As New ApFields
                 For Each fieldSpec As String In fieldSpecs
                     Dim tokens() As String = Split(fieldSpec, ",")
@@ -47,13 +47,13 @@ Public Class HMSFunctions
                                                            SpecItem(fieldSpec, 7, Trim(tokens(1))), Nothing, Val(SpecItem(fieldSpec, 5, "0")), 0, Nothing, Val(SpecItem(fieldSpec, 4, "0")))
                     pFields.Add(pField, pField.TagName)
                 Next
-                Dim pApLayer As ApLayer = pApLayers.Create(tag, SpecItem(procParams(1), i, "1") <> "0", layerType, _
+                Dim pApLayer As ApLayer = pApLayers.Create(tag, SpecItem(layerLists(1), i, "1") <> "0", layerType, _
                                                            IIf(creation = "0", ApLayerCreation.ExistingLayer, ApLayerCreation.NewLayer), pFields, _
-                                                           CType(Val(SpecItem(procParams(4), i, "7")), esriGeometryType), esriFeatureType.esriFTSimple, False, layerName)
+                                                           CType(Val(SpecItem(layerLists(4), i, "7")), esriGeometryType), esriFeatureType.esriFTSimple, False, layerName)
                 pApLayers.Add(pApLayer, tag)
             Next
 
-            Return progMgr.GetApLayersByCollection(pApLayers, DialogCollection(progMgr, workParams))
+            Return progMgr.GetApLayersByCollection(pApLayers, DialogCollection(progMgr, dialogValues))
         Catch ex As Exception
             Return Nothing
         End Try
