@@ -73,12 +73,12 @@ Public NotInheritable Class ApConfigData
     ''' The layer dialog for the given layers, with the same six dialog values the commands pass.
     ''' A cancel comes back as ApError 20000 in the result, not as an exception.
     ''' </summary>
-    Public Function findLayers(ByVal layers As ApLayers, ByVal title As String, ByVal message As String, ByVal level As Integer, _
+    Public Function findLayers(ByVal layers As ApLayers, ByVal title As String, ByVal helpTopic As String, ByVal dialogMode As Integer, _
                                ByVal helpPath As String, ByVal debugLevel As Integer, ByVal mapName As String, ByVal configFile As String) As dCollection
         Dim progMgr As ApProgWorkMgr = apProgMgr
         If progMgr Is Nothing Then Return Nothing
         If mapName = "" Then mapName = progMgr.GetElementName(progMgr.pMxDoc.FocusMap)
-        Return progMgr.GetApLayersByCollection(layers, HMSFunctions.DialogCollection(progMgr, {title, helpPath, message, CStr(level), mapName, configFile}))
+        Return progMgr.GetApLayersByCollection(layers, HMSFunctions.DialogCollection(progMgr, {title, helpPath, helpTopic, CStr(dialogMode), mapName, configFile}))
     End Function
 
     Public Function MakeSureDirectoryPathExists(ByVal dirPath As String) As Boolean
