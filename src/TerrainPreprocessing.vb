@@ -237,18 +237,18 @@ Public Class TerrainPreprocessing
         Dim paramNode As MSXML2.IXMLDOMNode
         Dim gpString As String
         Dim gpVariant As ESRI.ArcGIS.esriSystem.IVariantArray
-        Dim stringDefinitionParam As String
+        Dim streamDefinitionParam As String
         Dim dlg As TerrainPreProSelection
         Dim uid As ESRI.ArcGIS.esriSystem.UID
         Dim workspace As IWorkspace
         Try
             LayerDEM = apLayers.GetApLayerByTagName("DEM")
             inRaster = LayerDEM.pLayer
-            stringDefinitionParam = apProgMgr.GetFunctionParam(apConfig.configNodeName(""), "StreamDefinition", "ThresholdNumCells", "")
+            streamDefinitionParam = apProgMgr.GetFunctionParam(apConfig.configNodeName(""), "StreamDefinition", "ThresholdNumCells", "")
             ' The threshold falls back to 5000 when the setting is empty or not numeric. For
             ' example, "abc" becomes 5000 and "3000" stays 3000.
-            stringDefinitionParam = IIf(stringDefinitionParam = "", 5000, stringDefinitionParam)
-            stringDefinitionParam = IIf(IsNumeric(stringDefinitionParam), stringDefinitionParam, 5000)
+            streamDefinitionParam = IIf(streamDefinitionParam = "", 5000, streamDefinitionParam)
+            streamDefinitionParam = IIf(IsNumeric(streamDefinitionParam), streamDefinitionParam, 5000)
 
             hash = New Hashtable
 
@@ -267,7 +267,7 @@ Public Class TerrainPreprocessing
             If Not TerrainMethodForm Is Nothing Then TerrainMethodForm.Close()
             dlg = New TerrainPreProSelection
             dlg.m_hash = hash
-            dlg.txtCells.Text = stringDefinitionParam
+            dlg.txtCells.Text = streamDefinitionParam
             TerrainMethodForm = dlg
             TerrainMethodForm.ShowDialog()
 
