@@ -18,8 +18,7 @@ Public Class Help
 
 
     ''' <summary>
-    ''' Must equal the Guid attribute above, because ComClass registers the class under these
-    ''' identifiers.
+    ''' ComClass registers the class under these identifiers.
     ''' </summary>
     Public Const ClassId As String = "3F6D5634-A15B-4B18-B5CE-DC936F5EFFCC"
     Public Const InterfaceId As String = "E1D4A55D-8639-417B-98B9-88FD4D3A0326"
